@@ -1,0 +1,12 @@
+Namespace Web.UI.Barcodes
+
+    Partial Class BarcodeControl
+        Inherits System.Windows.Forms.Control
+
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            MyBase.Dispose(disposing)
+        End Sub
+
+    End Class
+
+End Namespace

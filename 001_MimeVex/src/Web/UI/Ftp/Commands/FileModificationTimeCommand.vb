@@ -1,0 +1,70 @@
+Namespace Web.UI.Ftp.Commands
+
+    ''' <summary>
+    ''' Gets the file modification time command.
+    ''' </summary>
+    Public Class FileModificationTimeCommand
+        Inherits FtpCommand
+
+#Region "Private Members"
+
+        Private pathNameValue As String
+
+#End Region
+
+#Region "Public Constructors"
+
+        ''' <summary>
+        ''' Instantiates a FileModificationTimeCommand object.
+        ''' </summary>
+        Public Sub New()
+            ' PathName starts as Nothing and should be set before the command is sent.
+            MyBase.New("MDTM")
+        End Sub
+
+        ''' <summary>
+        ''' Instantiates a FileModificationTimeCommand object.
+        ''' </summary>
+        ''' <param name="command">Command parameter</param>
+        Public Sub New(ByVal command As String)
+            ' Takes a whole received command line. The path is taken from its parameters by
+            ' ParseParameters.
+            MyBase.New("MDTM")
+            Me.pathNameValue = FtpCommand.ParseParameters(command)
+        End Sub
+
+#End Region
+
+#Region "Public Methods"
+
+        ''' <summary>
+        ''' Converts this FileModificationTimeCommand object to a string.
+        ''' </summary>
+        ''' <returns>The FTP command string.</returns>
+        Public Overrides Function ToString() As String
+            ' Produces "MDTM <path>" followed by the line terminator. A Nothing path leaves "MDTM
+            ' " with a trailing space.
+            Return MyBase.ToString() & " " & pathNameValue & MyBase.lineTerminator
+        End Function
+
+#End Region
+
+#Region "Public Properties"
+
+        ''' <summary>
+        ''' Gets or sets the path name.
+        ''' </summary>
+        Public Property PathName() As String
+            Get
+                Return pathNameValue
+            End Get
+            Set(value As String)
+                pathNameValue = value
+            End Set
+        End Property
+
+#End Region
+
+    End Class
+
+End Namespace
