@@ -300,9 +300,9 @@ Namespace Web.UI
                 _PopupScript = "<SCRIPT>" & sb.ToString.Replace("targetElID", "null") & "</SCRIPT>"
             Else
                 Dim objAttr As System.Web.UI.AttributeCollection = Nothing
-                If TypeOf ([Control]) Is WebControl Then
+                If TypeOf ([Control]) Is System.Web.UI.WebControls.WebControl Then
                     Try
-                        objAttr = CType([Control], WebControl).Attributes
+                        objAttr = CType([Control], System.Web.UI.WebControls.WebControl).Attributes
                     Catch
                         Throw New Exception("Target control must have ""Attributes"" collection.")
                     End Try

@@ -1,0 +1,18 @@
+Imports MimeVex.Common
+
+Public Class ODRMTests
+    Public Class Person
+        Public Property Name As String
+        Public Property Age As Integer
+    End Class
+
+    <Fact>
+    Public Sub ObjectToRowAndBack()
+        Dim table = ODRM.ObjectConvertDataTableWidthRow(New Person With {.Name = "Ann", .Age = 41}, "People")
+        Assert.Equal("People", table.TableName)
+        Assert.Equal("Ann", table.Rows(0)("Name"))
+        Dim p = CType(ODRM.DataRowConvertObject(table.Rows(0), New Person()), Person)
+        Assert.Equal(41, p.Age)
+        Assert.Equal("Ann", p.Name)
+    End Sub
+End Class
