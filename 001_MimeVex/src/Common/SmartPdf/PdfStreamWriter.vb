@@ -14,7 +14,7 @@ Namespace Common.SmartPdf
             ' The stroke width of -1 never matches a real width, so the first element always
             ' writes its "w" line.
             LastElement = New PdfLine(New PointF(0, 0), New PointF(1, 1), Color.Empty, 1)
-            CType(LastElement, PdfLine).strokeWidth = -1
+            CType(LastElement, PdfLine).strokeWidth_ = -1
             sw = New StreamWriter(Stream)
         End Sub
 
