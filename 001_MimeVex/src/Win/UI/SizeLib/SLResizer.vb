@@ -427,8 +427,8 @@ Namespace Win.UI.SizeLib
                         ' At runtime, an entry that is already bound and is reported again by one
                         ' of these tab page types is left as it is. This keeps it from being bound
                         ' and scaled a second time.
-                        If DirectCast(sender, Control).GetType.ToString = "Infragistics.Win.UltraWinTabControl.UltraTabPageControl" OrElse
-                            DirectCast(sender, Control).GetType.ToString = "Infragistics.Win.UltraWinTabControl.UltraTabSharedControlsPage" Then
+                        If sender.GetType.ToString = "Infragistics.Win.UltraWinTabControl.UltraTabPageControl" OrElse
+                            sender.GetType.ToString = "Infragistics.Win.UltraWinTabControl.UltraTabSharedControlsPage" Then
                             If SLControl.Control IsNot Nothing Then
                                 Return
                             End If

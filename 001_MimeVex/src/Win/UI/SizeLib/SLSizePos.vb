@@ -16,7 +16,7 @@ Namespace Win.UI.SizeLib
     ''' tracks them while the form runs, writes them on Closed, and rescales them when the
     ''' working-area size changes.
     ''' </summary>
-    <System.Drawing.ToolboxBitmap(GetType(MimeVex.Web.UI.WebControl), "Ico.SLSizePos.ico"), ComponentModel.Designer(GetType(SLSizePosComponentDesigner))> Public Class SLSizePos
+    <System.Drawing.ToolboxBitmap(GetType(MimeVex.Web.UI.WebControl), "Ico.SLSizePos.ico"), System.ComponentModel.Designer(GetType(SLSizePosComponentDesigner))> Public Class SLSizePos
         Inherits System.ComponentModel.Component
 
 #Region "Member variabeles"
@@ -180,7 +180,7 @@ Namespace Win.UI.SizeLib
             Dim xWriter As XmlTextWriter
 
             ' Relies on FormLoad having created the folder. A Nothing encoding writes UTF-8.
-            xWriter = New XmlTextWriter(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString() & "\Draterio!SizePos\" & AppName & "." & PMainContainer.Name.ToString() & ".spr", Nothing)
+            xWriter = New XmlTextWriter(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Draterio!SizePos", AppName & "." & PMainContainer.Name.ToString() & ".spr"), Nothing)
 
             xWriter.WriteStartElement(PMainContainer.Name.ToString())
 
@@ -253,9 +253,9 @@ Namespace Win.UI.SizeLib
             Dim AppName As String = sender.ToString().Substring(0, sender.ToString().IndexOf(".", 1))
 
             ' Created here so that FormClosed can write into it.
-            If Not Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString() & "\Draterio!SizePos\") Then
+            If Not Directory.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Draterio!SizePos")) Then
 
-                Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString() & "\Draterio!SizePos\")
+                Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Draterio!SizePos"))
 
             End If
 
@@ -267,7 +267,7 @@ Namespace Win.UI.SizeLib
             Dim DefaultVerticalFactor As Double
             Dim DefaultHorizontalFactor As Double
 
-            xReader = New XmlTextReader(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString() & "\Draterio!SizePos\" & AppName & "." & PMainContainer.Name.ToString() & ".spr")
+            xReader = New XmlTextReader(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Draterio!SizePos", AppName & "." & PMainContainer.Name.ToString() & ".spr"))
             ' No external DTDs or entities are resolved while reading the file.
             xReader.XmlResolver = Nothing
 

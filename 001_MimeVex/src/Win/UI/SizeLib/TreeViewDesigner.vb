@@ -30,8 +30,7 @@ Namespace Win.UI.SizeLib
         Private Sub CleanValuesVerbHandler(ByVal sender As Object, ByVal e As EventArgs)
             Try
                 Dim MypcDocPath As String
-                MypcDocPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & _
-                "\Draterio!SizePos\"
+                MypcDocPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Draterio!SizePos")
                 ' A missing folder is not an error, and the success message still shows.
                 If Directory.Exists(MypcDocPath) Then
                     For Each MyFile As String In Directory.GetFiles(MypcDocPath)
