@@ -148,4 +148,21 @@ Public Class SizeLibDesignTests
         Assert.Equal("[OkButton]", entries.ConvertToString(entry))
         Assert.False(CType(entries.ConvertTo(entry, GetType(InstanceDescriptor)), InstanceDescriptor).IsComplete)
     End Sub
+    <Fact>
+    Public Sub TheResizerDesignerTracksTheControlsOnTheDesignedForm()
+        Using surface As New DesignSurface(GetType(Form))
+            Dim host As IDesignerHost = CType(surface.GetService(GetType(IDesignerHost)), IDesignerHost)
+            Dim root As Form = CType(host.RootComponent, Form)
+            Dim first As Button = CType(host.CreateComponent(GetType(Button)), Button)
+            root.Controls.Add(first)
+            Dim resizer As SLResizer = CType(host.CreateComponent(GetType(SLResizer)), SLResizer)
+            Assert.Same(root, resizer.MainContainer)
+            Assert.True(resizer.Controls.ContainsControl(first))
+            Dim second As Button = CType(host.CreateComponent(GetType(Button)), Button)
+            root.Controls.Add(second)
+            host.DestroyComponent(first)
+            Assert.False(resizer.Controls.ContainsControl(first))
+            Assert.True(resizer.Controls.ContainsControl(second))
+        End Using
+    End Sub
 End Class
