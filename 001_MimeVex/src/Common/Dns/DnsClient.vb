@@ -622,6 +622,15 @@ Namespace Common.Dns
         Public Shared ReadOnly Property DnsServerList() As IPAddress()
 
             Get
+                ' A setting names the servers first (comma-separated IPv4 literals).
+                Dim configured As String = System.Configuration.ConfigurationManager.AppSettings("MimeVex.Dns.Servers")
+                If Not String.IsNullOrEmpty(configured) Then
+                    Dim servers As New ArrayList
+                    For Each part As String In configured.Split(","c)
+                        If part.Trim().Length > 0 Then servers.Add(IPAddress.Parse(part.Trim()))
+                    Next
+                    Return CType(servers.ToArray(GetType(IPAddress)), IPAddress())
+                End If
                 Try
                     Dim bufferLength As UInteger = 0
                     Dim status As Integer
@@ -680,6 +689,20 @@ Namespace Common.Dns
                 Catch e As DnsException
 
                     Throw
+
+                Catch e As DllNotFoundException
+
+                    ' No dnsapi here: the nameserver lines of resolv.conf list the servers.
+                    Dim servers As New ArrayList
+                    If File.Exists("/etc/resolv.conf") Then
+                        For Each line As String In File.ReadAllLines("/etc/resolv.conf")
+                            Dim parts As String() = line.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+                            Dim address As IPAddress = Nothing
+                            If parts.Length > 1 AndAlso parts(0) = "nameserver" AndAlso IPAddress.TryParse(parts(1), address) _
+                             AndAlso address.AddressFamily = AddressFamily.InterNetwork Then servers.Add(address)
+                        Next
+                    End If
+                    Return CType(servers.ToArray(GetType(IPAddress)), IPAddress())
 
                 Catch e As Exception
 

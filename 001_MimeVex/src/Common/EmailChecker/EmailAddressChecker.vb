@@ -59,7 +59,7 @@ Namespace Common.EmailChecker
                 End Try
 
                 ' Did we only want to check the syntax?
-                If Me._emailCheck = EmailCheck.None Then
+                If Me._emailCheck = EmailCheck.Syntax Then
                     Return EmailCheckResult.NoErrors
                 End If
 

@@ -683,9 +683,10 @@ Friend Class Message
             Return Nothing
         End If
 
-        ' The resource reads its dlen data bytes and returns the offset after them, which is where
-        ' the next record starts.
-        Me.pos = r.unpack(Me.data, Me.pos, dlen, Me)
+        ' The resource reads its data; the next record starts dlen bytes after the data's start.
+        Dim dataStart As Integer = Me.pos
+        r.unpack(Me.data, Me.pos, dlen, Me)
+        Me.pos = dataStart + dlen
         r.ResourceType = type
         Return r
     End Function
