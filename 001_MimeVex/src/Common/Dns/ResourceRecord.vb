@@ -40,6 +40,7 @@ Namespace Common.Dns
         ''' </summary>
         Public Shared Function Create(ByVal bytes() As Byte, ByRef index As Integer, ByRef count As Integer) As ResourceRecord
             Dim start As Integer = index
+            Dim startCount As Integer = count
             Dim peekIndex As Integer = index
             Dim peekCount As Integer = count
             Dim owner As New DnsName(bytes, peekIndex, peekCount)
@@ -73,7 +74,7 @@ Namespace Common.Dns
                 Case Else : record = New NULLRecord(bytes, index, count)
             End Select
 
-            count -= dataEnd - index
+            count = startCount - (dataEnd - start)
             index = dataEnd
             Return record
         End Function
