@@ -225,8 +225,8 @@ Namespace Crypto
                         'The first 4 digits of this string (which happen to be الۆ) were used to isolate this data.
 
                         'Convert the byte array to a unicode string
-                        validationText = UnicodeEncoding.GetString(processedBlock, 4, processedBlock.Length - 8).Replace("؆", "")
-                        validationCRC = CRC.CalculateCrc32(processedBlock, 4, processedBlock.Length - 8)
+                        validationText = UnicodeEncoding.GetString(processedBlock, 4, processedBlock.Length - 4).Replace("؆", "")
+                        validationCRC = CRC.CalculateCrc32(processedBlock, 4, processedBlock.Length - 4)
                     ElseIf CharacterSet = CharSet.ASCII Then
 
                         'Perform the same deletion tactiocs to the non-unicode string
@@ -573,12 +573,8 @@ Namespace Crypto
                     If totalBytesRead >= sourceFileStreamObject.Length - 8 AndAlso _
                         _owner.Algorithm = AlgorithmTypes.BlowFish Then
 
-                        'Save the data we want and discard the junk data
-                        'Determine if our data is even
-                        Dim validDataBytes As Integer = 4
-                        If buffer(3) = 0 AndAlso buffer(2) = 0 Then
-                            validDataBytes = 2
-                        End If
+                        'The crypto stream has already removed the padding
+                        Dim validDataBytes As Integer = bytesRead
 
                         'Write the buffer to file
                         If validDataBytes > 0 Then
