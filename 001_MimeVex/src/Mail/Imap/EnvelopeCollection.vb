@@ -2,7 +2,7 @@ Namespace Mail.Imap
 
 'Provides a collection of Imap envelopes
 Public Class EnvelopeCollection
-    Inherits Collection
+    Inherits MimeVex.Mail.Common.Collection
 
 #Region "Public Methods"
 

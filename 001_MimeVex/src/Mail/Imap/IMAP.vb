@@ -67,8 +67,7 @@ Namespace Mail.Imap
         ''' Constructs the IMAP object 
         ''' </summary>
         Public Sub New()
-            ' The setter multiplies by 1000, so this passes 30000 × 1000 to the transport.
-            TimeOut = 30000
+            TimeOut = 30
         End Sub
 
         ''' <summary>
@@ -123,9 +122,9 @@ Namespace Mail.Imap
             ' children of part 2 are 2.1, 2.2, … .
             If intval > 0 Then
                 If flag.Length > 0 Then
-                    current.partID = flag & "." & intval.ToString()
+                    current.partID_ = flag & "." & intval.ToString()
                 Else
-                    current.partID = intval.ToString()
+                    current.partID_ = intval.ToString()
                 End If
             End If
             Dim groupdepth As Integer = 0
@@ -133,7 +132,7 @@ Namespace Mail.Imap
             ' own '(', so this one opens the first child, which is removed before recursing.
             If line.Chars(0) = "("c Then
                 groupdepth = 1
-                current.multiPartGroup = True
+                current.multiPartGroup_ = True
                 line = line.Remove(0, 1)
 
                 Dim newFlag As String = ""
@@ -178,27 +177,29 @@ Namespace Mail.Imap
                 ' number at this level.
                 intval = y
                 If current IsNot Nothing Then
-                    current.contentType = "multipart"
-                    current.contentSubType = parseList(line, r)
+                    current.contentType_ = "multipart"
+                    current.contentSubType_ = parseList(line, r)
                     ' This reads the multipart's parameter list, for example ("boundary" "xyz").
                     ' The first name is skipped without being checked, and its value is kept as
                     ' the boundary.
                     Dim p As String = parseList(line, r)
                     If p.Length > 0 Then
                         parseList(p, r)
-                        current.boundary = parseList(p, r)
+                        current.boundary_ = parseList(p, r)
                     End If
                     ' Disposition and language are optional extensions. They are read only while
                     ' the multipart's closing ')' has not been reached.
                     If line.Chars(0) <> ")"c Then
                         p = parseList(line, r)
                         If p.Length > 0 Then
-                            current.contentDisposition = parseList(p, r)
+                            current.contentDisposition_ = parseList(p, r)
                         End If
                     End If
                     If line.Chars(0) <> ")"c Then
-                        current.contentLanguage = parseList(line, r)
+                        current.contentLanguage_ = parseList(line, r)
                     End If
+                    ' The body location follows the language.
+                    If line.Length > 0 AndAlso line.Chars(0) <> ")"c Then parseList(line, r)
                 End If
 
                 Return current
@@ -208,8 +209,8 @@ Namespace Mail.Imap
             ' Text parts add a line count. message/rfc822 adds an envelope, a nested body
             ' structure and a line count. Then come md5, disposition and language.
             If groupdepth = 0 Then
-                current.contentType = parseList(line, r)
-                current.contentSubType = parseList(line, r)
+                current.contentType_ = parseList(line, r)
+                current.contentSubType_ = parseList(line, r)
                 If current.ContentType.ToLower().StartsWith("text") Then
                     contentType = x_
                 ElseIf current.ContentType.ToLower().StartsWith("message") AndAlso current.ContentSubType.CompareTo("rfc822") = 0 Then
@@ -243,15 +244,15 @@ Namespace Mail.Imap
                         Exit While
                     End If
                 End While
-                current.contentID = parseList(line, r)
-                current.contentDescription = parseList(line, r)
-                current.contentTransEncoding = parseList(line, r)
+                current.contentID_ = parseList(line, r)
+                current.contentDescription_ = parseList(line, r)
+                current.contentTransEncoding_ = parseList(line, r)
                 Dim bodySize As String = parseList(line, r)
                 If bodySize.Length > 0 Then
                     Try
                         ' A non-numeric or oversized size is ignored and bodySize keeps its
                         ' default.
-                        current.bodySize = Convert.ToInt32(bodySize, 10)
+                        current.bodySize_ = Convert.ToInt32(bodySize, 10)
                     Catch
                     End Try
                 End If
@@ -260,7 +261,7 @@ Namespace Mail.Imap
                     Dim bodyLines As String = parseList(line, r)
                     If bodyLines.Length > 0 Then
                         Try
-                            current.bodyLines = Convert.ToInt32(bodyLines, 10)
+                            current.bodyLines_ = Convert.ToInt32(bodyLines, 10)
                         Catch
                         End Try
                     End If
@@ -282,18 +283,18 @@ Namespace Mail.Imap
                     End If
                     If bl.Length > 0 Then
                         Try
-                            current.bodyLines = Convert.ToInt32(bl, 10)
+                            current.bodyLines_ = Convert.ToInt32(bl, 10)
                         Catch
                         End Try
                     End If
 
                 End If
-                current.md5 = parseList(line, r)
+                current.md5_ = parseList(line, r)
                 ' The disposition is a list such as ("attachment" ("filename" "a.txt")). Its first
                 ' item is the disposition type and the second is its parameter list.
                 Dim disposition_list As String = parseList(line, r)
                 If disposition_list.Length > 0 Then
-                    current.contentDisposition = parseList(disposition_list, r)
+                    current.contentDisposition_ = parseList(disposition_list, r)
                     Dim qParamOrNil As String = parseList(disposition_list, r)
                     While qParamOrNil.Length > 0
                         Dim qq As New ValuePair()
@@ -324,7 +325,9 @@ Namespace Mail.Imap
                         Exit While
                     End While
                 End If
-                current.contentLanguage = parseList(line, r)
+                current.contentLanguage_ = parseList(line, r)
+                ' The body location follows the language.
+                If line.Length > 0 AndAlso line.Chars(0) <> ")"c Then parseList(line, r)
             End If
             Return current
         End Function
@@ -419,10 +422,11 @@ Namespace Mail.Imap
                     ' ServerMessage before the NO or BAD exception.
                     Dim alert As Integer = response_.IndexOf("ALERT")
                     If alert <> -1 Then
-                        Dim message As String = response_.Remove(0, 5)
-                        Dim endbrack As Integer = message.IndexOf("]")
+                        ' The text after the "]" that closes the ALERT code.
+                        Dim endbrack As Integer = response_.IndexOf("]", alert)
+                        Dim message As String = response_.Substring(alert + 5).Trim()
                         If endbrack <> -1 Then
-                            message = message.Substring(0, endbrack - 1)
+                            message = response_.Substring(endbrack + 1).Trim()
                         End If
                         RaiseEvent ServerMessage(EventType.Alert, 0, message, Nothing)
                     End If
@@ -533,9 +537,10 @@ Namespace Mail.Imap
                             Dim word As String = src.Substring(0, bar)
                             Dim decoded As String = decodeRFC2047Word(word)
                             dest.Append(decoded, 0, decoded.Length)
-                            ' Whitespace after each encoded word is trimmed, so adjacent encoded
-                            ' words join without a gap.
-                            src = src.Substring(bar + 2).Trim()
+                            ' Whitespace between two encoded words is dropped, so they join
+                            ' without a gap.
+                            src = src.Substring(bar + 2)
+                            If src.TrimStart().StartsWith("=?") Then src = src.TrimStart()
                             start = src.IndexOf("=?")
                             Continue Do
                         Else
@@ -1210,7 +1215,7 @@ Namespace Mail.Imap
         ''' bcc, in-reply-to, message-id.
         ''' </summary>
         Private Function parseEnvelope(ByRef line As String, ByVal r As StreamReader, ByVal env As Envelope) As Integer
-            env.date = New MailDate(parseList(line, r))
+            env.date = New Message.Parse.MailDate(parseList(line, r))
             env.subject = decodeParameter(parseList(line, r))
             env.from = parseAddresses(line, r)
             env.sender = parseAddresses(line, r)
@@ -1375,7 +1380,7 @@ Namespace Mail.Imap
             Else
                 cache_.envelope_.messageNumber = cache_.no_
                 If cache_.date_ IsNot Nothing Then
-                    cache_.envelope_.internalDate = MailDate.FromString(cache_.date_)
+                    cache_.envelope_.internalDate = Message.Parse.MailDate.FromString(cache_.date_)
                 End If
                 cache_.envelope_.uniqueID = cache_.uid_
                 cache_.envelope_.flags = FlagData.FromString(cache_.flags_)
@@ -1714,18 +1719,19 @@ Namespace Mail.Imap
 
             Dim alert As Integer = line.IndexOf("ALERT")
             If alert <> -1 Then
-                Dim message As String = line.Remove(0, 5)
-                Dim endbrack As Integer = message.IndexOf("]")
-                If endbrack <> -1 Then
-                    message = message.Substring(0, endbrack - 1)
-                End If
+                    ' The text after the "]" that closes the ALERT code.
+                    Dim endbrack As Integer = line.IndexOf("]", alert)
+                    Dim message As String = line.Substring(alert + 5).Trim()
+                    If endbrack <> -1 Then
+                        message = line.Substring(endbrack + 1).Trim()
+                    End If
                 RaiseEvent ServerMessage(EventType.Alert, 0, message, Nothing)
             End If
             If line.StartsWith("NO") Then
-                Throw New IMAP4NoException(data)
+                Throw New IMAP4NoException(line)
             End If
             If line.StartsWith("BAD") Then
-                Throw New IMAP4BadException(data)
+                Throw New IMAP4BadException(line)
             End If
             Return data
         End Function

@@ -5,7 +5,7 @@ Namespace Mail.Imap
 	' Summary:
 	' Collection of Mailbox objects.
 	Public Class MailboxCollection
-		Inherits Collection
+		Inherits MimeVex.Mail.Common.Collection
 		Public Sub Add(MailboxObj As Mailbox)
 			pArray.Add(MailboxObj)
 		End Sub

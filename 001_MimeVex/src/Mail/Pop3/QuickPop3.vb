@@ -65,6 +65,8 @@ Public Class QuickPop3
             Dim email As New EmailMessage(memory)
             messages_.Add(email)
         Next ' for each message
+        ' QUIT commits the deletions and closes the connection.
+        p.Disconnect()
     End Sub 'New
 
 End Class

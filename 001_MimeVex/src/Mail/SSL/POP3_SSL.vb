@@ -59,6 +59,7 @@ Namespace Mail.SSL
 				Throw New POP3InnerException("Error invalid IPEndPoint")
 			End Try
 			Try
+				socket_.CommonName = server
 				socket_.Connect(ep)
 				stream_ = New SecureNetworkStream(socket_)
 				Return 0

@@ -18,6 +18,8 @@ Public Class SMTP_SSL
   Private stream_ As Security.Ssl.SecureNetworkStream = Nothing
   Private startedTLS_ As Boolean = False
   Private server_ As String = Nothing
+  ' One reader per connection, so replies read ahead (pipelining) are kept.
+  Private reader_ As IO.StreamReader = Nothing
 
   Public Sub New()
     Me.New(True)
@@ -113,6 +115,7 @@ Public Class SMTP_SSL
     End Try
 
     Try
+      socket_.CommonName = server
       socket_.Connect(remote)
       stream_ = New Security.Ssl.SecureNetworkStream(socket_)
 
@@ -135,6 +138,12 @@ Public Class SMTP_SSL
           Throw New SSLConnectionException("Error TLS not active or supported." + str)
         End If
       Else
+        ' Implicit TLS: the greeting comes over the secured connection.
+        Dim str As String = ""
+        recv(str, 1200)
+        If (str.StartsWith("220") = False) Then
+          Throw New SSLConnectionException("Bad welcome response from server: " + str)
+        End If
         startedTLS_ = True
       End If
       Return 0
@@ -184,7 +193,8 @@ Public Class SMTP_SSL
 
     Try
       Dim sb As New Text.StringBuilder(CInt(Fix(amount * 1.5)))
-      Dim stream_reader As New IO.StreamReader(stream_)
+      If reader_ Is Nothing Then reader_ = New IO.StreamReader(stream_)
+      Dim stream_reader As IO.StreamReader = reader_
 
       Dim header As String = stream_reader.ReadLine()
       If header Is Nothing Then

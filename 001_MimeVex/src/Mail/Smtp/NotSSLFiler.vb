@@ -41,10 +41,10 @@ Namespace Mail.Smtp
 		Public Overloads Function IsConnected() As Boolean Implements ISMTPTransport.IsConnected
 			Return False
 		End Function
-		Public Overloads Sub quit() Implements ISMTPTransport.quit
+		Public Overloads Sub quit()
 			Me.Close()
 		End Sub
-		Public Overloads Function Read(bytes() As [Byte], num As Integer) As Integer Implements ISMTPTransport.Read
+		Public Overloads Function Read(bytes() As [Byte], num As Integer) As Integer
 			stream_.Read(bytes, 0, num)
 			Return 0
 		End Function
@@ -71,13 +71,13 @@ Namespace Mail.Smtp
 			stream_.Write(p, 0, i)
 			Return 0
 		End Function
-		Public Overloads Function SetFilename(filename As String) As Integer Implements ISMTPTransport.SetFilename
+		Public Overloads Function SetFilename(filename As String) As Integer
 			stream_ = New FileStream(filename, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
 			writer_ = New StreamWriter(stream_)
 			writer_.NewLine = ControlChars.CrLf
 			Return 0
 		End Function
-		Public Overloads Function SetStream(stream As Stream) As Integer Implements ISMTPTransport.SetStream
+		Public Overloads Function SetStream(stream As Stream) As Integer
 			stream_ = stream
 			If stream_ IsNot Nothing Then
 				writer_ = New StreamWriter(stream_)

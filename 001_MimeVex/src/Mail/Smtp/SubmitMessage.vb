@@ -36,7 +36,7 @@ Namespace Mail.Smtp
         ''' Drops the reference without closing the stream; any later send fails until SetStream
         ''' supplies a new one.
         ''' </summary>
-        Public Sub clear() Implements ISMTPTransport.clear
+        Public Sub clear()
             stream_ = Nothing
         End Sub 'clear
         Public Sub Flush() Implements ISMTPTransport.Flush
@@ -50,7 +50,7 @@ Namespace Mail.Smtp
         Public Function IsConnected() As Boolean Implements ISMTPTransport.IsConnected
             Return False
         End Function 'IsConnected
-        Public Sub SetStream(ByVal s As Stream) Implements ISMTPTransport.SetStream
+        Public Sub SetStream(ByVal s As Stream)
             stream_ = s
         End Sub 'SetStream
 
@@ -105,7 +105,7 @@ Namespace Mail.Smtp
         Public Function ActiveProtocol(ByVal i As Integer) As Integer Implements ISMTPTransport.ActiveProtocol
             Return 2
         End Function 'ActiveProtocol
-        Public Sub quit() Implements ISMTPTransport.quit
+        Public Sub quit()
             Close()
         End Sub 'quit
 
@@ -157,7 +157,7 @@ Namespace Mail.Smtp
             End Try
         End Function 'sendCommand
         Private Function Auth(ByVal name As String, ByVal password As String) As Integer
-            Dim response As String = sendCommand("Auth login" + ControlChars.CrLf)
+            Dim response As String = sendCommand("AUTH LOGIN" + ControlChars.CrLf)
             If Not response.StartsWith("334") Then
                 Throw New SMTPInnerException(response)
             End If
@@ -350,11 +350,11 @@ Namespace Mail.Smtp
                 If Not response.StartsWith("250") Then
                     Throw New SMTPInnerException(response)
                 End If
-                Dim i2 As Integer = 1
+                Dim i2 As Integer = 0
                 Dim num As Integer = pmessage.Recipients.Count
                 While i2 < num
                     Me.proto_.recv(response, 1500)
-                    If Not response.StartsWith("250") Then
+                    If Not response.StartsWith("250") AndAlso Not response.StartsWith("251") Then
                         Throw New SMTPInnerException(response)
                     End If
                     i2 += 1

@@ -84,8 +84,8 @@ Namespace Mail.Message.Build
 
             'Read in html page
             Try
-                ' The page is decoded as UTF-7 whatever charset the server sends.
-                Dim reader As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF7)
+                ' The page is decoded as UTF-8 whatever charset the server sends.
+                Dim reader As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
                 body_ = reader.ReadToEnd()
                 reader.Close()
             Catch err As Exception

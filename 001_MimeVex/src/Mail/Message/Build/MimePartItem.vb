@@ -25,7 +25,7 @@ Namespace Mail.Message.Build
 				data_ = Value
 				If data_ IsNot Nothing Then
 					If displayName_ Is Nothing OrElse displayName_.Length = 0 Then
-						Dim pos As Integer = data_.LastIndexOf("\")
+						Dim pos As Integer = data_.LastIndexOfAny(New Char() {"\"c, "/"c})
 						If pos <> -1 Then
 							displayName_ = data_.Substring(pos + 1)
 						End If

@@ -159,20 +159,31 @@ Public Class Utils
 
     ''' <summary>
     ''' Bytes for '=' (61), control bytes below 32 and bytes above 127 become =XX in upper-case hex,
-    ''' for example "a=b" becomes "a=3Db". Every line is sent followed by CRLF.
+    ''' for example "a=b" becomes "a=3Db"; a "." starting a line becomes =2E so it cannot end DATA.
+    ''' Lines longer than 76 characters get soft breaks ("=" CRLF), never inside an =XX. Every line
+    ''' is sent followed by CRLF.
     ''' </summary>
     Private Shared Sub sendQpLine(ByVal line As String, ByVal proto As ISMTPTransport, ByVal encoding As Encoding)
         Dim buf As Byte() = encoding.GetBytes(line)
         Dim s As New StringBuilder
+        Dim col As Integer = 0
         For i As Integer = 0 To buf.Length - 1
             Dim b As Byte = buf(i)
-            If (b = 61) OrElse (b < 32) OrElse (b > 127) Then
+            Dim piece As String
+            If (b = 61) OrElse (b < 32) OrElse (b > 127) OrElse (col = 0 AndAlso b = 46) Then
                 Dim i32 As Integer = Convert.ToInt32(b)
-                s.Append("=" & i32.ToString("X2"))
+                piece = "=" & i32.ToString("X2")
             Else
                 ' Here b is between 32 and 127, so ChrW maps it one to one.
-                s.Append(ChrW(b))
+                piece = ChrW(b)
             End If
+            If col + piece.Length > 75 Then
+                s.Append("=" & vbNewLine)
+                col = 0
+                If b = 46 Then piece = "=2E"
+            End If
+            s.Append(piece)
+            col += piece.Length
         Next
         proto.send(s.ToString() & vbNewLine, False)
     End Sub
@@ -230,10 +241,19 @@ Public Class Utils
         Try
             proto.Flush()
             read = 1
+            ' A "." at the start of a line is doubled so that it cannot end DATA.
+            Dim lineStart As Boolean = True
+            Dim out As New MemoryStream
             Do While (read > 0)
                 read = stream.Read(buf, 0, bufSize)
                 bytes += read
-                proto.send(buf, read)
+                out.SetLength(0)
+                For i As Integer = 0 To read - 1
+                    If lineStart AndAlso buf(i) = 46 Then out.WriteByte(46)
+                    out.WriteByte(buf(i))
+                    lineStart = (buf(i) = 10)
+                Next
+                proto.send(out.GetBuffer(), CInt(out.Length))
             Loop
             Return 0
         Catch ex As Exception

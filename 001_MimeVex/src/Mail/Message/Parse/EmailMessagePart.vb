@@ -98,7 +98,7 @@ Namespace Mail.Message.Parse
         ''' recognised encoding; any other value copies the raw bytes and sets Decoded to False.
         ''' </summary>
         Public Sub DecodePart(ByVal OutStream As System.IO.Stream, ByRef Decoded As Boolean)
-            If Compare.contains(ContentTransEncoding, "8-bit") OrElse Compare.contains(ContentTransEncoding, "7-bit") OrElse Compare.contains(ContentTransEncoding, "binary") Then
+            If Compare.contains(ContentTransEncoding, "8bit") OrElse Compare.contains(ContentTransEncoding, "7bit") OrElse Compare.contains(ContentTransEncoding, "binary") Then
                 If (b_ IsNot Nothing) Then
                     b_.Reset()
                     ' Each chunk is copied from p.nSize for p.Length bytes, in enumeration order,

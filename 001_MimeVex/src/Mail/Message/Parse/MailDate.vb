@@ -20,6 +20,15 @@ Namespace Mail.Message.Parse
             Return New MailDate([date])
         End Function
 
+        ''' <summary>
+        ''' From an IMAP INTERNALDATE such as "14-Dec-2026 13:39:04 +0000".
+        ''' </summary>
+        Public Shared Function FromString(ByVal internalDate As String) As MailDate
+            Dim p() As String = internalDate.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim d() As String = p(0).Split("-"c)
+            Return New MailDate(d(0) & " " & d(1) & " " & d(2) & " " & String.Join(" ", p, 1, p.Length - 1))
+        End Function
+
         Public Overrides Function ToString() As String
             Return rfc822Date_
         End Function
