@@ -293,7 +293,7 @@ Namespace Mail.Message.Build
                 writeBodyHeaders(proto, bodies_(0))
             Else
                 Dim extra As String = ""
-                If kind = "related" Then extra = "; type=""" & If(bodies_.Count > 1, "multipart/alternative", bodies_(0).ContentType) & """"
+                If kind = "related" Then extra = ";" & ControlChars.CrLf & vbTab & "type=""" & If(bodies_.Count > 1, "multipart/alternative", bodies_(0).ContentType) & """"
                 writeLine(proto, "Content-Type: multipart/" & kind & ";" & ControlChars.CrLf & vbTab & "boundary=""" & boundaries_(kind) & """" & extra)
             End If
         End Sub
