@@ -333,7 +333,7 @@ Namespace Web.UI.Ftp
             End Get
         End Property
         <CategoryAttribute("Data Connection"), _
-        DefaultValueAttribute(DataConnectionType.Automatic), _
+        DefaultValueAttribute(DataConnectionType.Auto), _
         DescriptionAttribute("The data connection type - PORT, PASV or automatic.")> _
         Public Property DataConnectionType() As DataConnectionType
 

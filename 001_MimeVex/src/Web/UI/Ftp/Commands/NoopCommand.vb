@@ -7,11 +7,11 @@ Namespace Web.UI.Ftp.Commands
         Inherits FtpCommand
 
         Public Sub New()
-            MyBase.New("SYST")
+            MyBase.New("NOOP")
         End Sub
 
         Public Sub New(ByVal command As String)
-            MyBase.New("SYST")
+            MyBase.New("NOOP")
         End Sub
 
         Public Overrides Function ToString() As String

@@ -193,7 +193,7 @@ Namespace Web.UI.Ftp.Proxy.Socks5
 
                 Dim usernamePasswordReply As New Socks5UsernamePasswordReply(received, 0, count)
                 ' Any status other than Success, including unknown values, counts as rejection.
-                If usernamePasswordReply.AuthenticationStatus <> AuthenticationStatus.Success Then
+                If usernamePasswordReply.AuthenticationStatus <> AuthenticationStatus.Successful Then
                     Dim message As String = "The proxy server failed to authenticate the user."
                     Proxy.Trace(message)
                     Throw New ProxyException(message)
