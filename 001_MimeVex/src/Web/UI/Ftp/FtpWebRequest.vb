@@ -216,6 +216,7 @@ Public Class FtpWebRequest
         Else
             m_ftpClient.RemoteFile.TransferMode = TransferMode.Binary
         End If
+        m_ftpClient.RemoteFile.SetTransferMode()
         ' initialize the data connection
 		m_ftpClient.FtpCommandConnection.OpenDataConnection(m_ftpClient.FtpDataConnection, m_ftpClient.DataConnectionType)
 		' send the download command to the server
@@ -247,12 +248,13 @@ Public Class FtpWebRequest
         Else
             m_ftpClient.RemoteFile.TransferMode = TransferMode.Binary
         End If
+        m_ftpClient.RemoteFile.SetTransferMode()
         ' initialize the data connection
 		m_ftpClient.FtpCommandConnection.OpenDataConnection(m_ftpClient.FtpDataConnection, m_ftpClient.DataConnectionType)
 		' send the upload command to the server
         Dim pathName As String = uri.AbsolutePath
         ' STOU lets the server pick the file name. It is sent only when the URI gives no path.
-        If pathName IsNot Nothing AndAlso pathName.Length > 0 Then
+        If pathName IsNot Nothing AndAlso pathName.Length > 0 AndAlso pathName <> "/" Then
             Dim store As StoreCommand = New StoreCommand()
             store.PathName = pathName
             m_ftpClient.FtpCommandConnection.Send(store)

@@ -311,6 +311,8 @@ Namespace Web.UI.Ftp
                 TraceEntry(className, "Download", sourcePathName, destinationPathName)
 
                 Using destinationData As Stream = OpenFileStream(destinationPathName, False)
+                    ' The open keeps an existing file's bytes; a whole download replaces them.
+                    destinationData.SetLength(0)
                     Download(sourcePathName, destinationData, True)
                 End Using
 
@@ -429,7 +431,9 @@ Namespace Web.UI.Ftp
             ' The local file is opened on the caller's thread, so open errors are thrown from
             ' BeginDownload. The remote file time is not applied on this path, even when
             ' UseRemoteFileTime is True.
-            Return callback.BeginInvoke(sourcePathName, OpenFileStream(destinationPathName, False), True, _
+            Dim destinationData As Stream = OpenFileStream(destinationPathName, False)
+            destinationData.SetLength(0)
+            Return callback.BeginInvoke(sourcePathName, destinationData, True, _
                 asyncCallback, stateObject)
         End Function
 #End Region
@@ -1276,11 +1280,11 @@ Namespace Web.UI.Ftp
             Return callback.EndInvoke(asyncResult)
         End Function
 
-        Public Sub EndList(ByVal asyncResult As IAsyncResult)
+        Public Function EndList(ByVal asyncResult As IAsyncResult) As String
             Dim callback As ListCallback = DirectCast(DirectCast(asyncResult, AsyncResult).AsyncDelegate, _
                 ListCallback)
-            callback.EndInvoke(asyncResult)
-        End Sub
+            Return callback.EndInvoke(asyncResult)
+        End Function
 
         Public Sub EndRename(ByVal asyncResult As IAsyncResult)
             Dim callback As RenameCallback = DirectCast(DirectCast(asyncResult, AsyncResult).AsyncDelegate, _
@@ -1400,7 +1404,7 @@ Namespace Web.UI.Ftp
         ''' Sent before every transfer, so a change to TransferMode takes effect at the next Append,
         ''' Download, Upload or restart. "A" selects ASCII and "I" selects image (binary).
         ''' </summary>
-        Private Sub SetTransferMode()
+        Friend Sub SetTransferMode()
             Dim typeCommand As New Commands.TypeCommand
 
             Select Case _transferMode

@@ -61,6 +61,20 @@ Friend MustInherit Class ProxyClientBase
         Return client
     End Function
 
+    ''' <summary>
+    ''' Reads exactly count bytes unless the proxy closes the connection first, so no byte
+    ''' that follows a proxy reply is consumed. Returns the number of bytes read.
+    ''' </summary>
+    Protected Shared Function ReadExactly(ByVal stream As System.IO.Stream, ByVal buffer As Byte(), ByVal index As Integer, ByVal count As Integer) As Integer
+        Dim total As Integer = 0
+        Do While total < count
+            Dim bytesRead As Integer = stream.Read(buffer, index + total, count - total)
+            If bytesRead <= 0 Then Exit Do
+            total += bytesRead
+        Loop
+        Return total
+    End Function
+
 #End Region
 
 #Region "Public ProxyClientBase Properties"

@@ -65,7 +65,16 @@ Namespace Web.UI.Ftp.Proxy.Http
 
 			Try
 
-				Dim reader As New StreamReader(tcpClient.GetStream(), Encoding.Default)
+				' The reply header is read byte by byte up to the blank line, so no byte of the
+				' tunnelled traffic that follows it is taken from the stream.
+				Dim stream As NetworkStream = tcpClient.GetStream()
+				Dim header As New StringBuilder()
+				Do Until header.Length >= 4 AndAlso header.ToString(header.Length - 4, 4) = vbCrLf & vbCrLf
+					Dim value As Integer = stream.ReadByte()
+					If value < 0 Then Exit Do
+					header.Append(ChrW(value))
+				Loop
+				Dim reader As New StringReader(header.ToString())
 				Dim line As String = reader.ReadLine()
 
 				If line Is Nothing Then
@@ -148,7 +157,8 @@ Namespace Web.UI.Ftp.Proxy.Http
 
 			Try
 
-				Dim writer As New StreamWriter(tcpClient.GetStream(), Encoding.Default)
+				Dim writer As New StreamWriter(tcpClient.GetStream(), Encoding.ASCII)
+				writer.NewLine = vbCrLf
 				' The CONNECT target is the text of the resolved end point, not the host name as
 				' passed in.
 				Dim serverEndPoint As String = Proxy.ResolveAddress(serverAddress, serverPort).ToString()

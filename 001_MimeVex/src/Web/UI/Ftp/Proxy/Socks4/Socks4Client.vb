@@ -12,6 +12,9 @@ Namespace Web.UI.Ftp.Proxy.Socks4
 		' Maximum length of the server response
 		Const maximumResponseLength As Integer = 1024
 
+		' Length of a SOCKS 4 reply, which is read exactly so the server's first bytes stay unread
+		Const replyLength As Integer = 8
+
 		''' <summary>
 		''' Set once per client; false unless the three-argument constructor is used.
 		''' </summary>
@@ -82,7 +85,7 @@ Namespace Web.UI.Ftp.Proxy.Socks4
 		Private Sub ReceiveSocksConnectReply(ByVal tcpClient As TcpClient)
 			Try
 				Dim response As Byte() = New Byte(maximumResponseLength - 1) {}
-				Dim bytesReceived As Integer = tcpClient.GetStream().Read(response, 0, response.Length)
+				Dim bytesReceived As Integer = ReadExactly(tcpClient.GetStream(), response, 0, replyLength)
 
 				' Zero bytes means the proxy closed the stream without replying.
 				If bytesReceived <= 0 Then

@@ -13,8 +13,7 @@ Namespace Web.UI.Ftp.Proxy.Socks5
         ''' </summary>
         Private Const defaultProxyPort As Integer = 1080
         ''' <summary>
-        ''' Each reply is taken from a single Read of at most this many bytes. Bytes that arrive
-        ''' after that read are not collected.
+        ''' Size of the buffer each reply is read into.
         ''' </summary>
         Private Const maximumResponseLength As Integer = 1024
 
@@ -97,7 +96,23 @@ Namespace Web.UI.Ftp.Proxy.Socks5
                 Dim received(maximumResponseLength - 1) As Byte
 
                 ' A result of 0 means the proxy closed the connection without replying.
-                Dim count As Integer = tcpClient.GetStream().Read(received, 0, received.Length)
+                ' The reply is read exactly: four bytes, the bound address as its type gives, and two
+                ' bytes of port, so the server's first bytes stay unread.
+                Dim stream As NetworkStream = tcpClient.GetStream()
+                Dim count As Integer = ReadExactly(stream, received, 0, 4)
+                If count = 4 Then
+                    Dim addressLength As Integer = 0
+                    Select Case CType(received(3), AddressType)
+                        Case AddressType.IPv4
+                            addressLength = 4
+                        Case AddressType.IPv6
+                            addressLength = 16
+                        Case AddressType.DomainName
+                            count += ReadExactly(stream, received, 4, 1)
+                            addressLength = received(4)
+                    End Select
+                    count += ReadExactly(stream, received, count, addressLength + 2)
+                End If
 
                 ' Check the response.
                 If count <= 0 Then
@@ -140,7 +155,7 @@ Namespace Web.UI.Ftp.Proxy.Socks5
         Private Sub ReceiveSocksMethodReply(ByVal tcpClient As TcpClient)
             Try
                 Dim received(maximumResponseLength - 1) As Byte
-                Dim count As Integer = tcpClient.GetStream().Read(received, 0, received.Length)
+                Dim count As Integer = ReadExactly(tcpClient.GetStream(), received, 0, 2)
 
                 ' Check the response.
                 If count <= 0 Then
@@ -178,7 +193,7 @@ Namespace Web.UI.Ftp.Proxy.Socks5
         Private Sub ReceiveSocksUsernamePasswordReply(ByVal tcpClient As TcpClient)
             Try
                 Dim received(maximumResponseLength - 1) As Byte
-                Dim count As Integer = tcpClient.GetStream().Read(received, 0, received.Length)
+                Dim count As Integer = ReadExactly(tcpClient.GetStream(), received, 0, 2)
                 ' Check the response.
                 If count <= 0 Then
                     Dim message As String = "No response was received from the proxy server."
