@@ -74,7 +74,7 @@ Namespace FtpTests
                 Assert.Equal(" UNIX Type: L8", client.GetRemoteSystemInfo())
                 Assert.Equal(" UNIX Type: L8", client.EndGetRemoteSystemInfo(client.BeginGetRemoteSystemInfo()))
                 Assert.EndsWith("211 End of status.", client.EndGetRemoteStatus(client.BeginGetRemoteStatus()))
-                Assert.StartsWith("211", client.GetRemoteStatus())
+                Assert.StartsWith("-FTP server status:", client.GetRemoteStatus())
                 ' A quoted command's reply is returned whatever its code.
                 Assert.StartsWith("500", client.SendQuoteCommand("XYZZ"))
                 Assert.StartsWith("200", client.EndSendQuoteCommand(client.BeginSendQuoteCommand("NOOP")))

@@ -91,7 +91,7 @@ Namespace FtpTests
             Me.New(FreePort())
         End Sub
 
-        Public Sub New(port As Integer)
+        Friend Sub New(port As Integer)
             Me.Port = port
             Start()
         End Sub
