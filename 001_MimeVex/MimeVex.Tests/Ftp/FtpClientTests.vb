@@ -358,6 +358,32 @@ Namespace FtpTests
             Dim response As WebResponse = download.GetResponse()
             response.Close()
             Assert.Equal(binaryData, data.ToArray())
+
+            ' A URI without a path stores under a name the server picks.
+            Dim unique As WebRequest = WebRequest.Create(prefix)
+            unique.Method = "STOR"
+            unique.Credentials = New NetworkCredential(UserName, Password)
+            Dim uniqueData() As Byte = Encoding.ASCII.GetBytes("unique-web")
+            unique.GetRequestStream().Write(uniqueData, 0, uniqueData.Length)
+            unique.GetResponse().Close()
+            Assert.Contains(IO.Directory.GetFiles(server.Root), Function(f) IO.File.ReadAllText(f) = "unique-web")
+        End Sub
+
+        <Fact>
+        Public Sub SharedShortcutsUseTheDefaultPort()
+            Dim local As String = IO.Path.GetTempFileName()
+            Try
+                Using defaultPortServer As New FtpServerFixture(21)
+                    IO.File.WriteAllBytes(local, binaryData)
+                    FtpClient.Upload(Host, UserName, Password, TransferMode.Binary, local, "shared.dat")
+                    Assert.Equal(binaryData, IO.File.ReadAllBytes(defaultPortServer.RemotePath("shared.dat")))
+                    IO.File.Delete(local)
+                    FtpClient.Download(Host, UserName, Password, TransferMode.Binary, "shared.dat", local)
+                    Assert.Equal(binaryData, IO.File.ReadAllBytes(local))
+                End Using
+            Finally
+                IO.File.Delete(local)
+            End Try
         End Sub
 
     End Class
