@@ -62,7 +62,12 @@ Namespace FtpTests
             If peer Is Nothing Then Exit Sub
             Try
                 ' SIGTERM lets a peer that forks (danted) take its children down with it.
-                If Not peer.HasExited Then Process.Start("/bin/kill", "-TERM " & peer.Id).WaitForExit()
+                If Not peer.HasExited Then
+                    Try
+                        Process.Start("/bin/kill", "-TERM " & peer.Id).WaitForExit()
+                    Catch ex As ComponentModel.Win32Exception
+                    End Try
+                End If
                 If Not peer.WaitForExit(5000) Then peer.Kill()
                 peer.WaitForExit(5000)
             Catch ex As InvalidOperationException
