@@ -25,7 +25,7 @@ Namespace FtpTests
                     Dim text As String = "Port " & port & vbLf & "Listen 127.0.0.1" & vbLf & "Allow 127.0.0.1" & vbLf & "Timeout 600" & vbLf
                     If withCredentials Then text &= "BasicAuth " & UserName & " " & Password & vbLf
                     IO.File.WriteAllText(conf, text)
-                    Return StartPeer("/usr/bin/tinyproxy", "-d -c " & conf, port)
+                    Return StartWithConfiguration("/usr/bin/tinyproxy", "-d -c ", conf, port)
                 Case ProxyType.Socks4, ProxyType.Socks4A
                     Dim conf As String = IO.Path.GetTempFileName()
                     IO.File.WriteAllText(conf, String.Join(vbLf, _
@@ -33,12 +33,23 @@ Namespace FtpTests
                         "clientmethod: none", "socksmethod: none", "user.privileged: root", "user.unprivileged: nobody", _
                         "client pass { from: 127.0.0.0/8 to: 127.0.0.0/8 }", _
                         "socks pass { from: 127.0.0.0/8 to: 127.0.0.0/8 command: connect }") & vbLf)
-                    Return StartPeer("/usr/sbin/danted", "-f " & conf, port)
+                    Return StartWithConfiguration("/usr/sbin/danted", "-f ", conf, port)
                 Case Else
                     Dim arguments As String = "-i 127.0.0.1 -p " & port
                     If withCredentials Then arguments &= " -u " & UserName & " -P " & Password
                     Return StartPeer("/usr/bin/microsocks", arguments, port)
             End Select
+        End Function
+
+        ''' <summary>
+        ''' The peer has read its configuration once it listens, so the file goes then.
+        ''' </summary>
+        Private Shared Function StartWithConfiguration(fileName As String, switchText As String, conf As String, port As Integer) As Process
+            Try
+                Return StartPeer(fileName, switchText & conf, port)
+            Finally
+                IO.File.Delete(conf)
+            End Try
         End Function
 
         Private Shared Function ClientThrough(type As ProxyType, port As Integer, userName As String, password As String) As FtpClient
