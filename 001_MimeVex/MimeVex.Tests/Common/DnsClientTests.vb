@@ -80,6 +80,19 @@ Public Class DnsClientTests
         Assert.Equal(IPAddress.Parse("2001:db8::1").GetAddressBytes(), aaaa.Data)
     End Sub
 
+    <Theory>
+    <InlineData(7, "MB: name=rr.example.test, type=7, class=1, ttl=0, rdata length=17, madname=mb.example.test")>
+    <InlineData(9, "MR: name=rr.example.test, type=9, class=1, ttl=0, rdata length=17, newname=mr.example.test")>
+    <InlineData(14, "MINFO: name=rr.example.test, type=14, class=1, ttl=0, rdata length=32, rmailbx=r.example.test, emailbx=e.example.test")>
+    <InlineData(17, "RP: name=rr.example.test, type=17, class=1, ttl=0, rdata length=33, mbox-dname=rp.example.test, txt-dname=t.example.test")>
+    <InlineData(20, "ISDN: name=rr.example.test, type=20, class=1, ttl=0, rdata length=20, ISDN-address=150862028003217, sa=004")>
+    <InlineData(33, "SRV: name=rr.example.test, type=33, class=1, ttl=0, rdata length=24")>
+    <InlineData(25, "KEY: name=rr.example.test, type=25, class=1, ttl=0, rdata length=6")>
+    Public Sub MoreRecordTypesAreParsed(ByVal type As Integer, ByVal expected As String)
+        Dim response As DnsMessage = Query("rr.example.test", CUShort(type))
+        Assert.Equal(expected, Assert.Single(response.AnswerResourceRecords).ToString())
+    End Sub
+
     <Fact>
     Public Sub RecordsAfterOneWhoseDataIsNotConsumedAreFound()
         ' The ARecord moves only index; Create must still place the next record right.

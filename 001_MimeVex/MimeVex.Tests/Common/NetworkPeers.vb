@@ -24,7 +24,12 @@ Public Class NetworkPeers
               " --cname=www.example.test,mail.example.test" &
               " --dns-rr=example.test,6,026E73076578616D706C65047465737400" &
               "0A686F73746D6173746572076578616D706C65047465737400000000070000012C000000B400093A8000000E10" &
-              " --dns-rr=example.test,13,03505350054C696E7578 --dns-rr=example.test,28,20010DB8000000000000000000000001")
+              " --dns-rr=example.test,13,03505350054C696E7578 --dns-rr=example.test,28,20010DB8000000000000000000000001" &
+              " --dns-rr=rr.example.test,7,026D62076578616D706C65047465737400 --dns-rr=rr.example.test,9,026D72076578616D706C65047465737400" &
+              " --dns-rr=rr.example.test,14,0172076578616D706C650474657374000165076578616D706C65047465737400" &
+              " --dns-rr=rr.example.test,17,027270076578616D706C650474657374000174076578616D706C65047465737400" &
+              " --dns-rr=rr.example.test,20,0F31353038363230323830303332313703303034" &
+              " --dns-rr=rr.example.test,33,0000000513C403736970076578616D706C65047465737400 --dns-rr=rr.example.test,25,010003050102")
         For i As Integer = 1 To 100
             If File.Exists(Path.Combine(folder, "dnsmasq.pid")) Then Exit For
             Thread.Sleep(100)
