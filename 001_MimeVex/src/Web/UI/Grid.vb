@@ -118,15 +118,18 @@ Namespace Web.UI
             End Get
         End Property
 
-        Private ReadOnly Property ExpandedKeys() As ArrayList
+        ''' <summary>
+        ''' Keys of the expanded items; ViewState keeps them as a String array.
+        ''' </summary>
+        Private Property ExpandedKeys() As ArrayList
             Get
-                Dim o As ArrayList = CType(ViewState("Expanded"), ArrayList)
-                If o Is Nothing Then
-                    o = New ArrayList
-                    ViewState("Expanded") = o
-                End If
-                Return o
+                Dim o As String() = CType(ViewState("Expanded"), String())
+                If o Is Nothing Then Return New ArrayList
+                Return New ArrayList(o)
             End Get
+            Set(ByVal Value As ArrayList)
+                ViewState("Expanded") = CType(Value.ToArray(GetType(String)), String())
+            End Set
         End Property
 #End Region
 
@@ -145,12 +148,13 @@ Namespace Web.UI
                     End If
                     RaiseEvent SortCommand(Me, New GridSortCommandEventArgs(expression))
                 Case "expand"
-                    If Not ExpandedKeys.Contains(arg) Then ExpandedKeys.Add(arg)
-                    ' ViewState keeps the list only when it sees it set again.
-                    ViewState("Expanded") = ExpandedKeys
+                    Dim keys As ArrayList = ExpandedKeys
+                    If Not keys.Contains(arg) Then keys.Add(arg)
+                    ExpandedKeys = keys
                 Case "collapse"
-                    ExpandedKeys.Remove(arg)
-                    ViewState("Expanded") = ExpandedKeys
+                    Dim keys As ArrayList = ExpandedKeys
+                    keys.Remove(arg)
+                    ExpandedKeys = keys
             End Select
             RaiseRebind()
         End Sub
@@ -206,8 +210,9 @@ Namespace Web.UI
         End Sub
 
         Private Sub BindChildren(ByVal items As GridItemCollection)
+            Dim keys As ArrayList = ExpandedKeys
             For Each item As GridItem In items
-                item.Expanded = ExpandedKeys.Contains(item.Key)
+                item.Expanded = keys.Contains(item.Key)
                 If item.Expanded Then
                     Dim args As New GridNeedChildDataSourceEventArgs(item)
                     RaiseEvent NeedChildDataSource(Me, args)
