@@ -48,12 +48,12 @@ Public Class DemoSiteFixture
     ''' <summary>
     ''' Posts the page back as the grid's links do.
     ''' </summary>
-    Public Function PostBack(ByVal html As String, ByVal argument As String) As String
+    Public Function PostBack(ByVal html As String, ByVal argument As String, Optional ByVal target As String = "Grid1") As String
         Dim form As New NameValueCollection
         For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
             form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
         Next
-        form("__EVENTTARGET") = "Grid1"
+        form("__EVENTTARGET") = target
         form("__EVENTARGUMENT") = argument
         Using client As New WebClient
             Return System.Text.Encoding.UTF8.GetString(client.UploadValues(BaseUrl & "NPOI/_Default.aspx", form))
@@ -113,6 +113,9 @@ Public Class DemoSiteTests
         html = _site.PostBack(html, "sort:UserName")
         Assert.Equal("001000,003000", GridIds(html))
         html = _site.PostBack(html, "page:1")
+        Assert.Equal("004000,002000", GridIds(html))
+        ' A postback from elsewhere on the page binds the grid again, as it was.
+        html = _site.PostBack(html, "", "")
         Assert.Equal("004000,002000", GridIds(html))
     End Sub
 
