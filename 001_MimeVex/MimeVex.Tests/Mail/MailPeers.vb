@@ -123,8 +123,7 @@ Public Class MailPeers
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
-            Dim pid As String = File.ReadAllText(Path.Combine(Dir, "run", "master.pid")).Trim()
-            Process.GetProcessById(Integer.Parse(pid)).Kill()
+            Run("kill", File.ReadAllText(Path.Combine(Dir, "run", "master.pid")).Trim())
         Catch
         End Try
         Try

@@ -1,10 +1,11 @@
 # Test SMTP peer: plain+STARTTLS on 10025, implicit TLS on 10465, PIPELINING on 10026.
 # AUTH LOGIN/PLAIN/CRAM-MD5 for alice/secret. Each message goes to <out>/<n>.json.
-import sys, ssl, json, hmac, base64, asyncio, itertools, os
+import sys, ssl, warnings, json, hmac, base64, asyncio, itertools, os
 from aiosmtpd.controller import Controller
 from aiosmtpd.smtp import AuthResult, LoginPassword
 
 cert, key, out = sys.argv[1], sys.argv[2], sys.argv[3]
+warnings.simplefilter('ignore')
 USERS = {b'alice': b'secret'}
 counter = itertools.count(1)
 
@@ -13,8 +14,9 @@ def check(server, sess, envelope, mechanism, auth_data):
     return AuthResult(success=ok, handled=False)
 
 class Handler:
-    def __init__(self, pipelining=False):
+    def __init__(self, pipelining=False, implicit=False):
         self.pipelining = pipelining
+        self.implicit = implicit  # the whole connection is TLS; session.ssl stays unset
 
     async def handle_EHLO(self, server, sess, envelope, hostname, responses):
         sess.host_name = hostname
@@ -32,7 +34,7 @@ class Handler:
         n = next(counter)
         with open(os.path.join(out, '%d.json' % n), 'w') as f:
             json.dump({'from': envelope.mail_from, 'options': envelope.mail_options,
-                       'to': envelope.rcpt_tos, 'tls': session.ssl is not None,
+                       'to': envelope.rcpt_tos, 'tls': self.implicit or session.ssl is not None,
                        'content': envelope.original_content.decode('latin-1')}, f)
         return '250 Message accepted'
 
@@ -50,7 +52,7 @@ ctx = ssl.create_default_context(ssl.Purpose.CLIENT_AUTH)
 ctx.load_cert_chain(cert, key)
 common = dict(hostname='127.0.0.1', authenticator=check, auth_require_tls=False)
 cs = [Controller(Handler(), port=10025, tls_context=ctx, **common),
-      Controller(Handler(), port=10465, ssl_context=ctx, server_hostname='localhost', **common),
+      Controller(Handler(implicit=True), port=10465, ssl_context=ctx, server_hostname='localhost', **common),
       Controller(Handler(True), port=10026, **common)]
 for c in cs:
     c.start()
