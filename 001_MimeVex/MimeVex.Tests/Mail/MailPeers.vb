@@ -42,7 +42,7 @@ Public Class MailPeers
             "protocols = imap pop3", "listen = 127.0.0.1", "base_dir = {0}/run", "state_dir = {0}/run/state",
             "log_path = {0}/dovecot.log", "default_internal_user = {1}", "default_internal_group = {2}",
             "default_login_user = {1}", "first_valid_uid = 0", "ssl = yes", "ssl_cert = <{0}/cert.pem",
-            "ssl_key = <{0}/key.pem", "disable_plaintext_auth = no", "auth_mechanisms = plain login cram-md5 apop",
+            "ssl_key = <{0}/key.pem", "disable_plaintext_auth = no", "auth_mechanisms = plain login cram-md5 apop", "auth_failure_delay = 0",
             "mail_location = maildir:{0}/mail/%u", "passdb {{", "  driver = passwd-file", "  args = scheme=PLAIN {0}/users", "}}",
             "userdb {{", "  driver = static", "  args = uid={1} gid={2} home={0}/mail/%u", "}}",
             "service anvil {{", "  chroot =", "}}",
@@ -104,7 +104,7 @@ Public Class MailPeers
 
     ''' <summary>Puts a message into a user's maildir (new/).</summary>
     Public Sub Seed(ByVal user As String, ByVal text As String)
-        Dim name As String = Path.Combine(Dir, "mail", user, "new", Guid.NewGuid().ToString("N") & ".test")
+        Dim name As String = Path.Combine(Dir, "mail", user, "new", DateTime.UtcNow.Ticks.ToString() & "." & Guid.NewGuid().ToString("N") & ".test")
         File.WriteAllText(name, text.Replace(vbCrLf, vbLf))
         File.SetLastWriteTimeUtc(name, DateTime.UtcNow)
     End Sub
@@ -129,6 +129,10 @@ Public Class MailPeers
         Try
             smtpd_.StandardInput.Close()
             If Not smtpd_.WaitForExit(5000) Then smtpd_.Kill()
+        Catch
+        End Try
+        Try
+            Directory.Delete(Dir, True)
         Catch
         End Try
     End Sub

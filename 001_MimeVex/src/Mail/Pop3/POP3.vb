@@ -217,7 +217,7 @@ Namespace Mail.Pop3
 			Try
 				' A reply like "+OK 1 abc" yields "abc". Any split or index failure becomes
 				' POP3ParseException.
-				Return response_.Split(" "c)(2)
+				Return response_.Split(" "c)(2).TrimEnd()
 			Catch e As System.Exception
 				Throw New POP3ParseException("Error parsing response. " + response_, e)
 			End Try
