@@ -1,0 +1,116 @@
+Imports System.Text
+Imports MimeVex.Mail.Imap
+
+<Collection("Mail peers")>
+Public Class ImapTests
+    Private ReadOnly peers_ As MailPeers
+
+    Public Sub New(ByVal peers As MailPeers)
+        peers_ = peers
+    End Sub
+
+    Private Const Multipart As String =
+        "From: ""Ann Example"" <ann@example.test>" & vbCrLf &
+        "To: carol@example.test, Bob <bob@example.test>" & vbCrLf &
+        "Subject: =?utf-8?B?SGk=?= there" & vbCrLf &
+        "Date: Mon, 14 Dec 2026 10:00:00 +0000" & vbCrLf &
+        "X-Priority: 1" & vbCrLf &
+        "MIME-Version: 1.0" & vbCrLf &
+        "Content-Type: multipart/mixed; boundary=""BB""" & vbCrLf & vbCrLf &
+        "--BB" & vbCrLf & "Content-Type: text/plain; charset=us-ascii" & vbCrLf & vbCrLf & "hello" & vbCrLf &
+        "--BB" & vbCrLf & "Content-Type: application/octet-stream; name=""a.bin""" & vbCrLf &
+        "Content-Transfer-Encoding: base64" & vbCrLf & "Content-Disposition: attachment; filename=""a.bin""" & vbCrLf & vbCrLf &
+        "AQID" & vbCrLf & "--BB--" & vbCrLf
+
+    Private Shared Function Connect() As IMAP
+        Dim c As New IMAP
+        c.Connect("localhost", 10143)
+        Return c
+    End Function
+
+    <Fact>
+    Public Sub ManagesMailboxesAndMessages()
+        Dim c As IMAP = Connect()
+        c.Login("carol", "secret")
+        c.CreateMailbox("Archiv Grüße")
+        c.CreateMailbox("Old")
+        c.RenameMailbox("Old", "Older")
+        Dim names As New List(Of String)
+        Dim boxes As MailboxCollection = c.GetMailboxes()
+        For i As Integer = 0 To boxes.Count - 1
+            names.Add(boxes(i).Name)
+        Next
+        Assert.Contains("INBOX", names)
+        Assert.Contains("Archiv Grüße", names)
+        Assert.Contains("Older", names)
+        Assert.DoesNotContain("Old", names)
+        c.DeleteMailbox("Older")
+
+        c.Append("INBOX", FlagValues.Seen Or FlagValues.Flagged, New MemoryStream(Encoding.ASCII.GetBytes(Multipart)))
+        c.Append("INBOX", FlagValues.None, New MemoryStream(Encoding.ASCII.GetBytes("Subject: second" & vbCrLf & vbCrLf & "two" & vbCrLf)))
+        c.SelectMailbox("INBOX")
+        Assert.Equal(2, c.MessagesCount)
+
+        Dim envs As EnvelopeCollection = c.GetEnvelopes()
+        Assert.Equal(2, envs.Count)
+        Dim e As Envelope = envs(0)
+        Assert.Equal("Hi there", e.Subject)
+        Assert.Equal("Ann Example", e.From(0).Name)
+        Assert.Equal("ann@example.test", e.From(0).Address)
+        Assert.Equal(2, e.To.Count)
+        Assert.Equal("bob@example.test", e.To(1).Address)
+        Assert.Equal(FlagValues.Seen Or FlagValues.Flagged, e.Flags And (FlagValues.Seen Or FlagValues.Flagged))
+        Assert.Equal("1", e.Priority)
+        Assert.Equal(1, e.MessageNumber)
+        Assert.True(e.Size > 0)
+        Assert.Equal(DateTime.Now.Year, e.InternalDate.Date.Year)
+
+        Dim s As BodyStructurePart = c.GetBodyStructure("1", MessageID.OrdinalPosition)
+        Assert.Equal("mixed", s.ContentSubType.ToLower())
+        Assert.Equal("BB", s.Boundary)
+        Assert.Equal(2, s.Nodes.Count)
+        Assert.Equal("1", s.Nodes(0).PartID)
+        Assert.Equal("plain", s.Nodes(0).ContentSubType.ToLower())
+        Assert.Equal("2", s.Nodes(1).PartID)
+        Assert.Equal("base64", s.Nodes(1).ContentTransEncoding.ToLower())
+
+        Dim ms As New MemoryStream
+        c.DownloadMessage("1", MessageID.OrdinalPosition, ms)
+        Assert.Equal(Multipart, Encoding.ASCII.GetString(ms.ToArray()))
+        Dim part As New MemoryStream
+        c.DownloadMessagePart("1", MessageID.OrdinalPosition, "2", part)
+        ' The part's MIME headers come first, then its body.
+        Dim partText As String = Encoding.ASCII.GetString(part.ToArray())
+        Assert.StartsWith("Content-Type: application/octet-stream", partText)
+        Assert.EndsWith(vbCrLf & vbCrLf & "AQID", partText.TrimEnd())
+
+        Assert.Equal("2", c.Search("SUBJECT second").Trim())
+        c.CopyMessages("1:2", MessageID.OrdinalPosition, "Archiv Grüße")
+        c.SetMessageFlags("2", MessageID.OrdinalPosition, FlagValues.Deleted)
+        c.Expunge()
+        c.SelectMailbox("INBOX")
+        Assert.Equal(1, c.MessagesCount)
+        c.ExamineMailbox("Archiv Grüße")
+        Assert.Equal(2, c.MessagesCount)
+        c.Logout()
+    End Sub
+
+    <Fact>
+    Public Sub LogsInWithEachModeAndReportsRefusals()
+        For Each mode As IMAP4AuthMode In New IMAP4AuthMode() {IMAP4AuthMode.Plain, IMAP4AuthMode.AuthLogin, IMAP4AuthMode.CramMD5}
+            Dim c As IMAP = Connect()
+            c.Login("carol", "secret", mode)
+            c.NOOP()
+            c.Logout()
+        Next
+        Dim bad As IMAP = Connect()
+        Dim e As Exception = Assert.Throws(Of IMAP4NoException)(Sub() bad.Login("carol", "wrong"))
+        Assert.Contains("NO", e.Message)
+        bad.Login("carol", "secret")
+        e = Assert.Throws(Of IMAP4NoException)(Sub() bad.SelectMailbox("Missing"))
+        Assert.Contains("NO", e.Message)
+        e = Assert.Throws(Of IMAP4BadException)(Sub() bad.Search("NOSUCHKEY 1"))
+        Assert.Contains("BAD", e.Message)
+        bad.Logout()
+    End Sub
+End Class
