@@ -96,6 +96,15 @@ Public Class ImapTests
     End Sub
 
     <Fact>
+    Public Sub WorksOverACallerWrittenTlsTransport()
+        Dim c As New IMAP
+        c.Connect("localhost", 10993, New ImapsTransport())
+        c.Login("carol", "secret")
+        c.SelectMailbox("INBOX")
+        c.Logout()
+    End Sub
+
+    <Fact>
     Public Sub LogsInWithEachModeAndReportsRefusals()
         For Each mode As IMAP4AuthMode In New IMAP4AuthMode() {IMAP4AuthMode.Plain, IMAP4AuthMode.AuthLogin, IMAP4AuthMode.CramMD5}
             Dim c As IMAP = Connect()

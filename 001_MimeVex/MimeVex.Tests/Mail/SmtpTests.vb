@@ -53,6 +53,10 @@ Public Class SmtpTests
         Dim got As String = Send(Client(10465, SMTPAuthMode.CramMD5, "secret"), Message("implicit"), New MimeVex.Mail.SSL.SMTP_SSL(False))
         Assert.Contains("""tls"": true", got)
         Assert.Contains("Subject: implicit", got)
+        ' The certificate names localhost, so the check refuses the same server under its address.
+        Dim s As New SMTP
+        s.SMTPServers.Add("127.0.0.1", 10465)
+        Assert.ThrowsAny(Of Exception)(Sub() s.Send(Message("refused"), New MimeVex.Mail.SSL.SMTP_SSL(False)))
     End Sub
 
     <Fact>
