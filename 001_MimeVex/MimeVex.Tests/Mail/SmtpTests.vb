@@ -100,4 +100,23 @@ Public Class SmtpTests
         s.Send(Message("second server"))
         Assert.Contains("Subject: second server", peers_.Received(before + 1)(before))
     End Sub
+
+    <Fact>
+    Public Sub CancelStopsASendFromAnotherThread()
+        ' A server that accepts the connection and never greets.
+        Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 10027)
+        silent.Start()
+        Try
+            Dim s As New SMTP
+            s.SMTPServers.Add("localhost", 10027)
+            Dim canceller As New Threading.Thread(Sub()
+                                                      Threading.Thread.Sleep(500)
+                                                      s.Cancel()
+                                                  End Sub)
+            canceller.Start()
+            Assert.Throws(Of CancelException)(Sub() s.Send(Message("cancelled")))
+        Finally
+            silent.Stop()
+        End Try
+    End Sub
 End Class

@@ -66,11 +66,7 @@ Namespace Mail.Smtp
         ''' Sends a ready message file as it is; [to] is a comma-separated list.
         ''' </summary>
         Public Sub Relay(ByVal fileName As String, ByVal from As String, ByVal [to] As String)
-            Relay(fileName, from, [to], Nothing)
-        End Sub
-
-        Public Sub Relay(ByVal fileName As String, ByVal from As String, ByVal [to] As String, ByVal SSLInterface As Object)
-            run(SSLInterface, Sub(t) t.relay(fileName, from, [to]))
+            run(Nothing, Sub(t) t.relay(fileName, from, [to]))
         End Sub
 
         ''' <summary>

@@ -19,8 +19,6 @@ Namespace Mail.Encryption.Security.Ssl
     Public Enum CredentialVerification
         ''' <summary>The Verifier decides whether the server certificate is accepted.</summary>
         Manual = 0
-        ''' <summary>Accepted when the framework reports no error.</summary>
-        Auto = 1
     End Enum
 
     Public Enum SecurityFlags
@@ -46,7 +44,7 @@ Namespace Mail.Encryption.Security.Ssl
         Private protocol_ As SecureProtocol
         Private algorithms_ As SslAlgorithms = SslAlgorithms.SECURE_CIPHERS
         Private entity_ As ConnectionEnd = ConnectionEnd.Client
-        Private verification_ As CredentialVerification = CredentialVerification.Auto
+        Private verification_ As CredentialVerification = CredentialVerification.Manual
         Private verifier_ As CertVerifyEventHandler
         Private flags_ As SecurityFlags = SecurityFlags.Default
 
