@@ -32,8 +32,8 @@ Public Class MailPeers
         Dim root As Boolean = Run("id", "-u").Trim() = "0"
         Dim user As String = If(root, "nobody", Run("id", "-un").Trim())
         Dim group As String = If(root, "nogroup", Run("id", "-gn").Trim())
-        File.WriteAllText(Path.Combine(Dir, "users"), "alice:{PLAIN}secret::::::" & vbLf & "bob:{PLAIN}secret::::::" & vbLf & "carol:{PLAIN}secret::::::" & vbLf)
-        For Each u As String In New String() {"alice", "bob", "carol"}
+        File.WriteAllText(Path.Combine(Dir, "users"), "alice:{PLAIN}secret::::::" & vbLf & "bob:{PLAIN}secret::::::" & vbLf & "carol:{PLAIN}secret::::::" & vbLf & "dave:{PLAIN}secret::::::" & vbLf)
+        For Each u As String In New String() {"alice", "bob", "carol", "dave"}
             For Each s As String In New String() {"new", "cur", "tmp"}
                 Directory.CreateDirectory(Path.Combine(Dir, "mail", u, s))
             Next

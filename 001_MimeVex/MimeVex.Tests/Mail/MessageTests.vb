@@ -71,6 +71,13 @@ Public Class MessageTests
             End If
         Next
         Assert.True(found)
+
+        ' The parsed message turns back into one that can be sent or saved again.
+        Dim again As Parse.EmailMessage = Reparse(Save(p.toBuildMessage()))
+        Assert.Equal("Grüße", again.Subject)
+        Assert.Equal("Carl, Jr.", again.CC(0).Name)
+        Assert.Equal(2, again.BodyParts.Count)
+        Assert.Equal(p.Attachments.Count, again.Attachments.Count)
     End Sub
 
     <Fact>

@@ -77,9 +77,12 @@ Public Class Pop3Tests
     <Fact>
     Public Sub ConnectsOverTlsWithACheckedCertificate()
         Dim p As New POP3
+        peers_.Seed("dave", Raw("secure"))
         p.Connect("localhost", 10995, New MimeVex.Mail.SSL.POP3_SSL())
-        p.Login("carol", "secret")
-        p.Noop()
+        p.Login("dave", "secret")
+        Dim ms As New MemoryStream
+        p.DownloadMessage(p.GetMessageCount(), ms)
+        Assert.Contains("body of secure", Encoding.ASCII.GetString(ms.ToArray()))
         p.Disconnect()
         ' The certificate is for localhost: another name fails the check.
         Dim q As New POP3
