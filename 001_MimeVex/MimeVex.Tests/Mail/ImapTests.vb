@@ -85,6 +85,7 @@ Public Class ImapTests
         Assert.EndsWith(vbCrLf & vbCrLf & "AQID", partText.TrimEnd())
 
         Assert.Equal("2", c.Search("SUBJECT second").Trim())
+        Assert.Equal("2 1", c.Sort("REVERSE SUBJECT", "ALL").Trim())
         c.CopyMessages("1:2", MessageID.OrdinalPosition, "Archiv Grüße")
         c.SetMessageFlags("2", MessageID.OrdinalPosition, FlagValues.Deleted)
         c.Expunge()
