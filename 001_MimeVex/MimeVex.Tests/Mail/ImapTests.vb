@@ -123,4 +123,35 @@ Public Class ImapTests
         Assert.Contains("BAD", e.Message)
         bad.Logout()
     End Sub
+
+    <Fact>
+    Public Sub PassesAlertTextOnBeforeTheRefusal()
+        ' A server that answers the login with an ALERT response code.
+        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 10144)
+        server.Start()
+        Dim t As New Threading.Thread(Sub()
+                                          Using conn As Net.Sockets.TcpClient = server.AcceptTcpClient()
+                                              Dim st As Net.Sockets.NetworkStream = conn.GetStream()
+                                              Dim w As New StreamWriter(st) With {.NewLine = vbCrLf, .AutoFlush = True}
+                                              w.WriteLine("* OK ready")
+                                              Dim tag As String = New StreamReader(st).ReadLine().Split(" "c)(0)
+                                              w.WriteLine(tag & " NO [ALERT] Mailbox is over quota")
+                                          End Using
+                                      End Sub)
+        t.Start()
+        Try
+            Dim c As New IMAP
+            Dim alerts As New List(Of Object)
+            AddHandler c.ServerMessage, Sub(type, n, data, data2)
+                                            If type = EventType.Alert Then alerts.Add(data)
+                                        End Sub
+            c.Connect("localhost", 10144)
+            Dim e As Exception = Assert.Throws(Of IMAP4NoException)(Sub() c.Login("carol", "secret"))
+            Assert.Contains("over quota", e.Message)
+            Assert.Equal(New Object() {"Mailbox is over quota"}, alerts.ToArray())
+        Finally
+            t.Join(5000)
+            server.Stop()
+        End Try
+    End Sub
 End Class
