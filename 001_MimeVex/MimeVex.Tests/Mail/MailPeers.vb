@@ -32,8 +32,8 @@ Public Class MailPeers
         Dim root As Boolean = Run("id", "-u").Trim() = "0"
         Dim user As String = If(root, "nobody", Run("id", "-un").Trim())
         Dim group As String = If(root, "nogroup", Run("id", "-gn").Trim())
-        File.WriteAllText(Path.Combine(Dir, "users"), "alice:{PLAIN}secret::::::" & vbLf & "bob:{PLAIN}secret::::::" & vbLf & "carol:{PLAIN}secret::::::" & vbLf)
-        For Each u As String In New String() {"alice", "bob", "carol"}
+        File.WriteAllText(Path.Combine(Dir, "users"), "alice:{PLAIN}secret::::::" & vbLf & "bob:{PLAIN}secret::::::" & vbLf & "carol:{PLAIN}secret::::::" & vbLf & "dave:{PLAIN}secret::::::" & vbLf)
+        For Each u As String In New String() {"alice", "bob", "carol", "dave"}
             For Each s As String In New String() {"new", "cur", "tmp"}
                 Directory.CreateDirectory(Path.Combine(Dir, "mail", u, s))
             Next
@@ -42,7 +42,7 @@ Public Class MailPeers
             "protocols = imap pop3", "listen = 127.0.0.1", "base_dir = {0}/run", "state_dir = {0}/run/state",
             "log_path = {0}/dovecot.log", "default_internal_user = {1}", "default_internal_group = {2}",
             "default_login_user = {1}", "first_valid_uid = 0", "ssl = yes", "ssl_cert = <{0}/cert.pem",
-            "ssl_key = <{0}/key.pem", "disable_plaintext_auth = no", "auth_mechanisms = plain login cram-md5 apop",
+            "ssl_key = <{0}/key.pem", "disable_plaintext_auth = no", "auth_mechanisms = plain login cram-md5 apop", "auth_failure_delay = 0",
             "mail_location = maildir:{0}/mail/%u", "passdb {{", "  driver = passwd-file", "  args = scheme=PLAIN {0}/users", "}}",
             "userdb {{", "  driver = static", "  args = uid={1} gid={2} home={0}/mail/%u", "}}",
             "service anvil {{", "  chroot =", "}}",
@@ -104,7 +104,7 @@ Public Class MailPeers
 
     ''' <summary>Puts a message into a user's maildir (new/).</summary>
     Public Sub Seed(ByVal user As String, ByVal text As String)
-        Dim name As String = Path.Combine(Dir, "mail", user, "new", Guid.NewGuid().ToString("N") & ".test")
+        Dim name As String = Path.Combine(Dir, "mail", user, "new", DateTime.UtcNow.Ticks.ToString() & "." & Guid.NewGuid().ToString("N") & ".test")
         File.WriteAllText(name, text.Replace(vbCrLf, vbLf))
         File.SetLastWriteTimeUtc(name, DateTime.UtcNow)
     End Sub
@@ -123,13 +123,16 @@ Public Class MailPeers
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
-            Dim pid As String = File.ReadAllText(Path.Combine(Dir, "run", "master.pid")).Trim()
-            Process.GetProcessById(Integer.Parse(pid)).Kill()
+            Run("kill", File.ReadAllText(Path.Combine(Dir, "run", "master.pid")).Trim())
         Catch
         End Try
         Try
             smtpd_.StandardInput.Close()
             If Not smtpd_.WaitForExit(5000) Then smtpd_.Kill()
+        Catch
+        End Try
+        Try
+            Directory.Delete(Dir, True)
         Catch
         End Try
     End Sub
