@@ -1346,8 +1346,9 @@ Namespace Web.UI.Barcodes
             ByVal isBarWidth As Boolean, ByVal transparent As Boolean, _
             ByVal textOnly As String, ByVal os As Stream)
             ' The image is written and disposed only when os is given.
+            ' Only PNG and TIFF keep the alpha; the other formats would write transparent pixels black.
             Dim img As Image = Me.PrepareImage(barcodeWidth, barcodeHeight, _
-                isBarWidth, transparent, textOnly)
+                isBarWidth, transparent AndAlso (imageFormat Is ImageFormat.Png OrElse imageFormat Is ImageFormat.Tiff), textOnly)
             If Not os Is Nothing Then
                 If (imageFormat Is ImageFormat.Jpeg) Then
                     img.Save(os, imageFormat)
@@ -1426,10 +1427,7 @@ Namespace Web.UI.Barcodes
                 width = barcodeHeight : height = barcodeWidth
             End If
 
-            Dim img As Image = New Bitmap(width, height, PixelFormat.Format24bppRgb)
-            If transparent Then
-                DirectCast(img, Bitmap).MakeTransparent(Me._clrBack)
-            End If
+            Dim img As Image = New Bitmap(width, height, If(transparent, PixelFormat.Format32bppArgb, PixelFormat.Format24bppRgb))
             Dim g As Graphics = Graphics.FromImage(img)
             Dim rc As New Rectangle(0, 0, width, height)
             ' Zero extra flags means only the property-driven flags apply. World keeps the bitmap
@@ -1437,6 +1435,10 @@ Namespace Web.UI.Barcodes
             Me.Draw(g, rc, GraphicsUnit.World, 1.0F, CType(0, BarcodeDrawFlags), textOnly)
             Me.PixelAligned = savePixelAligned
             g.Dispose()
+            ' The background is drawn opaque, so it is made transparent only once drawn.
+            If transparent Then
+                DirectCast(img, Bitmap).MakeTransparent(Me._clrBack)
+            End If
             Return img
         End Function 'PrepareImage
 

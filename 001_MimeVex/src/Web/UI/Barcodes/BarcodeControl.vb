@@ -422,7 +422,7 @@ Namespace Web.UI.Barcodes
         ''' </summary>
         <Description("Specifies the barcode type/symbology."), _
          Category("Barcode"), _
-         DefaultValue(BarcodeType.Code128), _
+         DefaultValue(BarcodeType.CODE39), _
          RefreshProperties(RefreshProperties.All)> _
         Public Property BarcodeType() As BarcodeType
             Get
@@ -599,7 +599,7 @@ Namespace Web.UI.Barcodes
 
         <Description("Specifies the action to take when the barcode data is invalid."), _
          Category("Action"), _
-         DefaultValue(InvalidDataAction.DrawNothing)> _
+         DefaultValue(InvalidDataAction.DisplayInvalid)> _
         Public Property InvalidDataAction() As InvalidDataAction
             Get
                 Return _barcode.InvalidDataAction
@@ -632,7 +632,7 @@ Namespace Web.UI.Barcodes
 
         <Description("Specifies the orientation of the barcode image."), _
          Category("Appearance"), _
-         DefaultValue(BarcodeOrientation.Normal)> _
+         DefaultValue(BarcodeOrientation.BottomFacing)> _
         Public Property Orientation() As BarcodeOrientation
             Get
                 Return _barcode.Orientation
@@ -705,7 +705,7 @@ Namespace Web.UI.Barcodes
 
         <Description("Specifies the position of the barcode caption."), _
          Category("Appearance"), _
-         DefaultValue(BarcodeTextPosition.Bottom)> _
+         DefaultValue(BarcodeTextPosition.Below)> _
         Public Property TextPosition() As BarcodeTextPosition
             Get
                 Return _barcode.TextPosition

@@ -87,7 +87,7 @@ CLSCompliant(False)> _
 #Region "Action"
 
         <Description("Specifies the action to take when the barcode data is invalid."), _
-            DefaultValue(InvalidDataAction.Default), _
+            DefaultValue(InvalidDataAction.DisplayInvalid), _
         Category("Action")> _
         Public Property InvalidDataAction() As InvalidDataAction
             Get
@@ -219,7 +219,7 @@ CLSCompliant(False)> _
         End Property
 
         <Description("Specifies the orientation of the barcode image."), _
-            DefaultValue(BarcodeOrientation.Rotate0), _
+            DefaultValue(BarcodeOrientation.BottomFacing), _
         Category("Appearance")> _
             Public Property Orientation() As BarcodeOrientation
             Get
@@ -233,7 +233,7 @@ CLSCompliant(False)> _
         End Property
 
         <Description("Specifies the position of the barcode caption."), _
-            DefaultValue(BarcodeTextPosition.Bottom), _
+            DefaultValue(BarcodeTextPosition.Below), _
         Category("Appearance")> _
         Public Property TextPosition() As BarcodeTextPosition
             Get
@@ -247,7 +247,7 @@ CLSCompliant(False)> _
         End Property
 
         <Description("Specifies the position of the add-on barcode caption."), _
-            DefaultValue(BarcodeTextPosition.Top), _
+            DefaultValue(BarcodeTextPosition.Above), _
         Category("Appearance")> _
         Public Property AddOnTextPosition() As BarcodeTextPosition
             Get

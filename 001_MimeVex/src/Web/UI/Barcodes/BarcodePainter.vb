@@ -89,6 +89,7 @@ Namespace Web.UI.Barcodes
                 _brushBack = If(_clrBack = Color.Empty, Nothing, New SolidBrush(_clrBack))
             End If
             _copyrightText = _barcode.CopyrightText
+            If String.IsNullOrEmpty(_copyrightText) Then _copyrightText = Nothing
             ' The Random exists only when there is notice text; DrawInit reads it to choose where
             ' the notice goes.
             If _copyrightText IsNot Nothing Then

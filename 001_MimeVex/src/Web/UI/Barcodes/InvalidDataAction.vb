@@ -25,6 +25,8 @@ Public Enum InvalidDataAction
     ''' Displays the invalid data within the invalid barcode.
     ''' </summary>
     DisplayInvalid
+
+    DrawBackgroundOnly
 End Enum
 
 #End Region

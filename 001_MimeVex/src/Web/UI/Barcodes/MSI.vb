@@ -65,10 +65,10 @@ Namespace Web.UI.Barcodes
         ''' </summary>
         Protected Shared ReadOnly _chardef_msi As CharDef() = {
             New CharDef(ChrW(2), _PLESSEYCODE_1(1UI)),
-            New CharDef(Nothing, Nothing), 'Left Guard - External Defined
+            New CharDef(), 'Left Guard - External Defined
             New CharDef(ChrW(3), (_PLESSEY_BIT(0UI) << 2) Or 1UI),
-            New CharDef(Nothing, Nothing), 'Right Guard - External Defined
-            New CharDef(Nothing, Nothing), 'unused
+            New CharDef(), 'Right Guard - External Defined
+            New CharDef(), 'unused
             New CharDef("0"c, _PLESSEYCODE(0UI, 0UI, 0UI, 0UI)),
             New CharDef("1"c, _PLESSEYCODE(0UI, 0UI, 0UI, 1UI)),
             New CharDef("2"c, _PLESSEYCODE(0UI, 0UI, 1UI, 0UI)),
