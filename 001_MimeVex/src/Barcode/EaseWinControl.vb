@@ -723,16 +723,17 @@ Namespace Barcode
                 linearBarcode.DrawLinear(g)
             End If
 
+            'Dispose the graphics after drawing the image to Bitmap
+            g.Dispose()
+            RotateImage(bmp, m_rotation)
+
             'Draw the bitmap in control
             If m_visible Then
                 ' The bitmap is scaled into ClientRectangle. With Visible False only this step is
                 ' skipped, and Picture is still rebuilt below.
                 gForm.DrawImage(bmp, ClientRectangle)
             End If
-
-            'Dispose the graphics after drawing the image to Bitmap
             bmp.Dispose()
-            g.Dispose()
 
             'Draw the barcode for saving in resolution 300dpi
             pictureHeight = symbolHeight * m_resolutiondpi \ 96
@@ -786,6 +787,23 @@ Namespace Barcode
             End If
 
             newg.Dispose()
+            RotateImage(m_picture, m_rotation)
+        End Sub
+
+        ''' <summary>
+        ''' Turns a finished image clockwise; a 90 or 270 degree turn swaps its width and height.
+        ''' </summary>
+        Friend Shared Sub RotateImage(ByVal outputBitmap As Bitmap, ByVal rotation As Rotation)
+            Select Case rotation
+                Case MimeVex.Barcode.Rotation.Clockwise_90_Degree
+                    outputBitmap.RotateFlip(RotateFlipType.Rotate90FlipNone)
+
+                Case MimeVex.Barcode.Rotation.Clockwise_180_Degree
+                    outputBitmap.RotateFlip(RotateFlipType.Rotate180FlipNone)
+
+                Case MimeVex.Barcode.Rotation.Clockwise_270_Degree
+                    outputBitmap.RotateFlip(RotateFlipType.Rotate270FlipNone)
+            End Select
         End Sub
 
         ''' <summary>
@@ -861,8 +879,8 @@ Namespace Barcode
         ''' <param name="width">The width of the bitmap</param>
         ''' <param name="height">The height of the bitmap</param>
         Private Sub InitDataMatrixImg(ByRef outputBitmap As Bitmap, ByRef datamatriximg As DataMatrixImage, ByVal encodebinarystr As String, ByVal resolutiondpi As Integer, ByVal width As Integer, ByVal height As Integer)
-            ' Copies the settings into datamatriximg as pixels at resolutiondpi, then rotates
-            ' outputBitmap. It draws nothing itself.
+            ' Copies the settings into datamatriximg as pixels at resolutiondpi. It draws nothing
+            ' itself.
             datamatriximg.encodebinarystr = encodebinarystr
             datamatriximg.backcolor = m_backcolor
             datamatriximg.forecolor = m_forecolor
@@ -883,21 +901,6 @@ Namespace Barcode
             datamatriximg.topcommentleftmargin = CInt(m_topcommentleftmargin * resolutiondpi / 1000)
             datamatriximg.topcommenttopmargin = CInt(m_topcommenttopmargin * resolutiondpi / 1000)
 
-            'Rotate barcode
-            Select Case m_rotation
-                Case MimeVex.Barcode.Rotation.Clockwise_Zero_Degree
-
-                ' RotateFlip acts on the bitmap as it stands, before the symbol is drawn into it.
-                ' A 90 or 270 degree turn swaps the bitmap's width and height.
-                Case MimeVex.Barcode.Rotation.Clockwise_90_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate90FlipNone)
-
-                Case MimeVex.Barcode.Rotation.Clockwise_180_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate180FlipNone)
-
-                Case MimeVex.Barcode.Rotation.Clockwise_270_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate270FlipNone)
-            End Select
         End Sub
 
         ''' <summary>
@@ -926,7 +929,7 @@ Namespace Barcode
             b1.barheight = CInt(m_barheight * resolutiondpi / 1000)
             b1.leftmargin = CInt(m_leftmargin * resolutiondpi / 1000)
             b1.topmargin = CInt(m_topmargin * resolutiondpi / 1000)
-            b1.textmargin = CInt(m_textmargin * resolutiondpi / 10000)
+            b1.textmargin = CInt(m_textmargin * resolutiondpi / 1000)
             b1.topcommentleftmargin = CInt(m_topcommentleftmargin * resolutiondpi / 1000)
             b1.topcommenttopmargin = CInt(m_topcommenttopmargin * resolutiondpi / 1000)
             b1.forecolor = m_forecolor
@@ -944,20 +947,6 @@ Namespace Barcode
             b1.bearerbars = m_bearerbars
             b1.textalignment = CInt(m_textalignment)
 
-            'Rotate barcode
-            Select Case m_rotation
-                Case MimeVex.Barcode.Rotation.Clockwise_Zero_Degree
-
-                ' As in InitDataMatrixImg, the bitmap is turned here, before DrawLinear runs.
-                Case MimeVex.Barcode.Rotation.Clockwise_90_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate90FlipNone)
-
-                Case MimeVex.Barcode.Rotation.Clockwise_180_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate180FlipNone)
-
-                Case MimeVex.Barcode.Rotation.Clockwise_270_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate270FlipNone)
-            End Select
         End Sub
 
         ''' <summary>
@@ -984,19 +973,6 @@ Namespace Barcode
             pdf417img.topcommentleftmargin = CInt(m_topcommentleftmargin * resolutiondpi / 1000)
             pdf417img.topcommenttopmargin = CInt(m_topcommenttopmargin * resolutiondpi / 1000)
 
-            'Rotate barcode
-            Select Case m_rotation
-                Case MimeVex.Barcode.Rotation.Clockwise_Zero_Degree
-
-                Case MimeVex.Barcode.Rotation.Clockwise_90_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate90FlipNone)
-
-                Case MimeVex.Barcode.Rotation.Clockwise_180_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate180FlipNone)
-
-                Case MimeVex.Barcode.Rotation.Clockwise_270_Degree
-                    outputBitmap.RotateFlip(RotateFlipType.Rotate270FlipNone)
-            End Select
         End Sub
 
         ''' <summary>
