@@ -9,7 +9,7 @@ Namespace Barcode.Encoder
     ''' modules per row, lines separated by ";".
     ''' </summary>
     Public Class DataMatrixEncoder
-        ''' <summary>A DataMatrixSize value; 0 chooses the smallest size that fits.</summary>
+        ''' <summary>A DataMatrixSize value; 0 chooses the smallest square size that fits.</summary>
         Public targetSizeID As Integer
         ''' <summary>An EncodationMode value; 0 lets ZXing choose.</summary>
         Public m_nPreferredEncodation As Integer
@@ -31,6 +31,9 @@ Namespace Barcode.Encoder
                 Dim size As New Dimension(_sizes(targetSizeID - 1, 1), _sizes(targetSizeID - 1, 0))
                 hints(EncodeHintType.MIN_SIZE) = size
                 hints(EncodeHintType.MAX_SIZE) = size
+            Else
+                ' The rectangular sizes are chosen only by name.
+                hints(EncodeHintType.DATA_MATRIX_SHAPE) = ZXing.Datamatrix.Encoder.SymbolShapeHint.FORCE_SQUARE
             End If
             If m_nPreferredEncodation > 0 Then
                 hints(EncodeHintType.DATA_MATRIX_DEFAULT_ENCODATION) = m_nPreferredEncodation - 1

@@ -61,7 +61,7 @@ Namespace Barcode.Encoder
 
             Dim bc As New MimeVex.Web.UI.Barcodes.Barcode(type)
             If Not bc.SetData(text.ToCharArray()) Then Return ""
-            If bc.SpaceTypeWidths.Count > 1 Then
+            If bc.BarTypeWidths.Count = 2 Then
                 bc.BarTypeWidths(1) = narrowratio
                 bc.SpaceTypeWidths(1) = narrowratio
             End If
