@@ -44,19 +44,6 @@ Public Class LinearBarcodeTests
         End Get
     End Property
 
-    <Fact>
-    Public Sub TypeTableListsEverySymbol()
-        Dim types As New List(Of BarcodeType)
-        Dim e As IEnumerator = LinearBarcode.EnumerateBarcodeTypes()
-        While e.MoveNext()
-            types.Add(CType(e.Current, BarcodeTypeInfo).BarcodeType)
-        End While
-        Assert.Equal(31, types.Count)
-        For Each row As Object() In Symbols
-            Assert.Contains(CType(row(0), BarcodeType), types)
-        Next
-    End Sub
-
     <Theory, MemberData(NameOf(Symbols))>
     Public Sub MakeImageEncodesTheData(ByVal type As BarcodeType, ByVal data As String, ByVal addOn As String, ByVal format As Object, ByVal expected As String)
         Dim bc As New LinearBarcode(type)

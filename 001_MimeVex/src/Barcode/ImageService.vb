@@ -87,8 +87,8 @@ Namespace Barcode
             Dim text As String = Unescape(If(q("text"), ""))
             Dim width As Integer = Math.Max(1, Int(q, "width", 240))
             Dim height As Integer = Math.Max(1, Int(q, "height", 150))
-            Dim fontSize As Single = 10
-            Single.TryParse(q("fontsize"), fontSize)
+            Dim fontSize As Single
+            If Not Single.TryParse(q("fontsize"), fontSize) OrElse fontSize <= 0 Then fontSize = 10
             Dim font As New Font(If(q("fontname"), "Times New Roman"), fontSize)
             Dim fore As Color = ParseColor(q("forecolor"), Color.Black)
             Dim back As Color = ParseColor(q("backcolor"), Color.White)
@@ -103,7 +103,8 @@ Namespace Barcode
             Dim g As Graphics = Graphics.FromImage(bmp)
             If symbology = Symbology.PDF417 Then
                 Dim encoder As New PDF417Encoder()
-                Double.TryParse(q("aspectratio"), encoder.aspectRatio)
+                Dim ratio As Double
+                If Double.TryParse(q("aspectratio"), ratio) Then encoder.aspectRatio = ratio
                 encoder.codeColumns = Int(q, "maxcols", 0)
                 encoder.codeRows = Int(q, "maxrows", 0)
                 encoder.modulewidth = Int(q, "modulewidth", 1)
