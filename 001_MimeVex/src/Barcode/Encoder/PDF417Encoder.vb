@@ -9,7 +9,7 @@ Namespace Barcode.Encoder
     ''' modules per codeword row, lines separated by ";".
     ''' </summary>
     Public Class PDF417Encoder
-        ''' <summary>Overall height to width; ZXing picks the shape itself.</summary>
+        ''' <summary>Overall height to width of the symbol.</summary>
         Public aspectRatio As Double = 1
         ''' <summary>Codeword columns and rows; 0 lets ZXing choose.</summary>
         Public codeColumns As Integer
@@ -30,6 +30,8 @@ Namespace Barcode.Encoder
             hints(EncodeHintType.MARGIN) = 0
             hints(EncodeHintType.ERROR_CORRECTION) = errorLevel
             hints(EncodeHintType.PDF417_COMPACT) = isTruncated
+            ' ZXing takes width over height.
+            If aspectRatio > 0 Then hints(EncodeHintType.PDF417_IMAGE_ASPECT_RATIO) = CSng(1 / aspectRatio)
             If codeColumns > 0 OrElse codeRows > 0 Then
                 Dim cols As Integer = If(codeColumns > 0, codeColumns, 1)
                 Dim maxCols As Integer = If(codeColumns > 0, codeColumns, 30)
