@@ -155,9 +155,9 @@ Public Class GoOverview
         myOverviewRect = from.myOverviewRect
         myZoomTool = from.myZoomTool
         myZoomTool.View = Me
-        ' Look up the live view by the SafeID of the observed view held now; if none is found, the
+        ' Look up the live view by the session view id of the observed view held now; if none is found, the
         ' held instance keeps serving as the zoomed view.
-        Dim obs As GoView = FindGoView(myObserved.SafeID)
+        Dim obs As GoView = FindGoView(myObserved.MakeSessionViewID())
         If obs IsNot Nothing Then
             myObserved = obs
             myObservedDocument = obs.Document

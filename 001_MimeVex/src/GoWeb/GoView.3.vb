@@ -1085,7 +1085,7 @@ Namespace GoWeb
 
 #Region "load private things"
 
-        Private Function LoadImageFormat(ByVal i As Integer) As ImageFormat
+        Private Shared Function LoadImageFormat(ByVal i As Integer) As ImageFormat
             Select Case i
                 Case 1
                     Return ImageFormat.Gif

@@ -784,9 +784,9 @@ Namespace GoWeb.Instruments
       Public MustOverride Sub GetTickEnds(ByVal v As Double, ByVal isMajor As Boolean, ByRef p1 As PointF, ByRef p2 As PointF) Implements IGraduatedScale.GetTickEnds
       Protected MustOverride Sub ComputePath(ByVal path As GraphicsPath)
       Public MustOverride Function GetLabelCenter(ByVal val As Double, ByVal drawLeft As Boolean) As PointF
-      Public MustOverride Function GetPointForValue(ByVal val As Double) As PointF
+      Public MustOverride Function GetPointForValue(ByVal val As Double) As PointF Implements IGraduatedScale.GetPointForValue
       Public MustOverride Function GetValueAtPoint(ByVal p As PointF) As Double Implements IGraduatedScale.GetValueAtPoint
-      Public MustOverride Function IntersectionWithLine(ByVal p1 As PointF, ByVal p2 As PointF, ByRef val As Double) As Boolean
+      Public MustOverride Function IntersectionWithLine(ByVal p1 As PointF, ByVal p2 As PointF, ByRef val As Double) As Boolean Implements IGraduatedScale.IntersectionWithLine
 #End Region
 
 

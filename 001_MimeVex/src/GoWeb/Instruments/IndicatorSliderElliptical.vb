@@ -13,7 +13,7 @@ Namespace GoWeb.Instruments
     ''' Value type describing a range from Min to Max with a Color. Two phases are equal only when
     ''' all three fields are equal.
     ''' </summary>
-    <Serializable()> Public Structure Phase
+    <Serializable()> Public Class Phase
 
         Sub New(ByVal min As Double, ByVal max As Double, ByVal color As Color)
             myMin = min
@@ -75,7 +75,7 @@ Namespace GoWeb.Instruments
             ' the color's hash. Equal phases still always hash alike.
             Return myMin.GetHashCode() Xor myMax.GetHashCode() Xor myColor.GetHashCode()
         End Function
-    End Structure
+    End Class
 #End Region
 
 #Region "IndicatorSlider-Class"

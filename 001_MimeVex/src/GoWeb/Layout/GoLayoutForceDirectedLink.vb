@@ -60,7 +60,7 @@ Namespace GoWeb.Layout
         ''' <summary>
         ''' This just calls GoLayoutForceDirectedNetwork.DeleteLink() on the network to which it belongs.
         ''' </summary>
-        Public Sub Unlink()
+        Public Sub Unlink() Implements IGoLayoutNetworkLink.Unlink
             ' A link that belongs to no network is left as it is, without an error.
             If (Me.Network IsNot Nothing) Then
                 Me.Network.DeleteLink(Me)
@@ -105,7 +105,7 @@ Namespace GoWeb.Layout
         ''' <summary>
         ''' GetOrSet the Drawing object that this Layout GoLayoutForceDirectedLink belongs to 
         ''' </summary>
-        Public Property GoObject() As GoObject
+        Public Property GoObject() As GoObject Implements IGoGraphPart.GoObject, IGoLink.GoObject
             Get
                 Return Me.myGoObject
             End Get
@@ -162,7 +162,7 @@ Namespace GoWeb.Layout
         ''' <summary>
         ''' Gets the GoStroke belonging to this link, or the real link of a GoLabeledLink.
         ''' </summary>
-        Public Overridable ReadOnly Property Stroke() As GoStroke
+        Public Overridable ReadOnly Property Stroke() As GoStroke Implements IGoLayoutNetworkLink.Stroke
             Get
                 ' GoStroke is tested first. A GoLabeledLink gives its RealLink; any other object,
                 ' or none, gives Nothing.
@@ -204,7 +204,7 @@ Namespace GoWeb.Layout
         ''' Flags for public use
         ''' </summary>
         ''' <value>The initial value is zero</value>
-        Public Property UserFlags() As Integer
+        Public Property UserFlags() As Integer Implements IGoGraphPart.UserFlags
             Get
                 Return Me.myFlags
             End Get
@@ -218,7 +218,7 @@ Namespace GoWeb.Layout
         ''' A reference to some data object.
         ''' </summary>
         ''' <value>The value is typically null.</value>
-        Public Property UserObject() As Object
+        Public Property UserObject() As Object Implements IGoGraphPart.UserObject
             Get
                 Return Me.myLinkUserData
             End Get

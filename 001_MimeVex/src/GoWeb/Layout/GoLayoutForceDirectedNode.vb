@@ -31,7 +31,7 @@ Namespace GoWeb.Layout
     ''' Writes the laid-out Center back to the drawn object. Fixed nodes and nodes without a
     ''' GoObject are left alone.
     ''' </summary>
-    Public Overridable Sub CommitPosition()
+    Public Overridable Sub CommitPosition() Implements IGoGraphPart.CommitPosition
         If Not Me.IsFixed Then
             Dim g As GoObject = Me.GoObject
             If g Is Nothing Then
@@ -148,7 +148,7 @@ Namespace GoWeb.Layout
     ''' <summary>
     ''' Bounding <see cref="RectangleF">Rectangle</see> of this <see cref="GoLayoutForceDirectedNode"></see>.
     ''' </summary>
-    Public Property Bounds() As RectangleF
+    Public Property Bounds() As RectangleF Implements IGoLayoutNetworkNode.Bounds
         Get
             Return myBounds
         End Get
@@ -159,7 +159,7 @@ Namespace GoWeb.Layout
     ''' <summary>
     ''' The center point of this <see cref="GoLayoutForceDirectedNode"></see>.
     ''' </summary>
-    Public Property Center() As PointF
+    Public Property Center() As PointF Implements IGoLayoutNetworkNode.Center
         Get
             Dim a As RectangleF = Me.Bounds
             ' Focus is the offset from the top-left corner to the point treated as the center, not
@@ -260,7 +260,7 @@ Namespace GoWeb.Layout
     ''' </summary>
     ''' <value>This must be set to some non-null value or no layout will take place.</value>
     ''' <returns>The non-null <see cref="GoObject">GoObject</see> that this Node represents.</returns>
-    Public Property GoObject() As GoObject
+    Public Property GoObject() As GoObject Implements IGoGraphPart.GoObject, IGoNode.GoObject, IGoPort.GoObject
         Get
             Return myGoObject
         End Get
@@ -497,7 +497,7 @@ Namespace GoWeb.Layout
     ''' </summary>
     ''' <seealso cref="Width"></seealso>
     ''' <seealso cref="Height"></seealso>
-    Public ReadOnly Property Size() As SizeF
+    Public ReadOnly Property Size() As SizeF Implements IGoLayoutNetworkNode.Size
         Get
             Return New SizeF(myBounds.Width, myBounds.Height)
         End Get
@@ -539,7 +539,7 @@ Namespace GoWeb.Layout
         End Get
     End Property
 
-    Public Property UserFlags() As Integer
+    Public Property UserFlags() As Integer Implements IGoGraphPart.UserFlags
         Get
             Return myFlags
         End Get

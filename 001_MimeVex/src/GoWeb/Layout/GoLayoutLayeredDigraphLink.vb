@@ -1,5 +1,5 @@
 Option Strict On
-Imports Northwoods.Go
+Imports MimeVex.GoWeb
 
 Namespace GoWeb.Layout
     ''' <summary>
@@ -42,7 +42,7 @@ Namespace GoWeb.Layout
         ''' Returns the opposite end, or Nothing when n is neither end. ToNode is tested first, so a
         ''' self-loop returns its own node.
         ''' </summary>
-        Public Function GetOtherNode(ByVal n As Northwoods.Go.IGoNode) As GoLayoutLayeredDigraphNode
+        Public Function GetOtherNode(ByVal n As IGoNode) As GoLayoutLayeredDigraphNode
             Dim n2 As GoLayoutLayeredDigraphNode = TryCast(n, GoLayoutLayeredDigraphNode)
             If Me.ToNode Is n2 Then Return Me.FromNode
             If Me.FromNode Is n2 Then Return Me.ToNode
@@ -53,18 +53,18 @@ Namespace GoWeb.Layout
         ''' Ports are the nodes themselves, so this behaves exactly like GetOtherNode and returns a
         ''' node.
         ''' </summary>
-        Public Function GetOtherPort(ByVal p As Northwoods.Go.IGoPort) As GoLayoutLayeredDigraphNode
+        Public Function GetOtherPort(ByVal p As IGoPort) As GoLayoutLayeredDigraphNode
             Dim p2 As GoLayoutLayeredDigraphNode = TryCast(p, GoLayoutLayeredDigraphNode)
             If Me.ToNode Is p2 Then Return Me.FromNode
             If Me.FromNode Is p2 Then Return Me.ToNode
             Return Nothing
         End Function
 
-        Private Function IGoLink_GetOtherNode(ByVal n As Northwoods.Go.IGoNode) As Northwoods.Go.IGoNode Implements Northwoods.Go.IGoLink.GetOtherNode
+        Private Function IGoLink_GetOtherNode(ByVal n As IGoNode) As IGoNode Implements IGoLink.GetOtherNode
             Return GetOtherNode(n)
         End Function
 
-        Private Function IGoLink_GetOtherPort(ByVal p As Northwoods.Go.IGoPort) As Northwoods.Go.IGoPort Implements Northwoods.Go.IGoLink.GetOtherPort
+        Private Function IGoLink_GetOtherPort(ByVal p As IGoPort) As IGoPort Implements IGoLink.GetOtherPort
             Return GetOtherPort(p)
         End Function
 
@@ -73,16 +73,16 @@ Namespace GoWeb.Layout
         ''' called, so overriding it does not receive these notices.
         ''' </summary>
         Private Sub IGoLink_OnPortChanged( _
-                ByVal port As Northwoods.Go.IGoPort, ByVal subhint As Integer, _
+                ByVal port As IGoPort, ByVal subhint As Integer, _
                 ByVal oldI As Integer, ByVal oldVal As Object, ByVal oldRect As System.Drawing.RectangleF, _
-                ByVal newI As Integer, ByVal newVal As Object, ByVal newRect As System.Drawing.RectangleF) Implements Northwoods.Go.IGoLink.OnPortChanged
+                ByVal newI As Integer, ByVal newVal As Object, ByVal newRect As System.Drawing.RectangleF) Implements IGoLink.OnPortChanged
         End Sub
 
         ''' <summary>
         ''' Behaves the same as Unlink: a link with no network is left untouched, otherwise its
         ''' network removes it.
         ''' </summary>
-        Private Sub IGoLink_Unlink() Implements Northwoods.Go.IGoLink.Unlink
+        Private Sub IGoLink_Unlink() Implements IGoLink.Unlink
             If Not Me.Network Is Nothing Then Me.Network.DeleteLink(Me)
         End Sub
 
@@ -103,7 +103,7 @@ Namespace GoWeb.Layout
             If Not Me.Network Is Nothing Then Me.Network.DeleteLink(Me)
         End Sub
 
-        Public Property Forest() As Boolean Implements IGoLayoutNetworkLink.Forest
+        Public Property Forest() As Boolean
             Get
                 Return Me.myForest
             End Get
@@ -112,7 +112,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property FromNode() As GoLayoutLayeredDigraphNode Implements IGoLayoutNetworkLink.FromNode
+        Public Property FromNode() As GoLayoutLayeredDigraphNode
             Get
                 Return Me.myFromNode
             End Get
@@ -121,7 +121,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property FromPort() As GoLayoutLayeredDigraphNode Implements IGoLayoutNetworkLink.FromPort
+        Public Property FromPort() As GoLayoutLayeredDigraphNode
             Get
                 Return Me.myFromNode
             End Get
@@ -130,7 +130,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property GoObject() As GoObject Implements IGoLayoutNetworkLink.GoObject
+        Public Property GoObject() As GoObject Implements IGoLayoutNetworkLink.GoObject, IGoLink.GoObject
             Get
                 Return Me.myGoObject
             End Get
@@ -139,7 +139,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property Network() As GoLayoutLayeredDigraphNetwork Implements IGoLayoutNetworkLink.Network
+        Public Property Network() As GoLayoutLayeredDigraphNetwork
             Get
                 Return Me.myNetwork
             End Get
@@ -148,41 +148,41 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Private ReadOnly Property IGoLink_FromNode() As Northwoods.Go.IGoNode Implements Northwoods.Go.IGoLink.FromNode
+        Private ReadOnly Property IGoLink_FromNode() As IGoNode Implements IGoLink.FromNode
             Get
                 Return Me.myFromNode
             End Get
         End Property
 
-        Private Property IGoLink_FromPort() As Northwoods.Go.IGoPort Implements Northwoods.Go.IGoLink.FromPort
+        Private Property IGoLink_FromPort() As IGoPort Implements IGoLink.FromPort
             Get
                 Return Me.myFromNode
             End Get
-            Set(ByVal value As Northwoods.Go.IGoPort)
+            Set(ByVal value As IGoPort)
                 ' CType throws InvalidCastException for a port that is not a
                 ' GoLayoutLayeredDigraphNode. Nothing is stored as is.
                 Me.myFromNode = CType(value, GoLayoutLayeredDigraphNode)
             End Set
         End Property
 
-        Private ReadOnly Property IGoLink_ToNode() As Northwoods.Go.IGoNode Implements Northwoods.Go.IGoLink.ToNode
+        Private ReadOnly Property IGoLink_ToNode() As IGoNode Implements IGoLink.ToNode
             Get
                 Return Me.myToNode
             End Get
         End Property
 
-        Private Property IGoLink_ToPort() As Northwoods.Go.IGoPort Implements Northwoods.Go.IGoLink.ToPort
+        Private Property IGoLink_ToPort() As IGoPort Implements IGoLink.ToPort
             Get
                 Return Me.myToNode
             End Get
-            Set(ByVal value As Northwoods.Go.IGoPort)
+            Set(ByVal value As IGoPort)
                 ' Same cast rule as FromPort: a port of another type throws, and Nothing is
                 ' stored.
                 Me.myToNode = CType(value, GoLayoutLayeredDigraphNode)
             End Set
         End Property
 
-        Public Property PortFromColOffset() As Integer Implements IGoLayoutNetworkLink.PortFromColOffset
+        Public Property PortFromColOffset() As Integer
             Get
                 Return Me.myPortFromColOffset
             End Get
@@ -191,7 +191,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property PortFromPos() As Integer Implements IGoLayoutNetworkLink.PortFromPos
+        Public Property PortFromPos() As Integer
             Get
                 Return Me.myPortFromPos
             End Get
@@ -200,7 +200,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property PortToColOffset() As Integer Implements IGoLayoutNetworkLink.PortToColOffset
+        Public Property PortToColOffset() As Integer
             Get
                 Return Me.myPortToColOffset
             End Get
@@ -209,7 +209,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property PortToPos() As Integer Implements IGoLayoutNetworkLink.PortToPos
+        Public Property PortToPos() As Integer
             Get
                 Return Me.myPortToPos
             End Get
@@ -218,7 +218,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property Rev() As Boolean Implements IGoLayoutNetworkLink.Rev
+        Public Property Rev() As Boolean
             Get
                 Return Me.myRev
             End Get
@@ -243,7 +243,7 @@ Namespace GoWeb.Layout
             End Get
         End Property
 
-        Public Property ToNode() As GoLayoutLayeredDigraphNode Implements IGoLayoutNetworkLink.ToNode
+        Public Property ToNode() As GoLayoutLayeredDigraphNode
             Get
                 Return Me.myToNode
             End Get
@@ -252,7 +252,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property ToPort() As GoLayoutLayeredDigraphNode Implements IGoLayoutNetworkLink.ToPort
+        Public Property ToPort() As GoLayoutLayeredDigraphNode
             Get
                 Return Me.myToNode
             End Get
@@ -279,7 +279,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property Valid() As Boolean Implements IGoLayoutNetworkLink.Valid
+        Public Property Valid() As Boolean
             Get
                 Return Me.myValid
             End Get

@@ -41,7 +41,7 @@ Namespace GoWeb.Layout
         ''' <summary>
         ''' Writes the layout result back to the GoObject. Nothing happens when no GoObject is set.
         ''' </summary>
-        Public Overridable Sub CommitPosition()
+        Public Overridable Sub CommitPosition() Implements IGoGraphPart.CommitPosition
             Dim obj As GoObject
             Dim point2 As System.Drawing.PointF
             Dim sel As System.Drawing.PointF
@@ -277,7 +277,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property GoObject() As GoObject Implements IGoGraphPart.GoObject
+        Public Property GoObject() As GoObject Implements IGoGraphPart.GoObject, IGoNode.GoObject, IGoPort.GoObject
             Get
                 Return (myGoObject)
             End Get

@@ -625,7 +625,7 @@ Namespace GoWeb.Layout
         ''' <summary>
         ''' A convenient framework element to contain the user's LayoutTree.
         ''' </summary>
-        Public Property Layout() As GoLayoutTree
+        Public Property Layout() As GoLayoutTree Implements IGoLayoutNetwork.Layout
             Get
                 ' This is held for callers only; nothing in this class reads it.
                 Return myLayout

@@ -7,7 +7,7 @@ Namespace GoWeb.Layout
     ''' </summary>
     <Serializable()> _
     Public Class GoLayoutTreeLink
-        Implements IGoLayoutNetworkLink
+        Implements IGoLayoutNetworkLink, IGoLink
 #Region " Fields "
 
         Private myFlags As Integer
@@ -27,7 +27,7 @@ Namespace GoWeb.Layout
         ''' row of children offset by RelativePoint, and reaches the child. It does nothing without
         ''' a stroke or a parent end, and leaves links that avoid nodes alone.
         ''' </summary>
-        Public Overridable Sub CommitPosition()
+        Public Overridable Sub CommitPosition() Implements IGoGraphPart.CommitPosition
             Dim link = Stroke
             If link Is Nothing Then
                 Return
@@ -418,7 +418,7 @@ Namespace GoWeb.Layout
         ''' <summary>
         ''' Removal goes through the owning network. A link with no network is left unchanged.
         ''' </summary>
-        Public Sub Unlink()
+        Public Sub Unlink() Implements IGoLayoutNetworkLink.Unlink
             If Network IsNot Nothing Then Network.DeleteLink(Me)
         End Sub
 
@@ -447,7 +447,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property GoObject() As GoObject
+        Public Property GoObject() As GoObject Implements IGoGraphPart.GoObject, IGoLink.GoObject
             Get
                 Return myGoObject
             End Get
@@ -512,7 +512,7 @@ Namespace GoWeb.Layout
         ''' <summary>
         ''' Get the link that has a valid stroke.
         ''' </summary>
-        Public Overridable ReadOnly Property Stroke() As GoStroke
+        Public Overridable ReadOnly Property Stroke() As GoStroke Implements IGoLayoutNetworkLink.Stroke
             Get
                 ' A labeled link is routed through its inner RealLink. Any other object yields
                 ' Nothing, and CommitPosition then does nothing.
@@ -543,7 +543,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property UserFlags() As Integer
+        Public Property UserFlags() As Integer Implements IGoGraphPart.UserFlags
             Get
                 Return myFlags
             End Get
@@ -552,7 +552,7 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public Property UserObject() As Object
+        Public Property UserObject() As Object Implements IGoGraphPart.UserObject
             Get
                 Return myLinkUserData
             End Get

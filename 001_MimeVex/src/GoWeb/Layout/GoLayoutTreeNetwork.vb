@@ -35,7 +35,7 @@ Namespace GoWeb.Layout
 
 #Region "Properties"
 
-		Public Property Layout() As GoLayoutTree
+		Public Property Layout() As GoLayoutTree Implements IGoLayoutNetwork.Layout
 			Get
 				Return myLayout
 			End Get

@@ -35,7 +35,7 @@ Public Class GoLayoutTreeNode
     ''' This method might be overridden to offset the GoObject by the difference between GoLayout Network node's Center and
     ''' the position of the GoObject, origin by default.
     ''' </summary>
-    Public Overridable Sub CommitPosition()
+    Public Overridable Sub CommitPosition() Implements IGoGraphPart.CommitPosition
         ' Does nothing when no GoObject is attached, so the layout can run on nodes without drawn
         ' objects.
         Dim obj As GoObject = Me.GoObject
@@ -248,7 +248,7 @@ Public Class GoLayoutTreeNode
     End Property 'Angle
 
     Private myAngle As Single
-    Public Property Bounds() As RectangleF
+    Public Property Bounds() As RectangleF Implements IGoLayoutNetworkNode.Bounds
         Get
             Return Me.myBounds
         End Get
@@ -268,7 +268,7 @@ Public Class GoLayoutTreeNode
     End Property 'BreadthLimit
 
     ' Position
-    Public Property Center() As PointF
+    Public Property Center() As PointF Implements IGoLayoutNetworkNode.Center
         Get
             ' Center is the Focus point, not the geometric middle of Bounds. It equals the middle
             ' only while Focus is half the size.
@@ -415,7 +415,7 @@ Public Class GoLayoutTreeNode
         End Set
     End Property 'Focus
 
-    Public Property GoObject() As GoObject
+    Public Property GoObject() As GoObject Implements IGoGraphPart.GoObject, IGoNode.GoObject, IGoPort.GoObject
         Get
             Return Me.myGoObject
         End Get
@@ -844,7 +844,7 @@ Public Class GoLayoutTreeNode
         End Set
     End Property 'SetsPortSpot
 
-    Public ReadOnly Property Size() As SizeF
+    Public ReadOnly Property Size() As SizeF Implements IGoLayoutNetworkNode.Size
         Get
             Return New SizeF(Me.myBounds.Width, Me.myBounds.Height)
         End Get
@@ -913,7 +913,7 @@ Public Class GoLayoutTreeNode
         End Set
     End Property 'SubtreeSize
 
-    Public Property UserFlags() As Integer
+    Public Property UserFlags() As Integer Implements IGoGraphPart.UserFlags
         Get
             Return Me.myFlags
         End Get
@@ -922,7 +922,7 @@ Public Class GoLayoutTreeNode
         End Set
     End Property 'UserFlags
 
-    Public Property UserObject() As Object
+    Public Property UserObject() As Object Implements IGoGraphPart.UserObject
         Get
             Return Me.myNodeUserData
         End Get

@@ -1,6 +1,6 @@
 Imports System.Web
 Imports System.Web.UI
-Imports Northwoods.Go
+Imports MimeVex.GoWeb
 
 
 Namespace GoWeb.Svg
