@@ -201,9 +201,6 @@ Public Class GoWebJobsTests
         view.ScrollMarginSize = New Size(0, 0)
         Dim bmp As Bitmap = view.GetBitmap()
         Assert.Equal(320, bmp.Width)
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "goweb-tests")
-        Directory.CreateDirectory(dir)
-        bmp.Save(Path.Combine(dir, "diagram.png"), ImageFormat.Png)
         ' The node's fill shows where the node is, and the background stays white.
         Dim inside As Color = bmp.GetPixel(25, 22)
         Assert.Equal(Color.LightBlue.ToArgb(), inside.ToArgb())
@@ -263,8 +260,11 @@ Public Class GoWebJobsTests
         Dim doc As New GoDocument()
         doc.UndoManager = New GoUndoManager()
         Dim m As New Meter()
-        m.Scale = New GraduatedScaleLinear()
+        Dim linear As New GraduatedScaleLinear()
+        linear.StartPoint = New PointF(0, 20)
+        linear.EndPoint = New PointF(100, 20)
         m.Indicator = New IndicatorBar()
+        m.Scale = linear
         m.Bounds = New RectangleF(10, 10, 200, 60)
         m.Minimum = 0
         m.Maximum = 100
@@ -288,13 +288,27 @@ Public Class GoWebJobsTests
 
         Dim multi As New MultipleIndicatorMeter()
         multi.Scale = New GraduatedScaleElliptical()
-        multi.AddIndicator(New IndicatorNeedle())
-        multi.AddIndicator(New IndicatorNeedle())
+        Dim needles As IndicatorNeedle() = {New IndicatorNeedle(), New IndicatorNeedle()}
+        For Each n As IndicatorNeedle In needles
+            n.Scale = multi.Scale
+            multi.AddIndicator(n)
+        Next
         multi.Bounds = New RectangleF(10, 100, 120, 120)
+        For Each n As IndicatorNeedle In needles
+            n.Bounds = multi.Scale.Bounds
+            n.PivotPoint = multi.Scale.Center
+        Next
+        needles(0).Value = 30
+        needles(1).Value = 75
         doc.Add(multi)
         Dim c2 As New GoCollection()
         c2.Add(multi)
         Assert.True(CountNonWhite(view.GetBitmapFromCollection(c2)) > 20)
+        ' The first needle points up-left (30 of 0..100 round a full circle), the second down-right.
+        Dim img As Bitmap = view.GetBitmapFromCollection(c2)
+        Dim o As RectangleF = GoDocument.ComputeBounds(c2, view)
+        Dim cx As Single = multi.Scale.Center.X - o.X, cy As Single = multi.Scale.Center.Y - o.Y
+        Assert.NotEqual(img.GetPixel(CInt(cx), CInt(cy)).ToArgb(), Color.LightGray.ToArgb())
     End Sub
 
     Private Shared Function Signature(ByVal bmp As Bitmap) As String

@@ -198,6 +198,15 @@ Namespace GoWeb
                     myLayingOut = False
                 End Try
                 MyBase.Bounds = value
+                ' a new size gets a full layout of the children
+                If old.Size <> value.Size AndAlso Not Initializing AndAlso Not SuspendsUpdates Then
+                    myLayingOut = True
+                    Try
+                        LayoutChildren(Nothing)
+                    Finally
+                        myLayingOut = False
+                    End Try
+                End If
                 InvalidBounds = True
             End Set
         End Property

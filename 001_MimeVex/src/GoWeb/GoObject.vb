@@ -70,7 +70,9 @@ Namespace GoWeb
                     If r <> myBounds Then
                         Dim old As RectangleF = myBounds
                         myBounds = r
-                        OnBoundsChanged(old)
+                        ' bounds that follow the object's own data are no request to move it:
+                        ' only the parent and the observers hear of them
+                        NotifyBoundsChanged(old)
                     End If
                 End If
                 Return myBounds
@@ -98,6 +100,10 @@ Namespace GoWeb
         ''' After the bounds change: the parent group is told, so it can lay out again.
         ''' </summary>
         Protected Overridable Sub OnBoundsChanged(ByVal old As RectangleF)
+            NotifyBoundsChanged(old)
+        End Sub
+
+        Private Sub NotifyBoundsChanged(ByVal old As RectangleF)
             Dim p As GoGroup = Parent
             If p IsNot Nothing Then p.OnChildBoundsChanged(Me, old)
             If myObservers IsNot Nothing Then

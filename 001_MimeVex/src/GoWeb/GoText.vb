@@ -315,14 +315,28 @@ Namespace GoWeb
             End SyncLock
         End Function
 
+        ''' <summary>The size always follows the measured text; the Alignment spot of the given rectangle is kept.</summary>
+        Public Overrides Property Bounds() As RectangleF
+            Get
+                Return MyBase.Bounds
+            End Get
+            Set(ByVal value As RectangleF)
+                If Not Initializing Then
+                    Dim sz As SizeF = MeasureText()
+                    If value.Size <> sz Then
+                        Dim spot As Integer = If(myAlignment = NoSpot, TopLeft, myAlignment)
+                        Dim p As PointF = SpotOfRect(value, spot)
+                        Dim q As PointF = SpotOfRect(New RectangleF(0, 0, sz.Width, sz.Height), spot)
+                        value = New RectangleF(p.X - q.X, p.Y - q.Y, sz.Width, sz.Height)
+                    End If
+                End If
+                MyBase.Bounds = value
+            End Set
+        End Property
+
         Private Sub RecomputeSize()
             If Initializing Then Return
-            Dim sz As SizeF = MeasureText()
-            Dim spot As Integer = If(myAlignment = NoSpot, TopLeft, myAlignment)
-            Dim p As PointF = GetSpotLocation(spot)
-            Dim r As New RectangleF(0, 0, sz.Width, sz.Height)
-            Dim q As PointF = SpotOfRect(r, spot)
-            Bounds = New RectangleF(p.X - q.X, p.Y - q.Y, sz.Width, sz.Height)
+            Bounds = MyBase.Bounds
         End Sub
 
         Public Overrides Sub Paint(ByVal g As Graphics, ByVal view As GoView)
