@@ -53,7 +53,7 @@ Namespace GoWeb
             InsertAt(i, obj)
         End Sub
 
-        Public Overridable Sub Remove(ByVal obj As GoObject) Implements IGoCollection.Remove
+        Public Overridable Overloads Sub Remove(ByVal obj As GoObject) Implements IGoCollection.Remove
             If obj Is Nothing Then Return
             Dim i As Integer = myObjects.IndexOf(obj)
             If i < 0 Then Return

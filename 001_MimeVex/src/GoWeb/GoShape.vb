@@ -237,7 +237,13 @@ Namespace GoWeb
                 End Get
             End Property
 
+            ''' <summary>One pen per info, so every reader of a shape's Pen gets the same object.</summary>
             Public Function GetPen() As Pen
+                If myPen Is Nothing Then myPen = MakePen()
+                Return myPen
+            End Function
+
+            Private Function MakePen() As Pen
                 Dim p As New Pen(myColor, myWidth)
                 p.DashStyle = myDashStyle
                 If myDashPattern IsNot Nothing Then p.DashPattern = myDashPattern
@@ -278,6 +284,8 @@ Namespace GoWeb
             End Function
 
             Private Shared myTable As New Hashtable()
+            <NonSerialized()> _
+            Private myPen As Pen
             Private myColor As Color
             Private myWidth As Single
             Private myDashStyle As DashStyle
@@ -340,7 +348,13 @@ Namespace GoWeb
                 End If
             End Sub
 
+            ''' <summary>One brush per info, so every reader of a shape's Brush gets the same object.</summary>
             Public Function GetBrush() As Brush
+                If myBrush Is Nothing Then myBrush = MakeBrush()
+                Return myBrush
+            End Function
+
+            Private Function MakeBrush() As Brush
                 Select Case myKind
                     Case 1
                         Return New SolidBrush(myColor)
@@ -420,6 +434,8 @@ Namespace GoWeb
             End Function
 
             Private Shared myTable As New Hashtable()
+            <NonSerialized()> _
+            Private myBrush As Brush
             Private myKind As Integer
             Private myColor As Color
             Private myColor2 As Color
