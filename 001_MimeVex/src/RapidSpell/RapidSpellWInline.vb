@@ -1169,7 +1169,7 @@ Public Property ShowChangeAllItem() As Boolean
    "'SuggestSplitWords','IncludeUserDictionaryInSuggestions', 'WarnDuplicates', " & _
    "'IgnoreWordsWithDigits', 'CheckCompoundWords', 'LookIntoHyphenatedText', 'GuiLanguage'," & _
    "'IgnoreXML', 'IgnoreCapitalizedWords', 'ConsiderationRange', " & _
-   "'IgnoreURLsAndEmailAddresses']," & _
+   "'IgnoreURLsAndEmailAddresses', 'AllowMixedCase']," & _
       "values:['" & Me.UserDictionaryFile.Replace("\", "\\") & "', '" & _
    Me.DictFile.Replace("\", "\\") & "', '" & Me.SuggestionsMethod & "', '" & Me.LanguageParser.ToString() & "', '" & Me.SeparateHyphenWords & "', '" & Me.V2Parser & _
    "', '" & Me.SSLFriendlyPage & "', '" & Me.SuggestSplitWords & "', '" & _
@@ -1177,7 +1177,7 @@ Public Property ShowChangeAllItem() As Boolean
       Me.IgnoreWordsWithDigits & "', '" & Me.CheckCompoundWords & "', '" & _
       Me.LookIntoHyphenatedText & "', '" & Me.GuiLanguage.ToString() & "', '" & Me.IgnoreXML & "', '" & _
    Me.IgnoreCapitalizedWords & "', '" & Me.ConsiderationRange & "', '" & _
-   Me.IgnoreURLsAndEmailAddresses & "']};"
+   Me.IgnoreURLsAndEmailAddresses & "', '" & Me.AllowMixedCase & "']};"
 
       MyBase.OnPreRender(e)
    End Sub

@@ -242,10 +242,10 @@ Namespace RapidSpell
         Using str As New StreamReader(Me.Page.Request.InputStream)
           xmlChunkFromServer = str.ReadToEnd
         End Using
-        Dim doc As New Xml.XmlDocument
+        Dim doc As New System.Xml.XmlDocument
         doc.XmlResolver = Nothing
         doc.LoadXml(xmlChunkFromServer)
-        For Each node As Xml.XmlNode In doc.DocumentElement.ChildNodes
+        For Each node As System.Xml.XmlNode In doc.DocumentElement.ChildNodes
           data.Add(node.Name, node.InnerText)
         Next
         Return data

@@ -92,7 +92,7 @@ Namespace RapidSpell
 			"  var rx = new RegExp(""\"""", ""g"");" & _
 			" return text.replace(rx,""&#34;"");" & _
 			"}")
-			' The click scripts call escEntities first and escQuotes second, so the '&' of the
+			' The popup script calls escEntities first and escQuotes second, so the '&' of the
 			' '&#34;' produced by escQuotes is not escaped again. Example: a"& becomes a"&amp; and
 			' then a&#34;&amp;.
 			output.Write("function escEntities(text){" & _
@@ -273,7 +273,7 @@ Namespace RapidSpell
 				' browser leaves the current page. The function name carries no ClientID.
 				output.Write("function separateCheckSpelling(" & _
 				"thisForm, interfaceObjectName){ " & _
-					" thisForm.textToCheck.value=escQuotes(escEntities(eval(interfaceObjectName+'.getText()'))); " & _
+					" thisForm.textToCheck.value=eval(interfaceObjectName+'.getText()'); " & _
 					"thisForm.mode.value='separate';  " & _
 					"thisForm.callBack.value='" & _callBack & "';" & _
 					"thisForm.action='" & Me.ResolveUrl(_rapidSpellWebPage) & "';" & _

@@ -41,8 +41,8 @@ Namespace RapidSpell.FrameWorkSpecific
             Dim isAnEmailAddress As Boolean = False
             ' The scan moves forward one wrapped boundary at a time through the non-whitespace
             ' run. An '@' followed by a non-whitespace character marks the run as an address.
-            While offset + 1 <= text.Length AndAlso (((isEmailWhitespace(text.Chars(offset)) AndAlso (Not isEmailWhitespace(text.Chars(offset + 1)))) OrElse (Not Char.IsWhiteSpace(text.Chars(offset)))))
-                If text.Chars(offset) = "@"c AndAlso (Not Char.IsWhiteSpace(text.Chars(offset + 1))) Then
+            While offset + 1 <= text.Length AndAlso (((offset + 1 < text.Length AndAlso isEmailWhitespace(text.Chars(offset)) AndAlso (Not isEmailWhitespace(text.Chars(offset + 1)))) OrElse (Not Char.IsWhiteSpace(text.Chars(offset)))))
+                If text.Chars(offset) = "@"c AndAlso offset + 1 < text.Length AndAlso (Not Char.IsWhiteSpace(text.Chars(offset + 1))) Then
                     isAnEmailAddress = True
                 End If
                 offset = iterator.Following(offset)
