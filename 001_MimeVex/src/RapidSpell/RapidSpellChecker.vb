@@ -410,6 +410,9 @@ Namespace RapidSpell
             Return key.ToString().PadRight(4, "0"c)
         End Function
 
+        ''' <summary>
+        ''' Edits (insert, delete, change, swap of neighbours) that turn a into b.
+        ''' </summary>
         Private Shared Function EditDistance(ByVal a As String, ByVal b As String) As Integer
             Dim d(a.Length, b.Length) As Integer
             For i As Integer = 0 To a.Length
@@ -422,6 +425,9 @@ Namespace RapidSpell
                 For j As Integer = 1 To b.Length
                     Dim cost As Integer = If(a.Chars(i - 1) = b.Chars(j - 1), 0, 1)
                     d(i, j) = Math.Min(Math.Min(d(i - 1, j) + 1, d(i, j - 1) + 1), d(i - 1, j - 1) + cost)
+                    If i > 1 AndAlso j > 1 AndAlso a.Chars(i - 1) = b.Chars(j - 2) AndAlso a.Chars(i - 2) = b.Chars(j - 1) Then
+                        d(i, j) = Math.Min(d(i, j), d(i - 2, j - 2) + 1)
+                    End If
                 Next
             Next
             Return d(a.Length, b.Length)
