@@ -62,7 +62,7 @@ Namespace RapidSpell
             Assert.Empty(BadWords(c, "paris HeLLo"))
             c = NewChecker()
             c.SetIgnoreCapitalizedWords(True)
-            Assert.Equal({"qwertx@6-12"}, BadWords(c, "Qwertx qwertx"))
+            Assert.Equal({"zqwerty@7-14"}, BadWords(c, "Qwertx zqwerty"))
         End Sub
 
         <Fact>
