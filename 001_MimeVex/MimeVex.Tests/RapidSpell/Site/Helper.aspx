@@ -1,0 +1,1 @@
+<%@ Page Language="C#" %><rs:RapidSpellWInlineHelper ID="H" runat="server" />
