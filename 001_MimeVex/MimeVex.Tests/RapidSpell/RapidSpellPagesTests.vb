@@ -1,18 +1,73 @@
+Imports System.Text.RegularExpressions
 Imports System.Web
 
 Namespace RapidSpell
 
     Public Class RapidSpellPagesTests
 
+        Private Shared Function UserDictionaryPath(ByVal name As String) As String
+            Return Path.Combine(SiteHost.Folder, "dict", name & Guid.NewGuid().ToString("N") & ".txt")
+        End Function
+
         <Fact>
         Public Sub PopupCheckerListsBadWordsWithSuggestions()
             Dim main As String = SiteHost.Get("/Main.aspx")
-            Console.WriteLine(main)
             Assert.Contains("function popUpCheckSpellingL1(", main)
             Assert.Contains("var rsTCIntL1 = new RSStandardInterface('TextBox1');", main)
             Dim page As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "This sentense is fine", "mode", "popup", "InterfaceObject", "rsTCIntL1")
             Assert.Contains("var badWords = [{text:""sentense"",e:""sentense"",start:5,end:13,suggestions:[""sentence""", page)
             Assert.Contains("name='documentTextPanel'", page)
+            Assert.DoesNotContain("name=""addButton""", page)
+        End Sub
+
+        <Fact>
+        Public Sub SeparateCheckerPostsCorrectedTextToCallBack()
+            Dim page As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "a <b> & ""teh""", "mode", "separate", "callBack", "Done.aspx", "InterfaceObject", "rsTCIntL1")
+            Assert.Contains("<form name='RapidSpellCheckerForm' method='POST' action='Done.aspx'", page)
+            Assert.Contains("<input type='hidden' name='CorrectedText' value=''>", page)
+            Assert.Contains("var text = ""a <b> & \""teh\"""";", page)
+            Assert.Contains("{text:""teh"",e:""teh"",start:9,end:12", page)
+        End Sub
+
+        <Fact>
+        Public Sub AddWordFromDialogAndInline()
+            Dim file As String = UserDictionaryPath("dialog")
+            Dim page As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "zorblax", "mode", "popup", "UserDictionaryFile", file)
+            Assert.Contains("name=""addButton""", page)
+            Assert.Contains("{text:""zorblax""", page)
+            SiteHost.Get("/Checker.aspx", "fMessage=addWord&GuiLanguage=ENGLISH&word=zorblax&UserDictionaryFile=" & HttpUtility.UrlEncode(file))
+            Assert.Equal({"zorblax"}, IO.File.ReadAllLines(file))
+            page = SiteHost.PostForm("/Checker.aspx", "textToCheck", "zorblax", "mode", "popup", "UserDictionaryFile", file)
+            Assert.Contains("var badWords = [    ];", page)
+
+            Assert.Equal("", SiteHost.PostForm("/Helper.aspx", "action", "add", "w", "qwibble", "UserDictionaryFile", file).Trim())
+            Assert.Equal({"zorblax", "qwibble"}, IO.File.ReadAllLines(file))
+            Assert.Contains("errorContent", SiteHost.PostForm("/Helper.aspx", "action", "add", "w", "qwibble", "UserDictionaryFile", ""))
+        End Sub
+
+        <Fact>
+        Public Sub InlineHelperMarksErrorsInBothTransports()
+            Dim answer As String = SiteHost.PostForm("/Helper.aspx", "textToCheck", "a teh <b>" & vbLf & "is is", "IAW", "")
+            Assert.Equal("<script type=""text/javascript"">parent._rsCallBack(""a <span class=rs_err_hl onmouseup=\""rsw_showMenu(['the','eh','t eh','teeth'],this,event)\"">teh</span> &lt;b&gt;\nis<span class=rs_err_hl onmouseup=\""rsw_showMenu(['#Remove duplicate word'],this,event)\""> is</span>"", 2);</script>", answer.Trim())
+            Dim xml As String = "<r><textToCheck>it&apos;s a wrld</textToCheck><resp>xml</resp><IAW>teh</IAW><AllowMixedCase>True</AllowMixedCase></r>"
+            answer = SiteHost.Instance().Request("Helper.aspx", "", xml, "text/xml", "Mozilla/5.0")
+            Assert.Equal("<div id='resultContent'>it's a <span class=rs_err_hl onmouseup=""rsw_showMenu(['weld','world'],this,event)"">wrld</span></div><div id='numberOfErrors'>1</div>", answer.Trim())
+            answer = SiteHost.Instance().Request("Helper.aspx", "", "<r><textToCheck>x</r>", "text/xml", "Mozilla/5.0")
+            Assert.Contains("alert('An error occurred in RapidSpell", answer)
+        End Sub
+
+        <Fact>
+        Public Sub ValidatorChecksTextOnPostBack()
+            Dim form As String = SiteHost.Get("/Validate.aspx")
+            Dim fields As New List(Of String)
+            For Each m As Match In Regex.Matches(form, "<input type=""hidden"" name=""(__[A-Z]+)"" id=""[^""]*"" value=""([^""]*)""")
+                fields.Add(m.Groups(1).Value)
+                fields.Add(m.Groups(2).Value)
+            Next
+            Dim post = Function(text As String, hasRun As String) SiteHost.PostForm("/Validate.aspx", fields.Concat({"TextBox1", text, "L1$HAS_RUN", hasRun}).ToArray())
+            Assert.Contains("valid=False", post("a sentense", "false"))
+            Assert.Contains("valid=True", post("a sentence", "false"))
+            Assert.Contains("valid=True", post("a sentense", "true"))
         End Sub
     End Class
 End Namespace
