@@ -49,9 +49,9 @@ Namespace RapidSpell
         Public Sub InlineHelperMarksErrorsInBothTransports()
             Dim answer As String = SiteHost.PostForm("/Helper.aspx", "textToCheck", "a teh <b>" & vbLf & "is is", "IAW", "")
             Assert.Equal("<script type=""text/javascript"">parent._rsCallBack(""a <span class=rs_err_hl onmouseup=\""rsw_showMenu(['the','eh','t eh','teeth'],this,event)\"">teh</span> &lt;b&gt;\nis<span class=rs_err_hl onmouseup=\""rsw_showMenu(['#Remove duplicate word'],this,event)\""> is</span>"", 2);</script>", answer.Trim())
-            Dim xml As String = "<r><textToCheck>it&apos;s a wrld</textToCheck><resp>xml</resp><IAW>teh</IAW><AllowMixedCase>True</AllowMixedCase></r>"
+            Dim xml As String = "<r><textToCheck>it&apos;s teh wrld</textToCheck><resp>xml</resp><IAW>teh</IAW><AllowMixedCase>True</AllowMixedCase></r>"
             answer = SiteHost.Instance().Request("Helper.aspx", "", xml, "text/xml", "Mozilla/5.0")
-            Assert.Equal("<div id='resultContent'>it's a <span class=rs_err_hl onmouseup=""rsw_showMenu(['weld','world'],this,event)"">wrld</span></div><div id='numberOfErrors'>1</div>", answer.Trim())
+            Assert.Equal("<div id='resultContent'>it's teh <span class=rs_err_hl onmouseup=""rsw_showMenu(['weld','world'],this,event)"">wrld</span></div><div id='numberOfErrors'>1</div>", answer.Trim())
             answer = SiteHost.Instance().Request("Helper.aspx", "", "<r><textToCheck>x</r>", "text/xml", "Mozilla/5.0")
             Assert.Contains("alert('An error occurred in RapidSpell", answer)
         End Sub
