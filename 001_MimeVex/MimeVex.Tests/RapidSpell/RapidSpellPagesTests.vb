@@ -69,5 +69,19 @@ Namespace RapidSpell
             Assert.Contains("valid=True", post("a sentence", "false"))
             Assert.Contains("valid=True", post("a sentense", "true"))
         End Sub
+
+        <Fact>
+        Public Sub FinishPostsBackToLauncher()
+            Dim form As String = SiteHost.Get("/Validate.aspx")
+            Assert.Contains("function _rsPostBackL1(){__doPostBack('L1','');}", form)
+            Dim checker As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "ok", "mode", "popup", "PostBackOnFinish", "True", "RswlClientID", "L1")
+            Assert.Contains("if (window.opener._rsPostBackL1) window.opener._rsPostBackL1();", checker)
+            Dim fields As New List(Of String)
+            For Each m As Match In Regex.Matches(form, "<input type=""hidden"" name=""(__[A-Z]+)"" id=""[^""]*"" value=""([^""]*)""")
+                fields.Add(m.Groups(1).Value)
+                fields.Add(If(m.Groups(1).Value = "__EVENTTARGET", "L1", m.Groups(2).Value))
+            Next
+            Assert.Contains("finished", SiteHost.PostForm("/Validate.aspx", fields.Concat({"TextBox1", "fine", "L1$HAS_RUN", "true"}).ToArray()))
+        End Sub
     End Class
 End Namespace
