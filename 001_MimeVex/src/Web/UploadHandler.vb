@@ -89,13 +89,13 @@ Public Class UploadHandler
 
         Dim ca As Assembly
         If (_translator Is Nothing) Then
-            ca = Assembly.Load("MimeVex.Web.UI")
+            ca = GetType(UploadHandler).Assembly
             _translator = New ResourceManager("MimeVex.Web.UI.Resource.ManageImage.Strings", ca)
         End If
 
         If (_currentCulture Is Nothing OrElse Thread.CurrentThread.CurrentCulture.Name <> _currentCulture.Name) Then
             '' The tread is either being run the first time or the language sweched during runtime
-            _currentCulture = CultureInfo.CreateSpecificCulture(_currentCultureKey)
+            _currentCulture = CultureInfo.CreateSpecificCulture(If(_currentCultureKey, _defaultCultureKey))
 
             '' Test the culture
             Try
@@ -242,10 +242,10 @@ Public Class UploadHandler
         End If
 
         Dim MainFolder As String = _uploadDirectory
-        Dim NewFolder As String = _context.Request.QueryString("createfolder").ToString().Replace("/", "\")
+        Dim NewFolder As String = _context.Request.QueryString("createfolder").ToString().Replace("/"c, Path.DirectorySeparatorChar)
 
         Try
-            NewFolder = (MainFolder + NewFolder).Replace("\\", "\")
+            NewFolder = (MainFolder + NewFolder).Replace(Path.DirectorySeparatorChar + Path.DirectorySeparatorChar, Path.DirectorySeparatorChar)
             If (Not IsInsideUploadDirectory(NewFolder)) Then
                 Throw New UnauthorizedAccessException()
             End If
@@ -592,7 +592,7 @@ Public Class UploadHandler
         End If
 
         Dim ca As Assembly
-        ca = Assembly.Load("MimeVex.Web.UI")
+        ca = GetType(UploadHandler).Assembly
 
         Dim imageStream As Stream = ca.GetManifestResourceStream("MimeVex.Web.UI.Resource.ManageImage.images." + file)
 
@@ -853,7 +853,7 @@ Public Class UploadHandler
 
     Private Function AbsolutPath(ByVal value As String) As String
         If (_useRelativePaths) Then
-            value = value.ToLower().Replace(_context.Request.PhysicalApplicationPath.ToLower(), "")
+            value = System.Text.RegularExpressions.Regex.Replace(value, System.Text.RegularExpressions.Regex.Escape(_context.Request.PhysicalApplicationPath), "", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             value = value.Replace("\", "/")
             Return value
         Else
@@ -951,7 +951,7 @@ Public Class UploadHandler
                     Dim uploadDirectory As String = _uploadDirectory
 
                     If (_context.Request.Form("folder") IsNot Nothing AndAlso (_context.Request.Form("folder")).Length > 0) Then
-                        Dim pathToAppend As String = (_context.Request.Form("folder")).Substring(1).Replace("/", "\")
+                        Dim pathToAppend As String = (_context.Request.Form("folder")).Substring(1).Replace("/"c, Path.DirectorySeparatorChar)
 
                         If (pathToAppend.Substring(0, 1) = "/") Then
                             pathToAppend = pathToAppend.Substring(1)
@@ -1563,10 +1563,10 @@ Public Class UploadHandler
 
                             _context.Response.Write("<tr>" + vbLf + "<td align=""center"" valign=""top"">" + vbLf)
                             _context.Response.Write("<a title=""" + GetTranslation("Zoom in") + """ OnMouseOut=""document.getElementById('toolbarZoomin').src=document.getElementById('toolbarZoomin').src.replace('_over.gif','.gif'); window.status=''; return true;"" OnMouseOver=""document.getElementById('toolbarZoomin').src=document.getElementById('toolbarZoomin').src.replace('_over.gif','.gif').replace('.gif','_over.gif'); window.status=this.title; return true;"" href=""javascript://"" OnClick=""document.getElementById('pi').src = '" + _formName + "?mode=previewimage&Id=" + _context.Request.QueryString("Id") + "&ip=" + strPath + "&iw=' + (Imgwidth*1.5) + '&ih=' + (Imgheight*1.5); Imgwidth=(Imgwidth*1.5); Imgheight=(Imgheight*1.5);""><img align=""absmiddle"" id=""toolbarZoomin"" src=""" + _context.Request.Path + "?getfile=toolbar_zoomin.gif"" border=""0"" /></a>" + vbLf)
-                            _context.Response.Write("<a title=""" + GetTranslation("Zoom in") + """ OnMouseOut=""document.getElementById('toolbarZoomout').src=document.getElementById('toolbarZoomout').src.replace('_over.gif','.gif'); window.status=''; return true;"" OnMouseOver=""document.getElementById('toolbarZoomout').src=document.getElementById('toolbarZoomout').src.replace('_over.gif','.gif').replace('.gif','_over.gif'); window.status=this.title; return true;"" href=""javascript://"" OnClick=""document.getElementById('pi').src = '" + _formName + "?mode=previewimage&Id=" + _context.Request.QueryString("Id") + "&ip=" + strPath + "&iw=' + (Imgwidth/1.5) + '&ih=' + (Imgheight/1.5); Imgwidth=(Imgwidth/1.5); Imgheight=(Imgheight/1.5);""><img align=""absmiddle"" id=""toolbarZoomout"" src=""" + _context.Request.Path + "?getfile=toolbar_zoomout.gif"" border=""0"" /></a>" + vbLf)
+                            _context.Response.Write("<a title=""" + GetTranslation("Zoom out") + """ OnMouseOut=""document.getElementById('toolbarZoomout').src=document.getElementById('toolbarZoomout').src.replace('_over.gif','.gif'); window.status=''; return true;"" OnMouseOver=""document.getElementById('toolbarZoomout').src=document.getElementById('toolbarZoomout').src.replace('_over.gif','.gif').replace('.gif','_over.gif'); window.status=this.title; return true;"" href=""javascript://"" OnClick=""document.getElementById('pi').src = '" + _formName + "?mode=previewimage&Id=" + _context.Request.QueryString("Id") + "&ip=" + strPath + "&iw=' + (Imgwidth/1.5) + '&ih=' + (Imgheight/1.5); Imgwidth=(Imgwidth/1.5); Imgheight=(Imgheight/1.5);""><img align=""absmiddle"" id=""toolbarZoomout"" src=""" + _context.Request.Path + "?getfile=toolbar_zoomout.gif"" border=""0"" /></a>" + vbLf)
                             _context.Response.Write("<a id=""btnFull"" title=""" + GetTranslation("Fit best") + """ OnMouseOut=""document.getElementById('toolbarFitbest').src=document.getElementById('toolbarFitbest').src.replace('_over.gif','.gif'); window.status=''; return true;"" OnMouseOver=""document.getElementById('toolbarFitbest').src=document.getElementById('toolbarFitbest').src.replace('_over.gif','.gif').replace('.gif','_over.gif'); window.status=this.title; return true;"" href=""javascript://"" OnClick=""document.getElementById('pi').src = '" + _formName + "?mode=previewimage&Id=" + _context.Request.QueryString("Id") + "&ip=" + strPath + "&iw=' + (oiw) + '&ih=' + (oih); Imgwidth=(oiw); Imgheight=(oih);""><img align=""absmiddle"" id=""toolbarFitbest"" src=""" + _context.Request.Path + "?getfile=toolbar_fitbest.gif"" border=""0"" /></a>" + vbLf)
 
-                            If (_allowEdit AndAlso _context.Request.QueryString("file").ToString().Substring(0, 8) <> "file:///") Then
+                            If (_allowEdit AndAlso Not _context.Request.QueryString("file").ToString().StartsWith("file:///")) Then
                                 _context.Response.Write("<a title=""" + GetTranslation("Edit") + """ href=""#"" OnMouseOut=""document.getElementById('toolbaredit').src='" + _context.Request.Path + "?getfile=toolbar_edit.gif'; window.status=''; return true;"" OnMouseOver=""document.getElementById('toolbaredit').src='" + _context.Request.Path + "?getfile=toolbar_edit_over.gif'; window.status=this.title; return true;"" OnClick=""parent.location = '" + _formName + "?mode=edit&Id=" + _context.Request.QueryString("Id") + "&ip=" + strPath + "';""><img align=""absmiddle"" id=""toolbaredit"" src=""" + _context.Request.Path + "?getfile=toolbar_edit.gif"" border=""0"" /></a>" + vbLf)
                             End If
 
@@ -1685,13 +1685,13 @@ Public Class UploadHandler
             If (_context.Request.Form("Cancle") IsNot Nothing) Then
                 ' Clean the temp path
 
-                If (File.Exists(FileName.Replace("._tmp", "") + "._tmp")) Then
-                    FileName = FileName.Replace("._tmp", "")
-                    File.Delete(FileName.Replace("._tmp", "") + "._tmp")
+                If (File.Exists(FileName.Replace(_tempExtension, "") + _tempExtension)) Then
+                    FileName = FileName.Replace(_tempExtension, "")
+                    File.Delete(FileName.Replace(_tempExtension, "") + _tempExtension)
                 End If
 
                 ' Send back 
-                _context.Response.Redirect(_context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + AbsolutPath(ip.Replace("._tmp", "")))
+                _context.Response.Redirect(_context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + AbsolutPath(ip.Replace(_tempExtension, "")))
             ElseIf (_context.Request.Form("SaveAs") IsNot Nothing) Then
                 Dim newname As String = _context.Request.Form("sfn")
 
@@ -1705,24 +1705,24 @@ Public Class UploadHandler
                         Throw New UnauthorizedAccessException()
                     End If
 
-                    If (File.Exists(FileName.Replace("._tmp", "") + "._tmp")) Then
+                    If (File.Exists(FileName.Replace(_tempExtension, "") + _tempExtension)) Then
                         ' We overwrite the original with the changes 
-                        ' and delete the file with the "._tmp" extension
+                        ' and delete the file with the _tempExtension extension
                         '
-                        FileName = FileName.Replace("._tmp", "")
+                        FileName = FileName.Replace(_tempExtension, "")
                         If (Not _demoMode) Then
-                            File.Copy(FileName.Replace("._tmp", "") + "._tmp", Path.Combine(New FileInfo(FileName).Directory.FullName, newname), True)
+                            File.Copy(FileName.Replace(_tempExtension, "") + _tempExtension, Path.Combine(New FileInfo(FileName).Directory.FullName, newname), True)
                         End If
 
-                        File.Delete(FileName.Replace("._tmp", "") + "._tmp")
+                        File.Delete(FileName.Replace(_tempExtension, "") + _tempExtension)
 
                     ElseIf (RealFilename <> newname) Then
                         '' If no changes are made
-                        File.Copy(FileName.Replace("._tmp", ""), Path.Combine(New FileInfo(FileName).Directory.FullName, newname), True)
+                        File.Copy(FileName.Replace(_tempExtension, ""), Path.Combine(New FileInfo(FileName).Directory.FullName, newname), True)
                     End If
 
                     Try
-                        _context.Response.Redirect(_context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + ip.Replace("._tmp", "").Replace(RealFilename, newname))
+                        _context.Response.Redirect(_context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + ip.Replace(_tempExtension, "").Replace(RealFilename, newname))
                     Catch
                     End Try
                 Catch e As Exception
@@ -1730,7 +1730,7 @@ Public Class UploadHandler
                     If (_showExceptions) Then
                         _context.Response.Write("<script language=""javascript"">" + VbLf)
                         _context.Response.Write("alert('" + e.ToString().Replace("'", "\'").Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "").Replace("\", "\\") + "');" + VbLf)
-                        _context.Response.Write("document.location='" + _context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + ip.Replace("._tmp", "").Replace(RealFilename, newname) + "'")
+                        _context.Response.Write("document.location='" + _context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + ip.Replace(_tempExtension, "").Replace(RealFilename, newname) + "'")
                         _context.Response.Write("</script>" + VbLf)
                     End If
                 End Try
@@ -1738,20 +1738,20 @@ Public Class UploadHandler
 
             ElseIf (_context.Request.Form("Save") IsNot Nothing) Then
                 Try
-                    If (File.Exists(FileName.Replace("._tmp", "") + "._tmp")) Then
+                    If (File.Exists(FileName.Replace(_tempExtension, "") + _tempExtension)) Then
                         ' We overwrite the original with the changes 
-                        ' and delete the file with the "._tmp" extension
+                        ' and delete the file with the _tempExtension extension
                         '
-                        FileName = FileName.Replace("._tmp", "")
+                        FileName = FileName.Replace(_tempExtension, "")
                         If (Not _demoMode) Then
-                            File.Copy(FileName.Replace("._tmp", "") + "._tmp", FileName.Replace("._tmp", ""), True)
+                            File.Copy(FileName.Replace(_tempExtension, "") + _tempExtension, FileName.Replace(_tempExtension, ""), True)
                         End If
 
-                        File.Delete(FileName.Replace("._tmp", "") + "._tmp")
+                        File.Delete(FileName.Replace(_tempExtension, "") + _tempExtension)
                     End If
 
                     Try
-                        _context.Response.Redirect(_context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + ip.Replace("._tmp", ""))
+                        _context.Response.Redirect(_context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + ip.Replace(_tempExtension, ""))
                     Catch
                     End Try
 
@@ -1760,7 +1760,7 @@ Public Class UploadHandler
                     If (_showExceptions) Then
                         _context.Response.Write("<script language=""javascript"">" + VbLf)
                         _context.Response.Write("alert('" + e.ToString().Replace("'", "\'").Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "").Replace("\", "\\") + "');" + VbLf)
-                        _context.Response.Write("document.location='" + _context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + ip.Replace("._tmp", "") + "'")
+                        _context.Response.Write("document.location='" + _context.Request.Path + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + ip.Replace(_tempExtension, "") + "'")
                         _context.Response.Write("</script>" + VbLf)
                     End If
                 End Try
@@ -2073,8 +2073,8 @@ Public Class UploadHandler
         _context.Response.Write("		<td valign=""top"" width=""190"" style=""padding-left: 5px; padding-right: 5px;"">")
 
         _context.Response.Write("<fieldset><LEGEND>" + effectScale + ":</LEGEND>")
-        _context.Response.Write("<input type=""text"" name=""ImgWidth"" onkeyup=""var c=document.getElementById('ImgHeight'); var kp=document.getElementById('KeepProp').checked; if(kp==true){c.value = (''+(parseInt(" & imgHeight & ") / (parseInt(" & imgWidth & ")/parseInt(this.value)))).split('.')[0]; }"" style=""text-align: right; width: 45px;"" value=""" & imgWidth & """>x")
-        _context.Response.Write("<input type=""text"" name=""ImgHeight"" onkeyup=""var c=document.getElementById('ImgWidth'); var kp=document.getElementById('KeepProp').checked; if(kp==true){c.value = (''+(parseInt(" & imgWidth & ") / (parseInt(" & imgHeight & ")/parseInt(this.value)))).split('.')[0]; }"" style=""text-align: right; width: 45px;"" value=""" & imgHeight & """>px")
+        _context.Response.Write("<input type=""text"" name=""ImgWidth"" id=""ImgWidth"" onkeyup=""var c=document.getElementById('ImgHeight'); var kp=document.getElementById('KeepProp').checked; if(kp==true){c.value = (''+(parseInt(" & imgHeight & ") / (parseInt(" & imgWidth & ")/parseInt(this.value)))).split('.')[0]; }"" style=""text-align: right; width: 45px;"" value=""" & imgWidth & """>x")
+        _context.Response.Write("<input type=""text"" name=""ImgHeight"" id=""ImgHeight"" onkeyup=""var c=document.getElementById('ImgWidth'); var kp=document.getElementById('KeepProp').checked; if(kp==true){c.value = (''+(parseInt(" & imgWidth & ") / (parseInt(" & imgHeight & ")/parseInt(this.value)))).split('.')[0]; }"" style=""text-align: right; width: 45px;"" value=""" & imgHeight & """>px")
         _context.Response.Write("<br/><input type=""checkbox"" id=""KeepProp""><label for=""KeepProp"">" + effectKeepProportions + "</label>")
         _context.Response.Write("<br/><input type=""submit"" name=""scale"" value=""" + effectScale + """>")
         _context.Response.Write("</fieldset>")
@@ -2089,13 +2089,13 @@ Public Class UploadHandler
         _context.Response.Write("</fieldset>")
 
         _context.Response.Write("<fieldset><LEGEND>" + effectCrop + ":</LEGEND>")
-        _context.Response.Write("<input type=""checkbox"" id=""DoCrop"" onclick=""document.frames[0].setCrop();""><label for=""DoCrop"">" + effectSelect + "</label>")
+        _context.Response.Write("<input type=""checkbox"" id=""DoCrop"" onclick=""window.frames[0].setCrop();""><label for=""DoCrop"">" + effectSelect + "</label>")
         _context.Response.Write("<div id=""cropsize"" style=""display: none;"">")
         _context.Response.Write("<table border=""0"" cellpadding=""0"" cellspacing=""0"">")
-        _context.Response.Write(vbLf + vbTab + "<tr><td align=""right"">" + _translator.GetString("Width") + ":</td><td><input type=""text"" name=""ImgC5"" value="""" onkeyup=""document.frames[0].updateCrop();"" style=""text-align: right; width: 45px;"">px</td></tr>")
-        _context.Response.Write(vbLf + vbTab + "<tr><td align=""right"">" + _translator.GetString("Height") + ":</td><td><input type=""text"" name=""ImgC6"" value="""" onkeyup=""document.frames[0].updateCrop();"" style=""text-align: right; width: 45px;"">px</td></tr>")
-        _context.Response.Write(vbLf + vbTab + "<tr><td align=""right"">" + _translator.GetString("Left") + ":</td><td><input type=""text"" name=""ImgC7"" value="""" onkeyup=""document.frames[0].updateCrop();"" style=""text-align: right; width: 45px;"">px</td></tr>")
-        _context.Response.Write(vbLf + vbTab + "<tr><td align=""right"">" + _translator.GetString("Top") + ":</td><td><input type=""text"" name=""ImgC8"" value="""" onkeyup=""document.frames[0].updateCrop();"" style=""text-align: right; width: 45px;"">px</td></tr></table>")
+        _context.Response.Write(vbLf + vbTab + "<tr><td align=""right"">" + _translator.GetString("Width") + ":</td><td><input type=""text"" name=""ImgC5"" value="""" onkeyup=""window.frames[0].updateCrop();"" style=""text-align: right; width: 45px;"">px</td></tr>")
+        _context.Response.Write(vbLf + vbTab + "<tr><td align=""right"">" + _translator.GetString("Height") + ":</td><td><input type=""text"" name=""ImgC6"" value="""" onkeyup=""window.frames[0].updateCrop();"" style=""text-align: right; width: 45px;"">px</td></tr>")
+        _context.Response.Write(vbLf + vbTab + "<tr><td align=""right"">" + _translator.GetString("Left") + ":</td><td><input type=""text"" name=""ImgC7"" value="""" onkeyup=""window.frames[0].updateCrop();"" style=""text-align: right; width: 45px;"">px</td></tr>")
+        _context.Response.Write(vbLf + vbTab + "<tr><td align=""right"">" + _translator.GetString("Top") + ":</td><td><input type=""text"" name=""ImgC8"" value="""" onkeyup=""window.frames[0].updateCrop();"" style=""text-align: right; width: 45px;"">px</td></tr></table>")
         _context.Response.Write("<input type=""hidden"" name=""ImgC1"" value="""" style=""text-align: right; width: 45px;"">")
         _context.Response.Write("<input type=""hidden"" name=""ImgC2"" value="""" style=""text-align: right; width: 45px;"">")
         _context.Response.Write("<input type=""hidden"" name=""ImgC3"" value="""" style=""text-align: right; width: 45px;"">")
@@ -2126,8 +2126,8 @@ Public Class UploadHandler
         _context.Response.Write("		<td colspan=""2"" valign=""bottom"" align=""right"" style=""padding-right: 5px; padding-bottom: 5px;"">")
 
         _context.Response.Write("<input type=""submit"" name=""Cancle"" value=""" + _translator.GetString("Cancel") + """ />")
-        _context.Response.Write("<input type=""submit"" name=""Save"" value=""" + effectSave + """ " + If(File.Exists(FileName.Replace("._tmp", "") + "._tmp"), "", "disabled") + " />")
-        _context.Response.Write("<input type=""submit"" name=""SaveAs"" onClick=""var obj=document.getElementById('sfn'); var val=prompt('" + effectName + ":','" + RealFilename.Replace("._tmp", "") + "'); if(val!=null){obj.value=val;}else{return false;}"" value=""" + effectSaveAs + """ /><input type=""hidden"" name=""sfn"" value="""" />")
+        _context.Response.Write("<input type=""submit"" name=""Save"" value=""" + effectSave + """ " + If(File.Exists(FileName.Replace(_tempExtension, "") + _tempExtension), "", "disabled") + " />")
+        _context.Response.Write("<input type=""submit"" name=""SaveAs"" onClick=""var obj=document.getElementById('sfn'); var val=prompt('" + effectName + ":','" + RealFilename.Replace(_tempExtension, "") + "'); if(val!=null){obj.value=val;}else{return false;}"" value=""" + effectSaveAs + """ /><input type=""hidden"" name=""sfn"" id=""sfn"" value="""" />")
 
         _context.Response.Write("</td>")
         _context.Response.Write("	</tr>" + vbLf)
@@ -2256,7 +2256,7 @@ Public Class UploadHandler
                 uploadDirectory = If((_context.Request.QueryString("dir") IsNot Nothing), _context.Request.QueryString("dir"), "/")
             Else
                 If ((_context.Request.QueryString("dir") IsNot Nothing) AndAlso (_context.Request.QueryString("dir").Length > 0)) Then
-                    Dim pathToAppend As String = (_context.Request.QueryString("dir")).Substring(1).Replace("/", "\")
+                    Dim pathToAppend As String = (_context.Request.QueryString("dir")).Substring(1).Replace("/"c, Path.DirectorySeparatorChar)
 
                     uploadDirectory = IO.Path.Combine(_uploadDirectory, pathToAppend)
                 End If

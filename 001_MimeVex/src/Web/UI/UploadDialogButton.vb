@@ -151,7 +151,7 @@ Namespace Web.UI
 
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
             If String.Empty.Equals(Me._returnFunction) Then
-                Me._link = "UploadDialog.aspx?Id=" & Me._controlToFill
+                Me._link = "UploadDialog.aspx?Id=" & Me._tb.ClientID
                 ' The box's value is read when the user clicks, so the dialog opens on whatever
                 ' the box holds at that moment.
                 Me._onClick = "var host = window.open('UploadDialog.aspx?Id=" & Me._tb.ClientID & "' + ((document.getElementById('" & Me._tb.ClientID & "').value!='') ? '&selectedfile=' + document.getElementById('" & Me._tb.ClientID & "').value : ''), 'browse', 'width=760,height=400,status=yes,resizable=yes'); host.focus();"
