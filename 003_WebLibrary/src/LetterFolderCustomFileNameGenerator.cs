@@ -31,9 +31,9 @@ namespace WebLibrary
                 string fileName = "";
                 Guid g = Guid.NewGuid();
                 // Example: a client name of "report.final.pdf" splits into three parts and only
-                // "pdf" is kept, giving "temp\" plus a new GUID plus ".pdf". A name with no dot
-                // keeps the whole name as the extension.
-                fileName = HttpContext.Current.Session["test"] + @"\" + g.ToString() +
+                // "pdf" is kept, giving the folder "temp" plus a new GUID plus ".pdf". A name with
+                // no dot keeps the whole name as the extension.
+                fileName = HttpContext.Current.Session["test"] + Path.DirectorySeparatorChar.ToString() + g.ToString() +
                     "." + StripInvalidFileNameChars(s[s.Length - 1]);
                 return fileName;
             }
