@@ -1,0 +1,232 @@
+Imports System.Drawing
+Imports System.Net
+Imports System.Text
+Imports System.Threading
+Imports System.Web
+Imports System.Web.Hosting
+Imports System.Web.UI
+Imports System.Web.UI.HtmlControls
+Imports System.Web.UI.WebControls
+Imports MimeVex.Common
+Imports MimeVex.Web.UI
+
+Namespace Upload
+
+    <Serializable()> Public Class SiteResponse
+        Public Status As Integer
+        Public Headers As New List(Of String)()
+        Public Body As Byte()
+        Public ReadOnly Property Text() As String
+            Get
+                Return Encoding.UTF8.GetString(Body)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A request with a body, a cookie and its response captured as bytes.</summary>
+    Public Class BodyWorkerRequest
+        Inherits SimpleWorkerRequest
+
+        Private ReadOnly _verb As String
+        Private ReadOnly _contentType As String
+        Private ReadOnly _body As Byte()
+        Private _read As Integer
+        Private ReadOnly _cookie As String
+        Public ReadOnly Response As New SiteResponse()
+        Private ReadOnly _out As New MemoryStream()
+        Public ReadOnly Done As New ManualResetEvent(False)
+
+        Public Sub New(page As String, query As String, verb As String, contentType As String, body As Byte(), cookie As String)
+            MyBase.New(page, query, New StringWriter())
+            _verb = verb : _contentType = contentType : _body = If(body, New Byte() {}) : _cookie = cookie
+        End Sub
+
+        Public Overrides Function GetHttpVerbName() As String
+            Return _verb
+        End Function
+
+        Public Overrides Function GetKnownRequestHeader(index As Integer) As String
+            Select Case index
+                Case HeaderContentType : Return _contentType
+                Case HeaderContentLength : Return If(_verb = "POST", _body.Length.ToString(), Nothing)
+                Case HeaderCookie : Return _cookie
+                Case HeaderHost : Return "127.0.0.1"
+            End Select
+            Return MyBase.GetKnownRequestHeader(index)
+        End Function
+
+        Public Overrides Function GetPreloadedEntityBody() As Byte()
+            Return Nothing
+        End Function
+
+        Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
+            Return False
+        End Function
+
+        Public Overrides Function ReadEntityBody(buffer As Byte(), size As Integer) As Integer
+            Dim n As Integer = Math.Min(size, _body.Length - _read)
+            Array.Copy(_body, _read, buffer, 0, n)
+            _read += n
+            Return n
+        End Function
+
+        Public Overrides Sub SendStatus(statusCode As Integer, statusDescription As String)
+            Response.Status = statusCode
+        End Sub
+
+        Public Overrides Sub SendKnownResponseHeader(index As Integer, value As String)
+            Response.Headers.Add(GetKnownResponseHeaderName(index) & ": " & value)
+        End Sub
+
+        Public Overrides Sub SendUnknownResponseHeader(name As String, value As String)
+            Response.Headers.Add(name & ": " & value)
+        End Sub
+
+        Public Overrides Sub SendResponseFromMemory(data As Byte(), length As Integer)
+            _out.Write(data, 0, length)
+        End Sub
+
+        Public Overrides Sub SendResponseFromFile(filename As String, offset As Long, length As Long)
+            Dim all As Byte() = File.ReadAllBytes(filename)
+            _out.Write(all, CInt(offset), CInt(If(length < 0, all.Length - offset, length)))
+        End Sub
+
+        Public Overrides Sub EndOfRequest()
+            Response.Body = _out.ToArray()
+            Done.Set()
+        End Sub
+    End Class
+
+    ''' <summary>Lives in the test site's application domain and runs its requests.</summary>
+    Public Class SiteHost
+        Inherits MarshalByRefObject
+
+        Public Function Run(page As String, query As String, verb As String, contentType As String, body As Byte(), cookie As String) As SiteResponse
+            Dim wr As New BodyWorkerRequest(page, query, verb, contentType, body, cookie)
+            HttpRuntime.ProcessRequest(wr)
+            wr.Done.WaitOne(30000)
+            Return wr.Response
+        End Function
+
+        Public Overrides Function InitializeLifetimeService() As Object
+            Return Nothing
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The test site (Upload/Site/web.config) in a fresh folder, with bin/ and an upload folder
+    ''' "files" holding red.png (40x30), and one session.
+    ''' </summary>
+    Public Class UploadSite
+        Public ReadOnly Root As String
+        Public ReadOnly Files As String
+        Private ReadOnly _host As SiteHost
+        Public Cookie As String
+
+        Public Sub New()
+            Dim here As String = AppDomain.CurrentDomain.BaseDirectory
+            Root = Path.Combine(Path.GetTempPath(), "mvupload-" & Guid.NewGuid().ToString("n"))
+            Directory.CreateDirectory(Path.Combine(Root, "bin"))
+            File.Copy(Path.Combine(here, "Upload", "Site", "web.config"), Path.Combine(Root, "web.config"))
+            For Each dll As String In Directory.GetFiles(here, "*.dll")
+                File.Copy(dll, Path.Combine(Root, "bin", Path.GetFileName(dll)))
+            Next
+            Files = Path.Combine(Root, "files")
+            Directory.CreateDirectory(Files)
+            _host = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", Root), SiteHost)
+        End Sub
+
+        Public Shared Function MakeImage(width As Integer, height As Integer, color As Color) As Byte()
+            Using bmp As New Bitmap(width, height)
+                Using g As Graphics = Graphics.FromImage(bmp)
+                    g.Clear(color)
+                End Using
+                Dim ms As New MemoryStream()
+                bmp.Save(ms, Imaging.ImageFormat.Png)
+                Return ms.ToArray()
+            End Using
+        End Function
+
+        ''' <summary>A GET (body Nothing) or a multipart POST; keeps the session cookie.</summary>
+        Public Function Request(page As String, query As String, Optional fields As String() = Nothing, Optional fileField As String = Nothing, Optional fileName As String = Nothing, Optional fileType As String = Nothing, Optional fileData As Byte() = Nothing) As SiteResponse
+            Dim verb As String = "GET"
+            Dim contentType As String = Nothing
+            Dim body As Byte() = Nothing
+            If fields IsNot Nothing OrElse fileField IsNot Nothing Then
+                verb = "POST"
+                Dim boundary As String = "----mv" & Guid.NewGuid().ToString("n")
+                contentType = "multipart/form-data; boundary=" & boundary
+                Dim ms As New MemoryStream()
+                Dim w = Sub(s As String)
+                            Dim b As Byte() = Encoding.UTF8.GetBytes(s)
+                            ms.Write(b, 0, b.Length)
+                        End Sub
+                If fields IsNot Nothing Then
+                    For i As Integer = 0 To fields.Length - 1 Step 2
+                        w("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fields(i) & """" & vbCrLf & vbCrLf & fields(i + 1) & vbCrLf)
+                    Next
+                End If
+                If fileField IsNot Nothing Then
+                    w("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf & "Content-Type: " & fileType & vbCrLf & vbCrLf)
+                    ms.Write(fileData, 0, fileData.Length)
+                    w(vbCrLf)
+                End If
+                w("--" & boundary & "--" & vbCrLf)
+                body = ms.ToArray()
+            End If
+            Dim r As SiteResponse = _host.Run(page, query, verb, contentType, body, Cookie)
+            File.WriteAllBytes("/tmp/x/last.html", r.Body) 'DEBUG
+            For Each h As String In r.Headers
+                If h.StartsWith("Set-Cookie: ASP.NET_SessionId=", StringComparison.OrdinalIgnoreCase) Then
+                    Cookie = h.Substring(12).Split(";"c)(0)
+                End If
+            Next
+            Return r
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A page hosting the dialog button for the text box "Picked"; the query string sets the
+    ''' button's properties by name (e.g. AllowDelete=True, MaxBytes=100).
+    ''' </summary>
+    Public Class ButtonPage
+        Inherits Page
+        Implements SessionState.IRequiresSessionState
+
+        Protected Overrides Sub OnInit(e As EventArgs)
+            MyBase.OnInit(e)
+            Dim form As New HtmlForm()
+            form.ID = "theForm"
+            Controls.Add(form)
+            Dim box As New TextBox()
+            box.ID = "Picked"
+            form.Controls.Add(box)
+            Dim button As New UploadDialogButton()
+            button.ID = "Browse"
+            button.ControlToFill = "Picked"
+            button.UploadDirectory = "~/files/"
+            For Each key As String In Request.QueryString.AllKeys
+                Dim prop = GetType(UploadDialogButton).GetProperty(key)
+                prop.SetValue(button, Convert.ChangeType(Request.QueryString(key), prop.PropertyType), Nothing)
+            Next
+            form.Controls.Add(button)
+        End Sub
+    End Class
+
+    ''' <summary>A page that lists what the upload module stored: state|client name|field|error.</summary>
+    Public Class StorePage
+        Implements IHttpHandler, SessionState.IRequiresSessionState
+
+        Public ReadOnly Property IsReusable As Boolean Implements IHttpHandler.IsReusable
+            Get
+                Return False
+            End Get
+        End Property
+
+        Public Sub ProcessRequest(context As HttpContext) Implements IHttpHandler.ProcessRequest
+            For Each f As UploadedFile In UploadModule.UploadedFiles
+                context.Response.Write(f.State.ToString() & "|" & f.ClientName & "|" & f.FieldName & "|" & If(f.Exception Is Nothing, "", f.Exception.Message) & vbLf)
+            Next
+        End Sub
+    End Class
+End Namespace
