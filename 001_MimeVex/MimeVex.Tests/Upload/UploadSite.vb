@@ -140,6 +140,7 @@ Namespace Upload
             Using bmp As New Bitmap(width, height)
                 Using g As Graphics = Graphics.FromImage(bmp)
                     g.Clear(color)
+                    g.FillRectangle(Brushes.White, width \ 2, height \ 2, 2, 2)
                 End Using
                 Dim ms As New MemoryStream()
                 bmp.Save(ms, Imaging.ImageFormat.Png)

@@ -1949,19 +1949,19 @@ Public Class UploadHandler
                     For x As Integer = 3 To imgOrig.Width - 4
                         Dim R, G, B As Integer
 
-                        R = imgOrig.GetPixel(x, y - 1).R + imgOrig.GetPixel(x, y + 1).R
+                        R = CInt(imgOrig.GetPixel(x, y - 1).R) + imgOrig.GetPixel(x, y + 1).R
                         R += imgOrig.GetPixel(x, y).R
                         R += imgOrig.GetPixel(x + 1, y).R
                         R += imgOrig.GetPixel(x - 1, y).R
                         R \= 5
 
-                        G = imgOrig.GetPixel(x, y - 1).G + imgOrig.GetPixel(x, y + 1).G
+                        G = CInt(imgOrig.GetPixel(x, y - 1).G) + imgOrig.GetPixel(x, y + 1).G
                         G += imgOrig.GetPixel(x, y).G
                         G += imgOrig.GetPixel(x + 1, y).G
                         G += imgOrig.GetPixel(x - 1, y).G
                         G \= 5
 
-                        B = imgOrig.GetPixel(x, y - 1).B + imgOrig.GetPixel(x, y + 1).B
+                        B = CInt(imgOrig.GetPixel(x, y - 1).B) + imgOrig.GetPixel(x, y + 1).B
                         B += imgOrig.GetPixel(x, y).B
                         B += imgOrig.GetPixel(x + 1, y).B
                         B += imgOrig.GetPixel(x - 1, y).B
