@@ -176,7 +176,6 @@ Namespace Upload
                 body = ms.ToArray()
             End If
             Dim r As SiteResponse = _host.Run(page, query, verb, contentType, body, Cookie)
-            File.WriteAllBytes("/tmp/x/last.html", r.Body) 'DEBUG
             For Each h As String In r.Headers
                 If h.StartsWith("Set-Cookie: ASP.NET_SessionId=", StringComparison.OrdinalIgnoreCase) Then
                     Cookie = h.Substring(12).Split(";"c)(0)
