@@ -27,7 +27,7 @@ Namespace Web.UI.DayPilot
                 ' The type argument only selects the assembly holding the embedded resource. The
                 ' resource name is the fixed prefix plus the file name, so file names must match
                 ' the embedded names exactly, including case.
-                Return Me.Page.ClientScript.GetWebResourceUrl(GetType(DayPilotBubble), "MimeVex.Web.UI.Resource.DayPilot." & file)
+                Return Me.Page.ClientScript.GetWebResourceUrl(GetType(DayPilotMenu), "MimeVex.Web.UI.Resource.DayPilot." & file)
             End If
 
             Dim path As String = ResourcesPath
@@ -62,9 +62,8 @@ Namespace Web.UI.DayPilot
             If Not Page.ClientScript.IsClientScriptIncludeRegistered("menu.js") Then
                 Page.ClientScript.RegisterClientScriptInclude("menu.js", GetResourceUrl("Menu.js"))
             End If
-            ' Registered under the DayPilotCalendar type, so any control registering the same type
-            ' and key shares a single include.
-            Page.ClientScript.RegisterClientScriptInclude(GetType(DayPilotCalendar), "common.js", GetResourceUrl("Common.js"))
+            ' Registered under the menu's type, so several menus on a page share a single include.
+            Page.ClientScript.RegisterClientScriptInclude(GetType(DayPilotMenu), "common.js", GetResourceUrl("Common.js"))
         End Sub
 
 

@@ -107,17 +107,18 @@ Namespace Web.UI.RichHelpTipControl
 		End Sub
 
 		Public Function Contains(ByVal value As Object) As Boolean Implements IList.Contains
-			Return False
+			Return _images.Contains(value)
 		End Function
 
 		Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements ICollection.CopyTo
+			_images.CopyTo(array, index)
 		End Sub
 
 		Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
 			Return New LinkEnumerator(_images)
 		End Function
 		Public Function IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
-			Return 0
+			Return _images.IndexOf(value)
 		End Function
 
 		Public Sub Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
@@ -152,6 +153,7 @@ Namespace Web.UI.RichHelpTipControl
 		End Sub
 
 		Public Sub RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
+			_images.RemoveAt(index)
 		End Sub
 
 		''' <summary>

@@ -23,7 +23,7 @@ Namespace Web.UI.RichHelpTipControl
         End Function
 
         Public Overrides Function ConvertFrom(ByVal context As ITypeDescriptorContext, ByVal culture As CultureInfo, ByVal value As Object) As Object
-            ' "Home,/default.aspx" gives Link("Home", "/default.aspx"). In "a,b,c" everything
+            ' "Home,/default.aspx" gives a link with text "Home" and URL "/default.aspx". In "a,b,c" everything
             ' after the second field is dropped. A string with no comma has no second field and
             ' throws IndexOutOfRangeException.
             If TypeOf value Is String Then
@@ -35,7 +35,7 @@ Namespace Web.UI.RichHelpTipControl
                     Return Nothing
                 End If
                 ' Return the new Link object with the properties we extracted
-                Return New Link(fields(0), fields(1))
+                Return New Link(fields(1), fields(0))
             End If
             Return MyBase.ConvertFrom(context, culture, value)
         End Function
@@ -54,14 +54,14 @@ Namespace Web.UI.RichHelpTipControl
                     Dim itm As Link = DirectCast(value, Link)
                     Dim stringType As Type = GetType([String])
                     ' Looks for a public constructor taking two Strings. The descriptor lets
-                    ' generated code call New Link(text, url).
+                    ' generated code call New Link(url, text).
                     ci = GetType(Link).GetConstructor(New Type() {stringType, stringType})
 
                     Dim Texto As [String] = itm.LinkText
                     Dim Url As [String] = itm.LinkUrl
 
                     If Not ci Is Nothing Then
-                        Return New InstanceDescriptor(ci, New Object() {Texto, Url})
+                        Return New InstanceDescriptor(ci, New Object() {Url, Texto})
                     End If
 
                 End If

@@ -34,11 +34,11 @@ Namespace Web.UI.RichHelpTipControl
         End Sub
 
         Public Function Contains(ByVal value As Object) As Boolean Implements System.Collections.IList.Contains
-            Return Nothing
+            Return _links.Contains(value)
         End Function
 
         Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements System.Collections.ICollection.CopyTo
-            Return
+            _links.CopyTo(array, index)
         End Sub
 
         Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
@@ -48,7 +48,7 @@ Namespace Web.UI.RichHelpTipControl
         End Function
 
         Public Function IndexOf(ByVal value As Object) As Integer Implements System.Collections.IList.IndexOf
-            Return Nothing
+            Return _links.IndexOf(value)
         End Function
 
         Public Sub Insert(ByVal index As Integer, ByVal value As Object) Implements System.Collections.IList.Insert
@@ -94,7 +94,7 @@ Namespace Web.UI.RichHelpTipControl
         End Sub
 
         Public Sub RemoveAt(ByVal index As Integer) Implements System.Collections.IList.RemoveAt
-            Return
+            _links.RemoveAt(index)
         End Sub
 
         Public Function SaveViewState() As Object Implements System.Web.UI.IStateManager.SaveViewState

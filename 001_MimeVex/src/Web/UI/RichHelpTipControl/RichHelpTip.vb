@@ -75,7 +75,7 @@ Namespace Web.UI.RichHelpTipControl
 
         Private _bodyStyle As Style
         Private _buttonStyle As Style
-        Private _closeButton As WebControl
+        Private _closeButton As System.Web.UI.WebControls.WebControl
         Private _closeButtonStyle As Style
         Private _helpBody As Literal
         Private _helpImage As Image
@@ -87,7 +87,7 @@ Namespace Web.UI.RichHelpTipControl
         Private _linkStyle As Style
         Private _noButton As LinkButton
         Private _responseData As HtmlInputHidden
-        Private _showHelpTip As WebControl
+        Private _showHelpTip As System.Web.UI.WebControls.WebControl
         Private _titleStyle As Style
         Private _yesButton As LinkButton
 
@@ -671,34 +671,34 @@ Namespace Web.UI.RichHelpTipControl
                     ' containers, and takes the first match.
                     Dim ctl As Control = Me.FindHelpControl(Page, ControlToHelp)
                     If Not ctl Is Nothing Then
-                        If TypeOf ctl Is WebControl Then
+                        If TypeOf ctl Is System.Web.UI.WebControls.WebControl Then
                             If AutoDisplayEnabled Then
-                                DirectCast(ctl, WebControl).Attributes.Add("onfocus", "return (" + ShowScript("focus") + ");")
+                                DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Add("onfocus", "return (" + ShowScript("focus") + ");")
                                 ' IE gets onfocusout and other browsers get onblur, both wired to
                                 ' the same closing call.
                                 If RequestBrowserType = BrowserType.IE OrElse RequestBrowserType = BrowserType.IEdownlevel Then
-                                    DirectCast(ctl, WebControl).Attributes.Add("onfocusout", "return (" + ShowScript("blur") + ");")
+                                    DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Add("onfocusout", "return (" + ShowScript("blur") + ");")
                                 Else
-                                    DirectCast(ctl, WebControl).Attributes.Add("onblur", "return (" + ShowScript("blur") + ");")
+                                    DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Add("onblur", "return (" + ShowScript("blur") + ");")
                                 End If
                             Else
                                 ' Turning a feature off also strips its handler attributes, so the
                                 ' handlers are cleared when the flag changes on a later request.
-                                DirectCast(ctl, WebControl).Attributes.Remove("onfocus")
-                                DirectCast(ctl, WebControl).Attributes.Remove("onfocusout")
-                                DirectCast(ctl, WebControl).Attributes.Remove("onblur")
+                                DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Remove("onfocus")
+                                DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Remove("onfocusout")
+                                DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Remove("onblur")
                             End If
                             If F1KeyDisplay Then
                                 ' IE has a dedicated onhelp event for F1. In other browsers,
                                 ' keyCode 112 (F1) is caught in onkeydown instead.
                                 If RequestBrowserType = BrowserType.IE OrElse RequestBrowserType = BrowserType.IEdownlevel Then
-                                    DirectCast(ctl, WebControl).Attributes.Add("onhelp", "return (" + ShowScript("show") + ");")
+                                    DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Add("onhelp", "return (" + ShowScript("show") + ");")
                                 Else
-                                    DirectCast(ctl, WebControl).Attributes.Add("onkeydown", "if (event.keyCode == 112) {return (" + ShowScript("show") + ");}")
+                                    DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Add("onkeydown", "if (event.keyCode == 112) {return (" + ShowScript("show") + ");}")
                                 End If
                             Else
-                                DirectCast(ctl, WebControl).Attributes.Remove("onhelp")
-                                DirectCast(ctl, WebControl).Attributes.Remove("onkeydown")
+                                DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Remove("onhelp")
+                                DirectCast(ctl, System.Web.UI.WebControls.WebControl).Attributes.Remove("onkeydown")
                             End If
                         ElseIf TypeOf ctl Is HtmlControl Then
                             If AutoDisplayEnabled Then
@@ -848,7 +848,7 @@ Namespace Web.UI.RichHelpTipControl
                         ' For a mouseover trigger with AutoPostBack, the form is submitted from
                         ' script only while the content element is hidden and no popup object
                         ' exists. If that lookup throws, the form is submitted anyway.
-                        _showHelpTip.Attributes.Add(DisplayEvent.ToString, "document.getElementById('" & _responseData.ClientID & "').value = 'show';try{if(document.getElementById('" & Me.ID & "_Content').style.display=='none'){if(popup==null)document.forms[0].submit()}}catch(e){document.forms[0].submit();}")
+                        _showHelpTip.Attributes.Add(DisplayEvent.ToString, "document.getElementById('" & _responseData.ClientID & "').value = 'show';try{if(document.getElementById('" & Me.ClientID & "_Content').style.display=='none'){if(popup==null)document.forms[0].submit()}}catch(e){document.forms[0].submit();}")
 
                         _showHelpTip.Attributes.Add("onclick", "return false;")
                         If MouseOutClose = True Then
@@ -1242,7 +1242,7 @@ Namespace Web.UI.RichHelpTipControl
                                 If Not _closeButton Is Nothing Then
                                     ' In Div mode, closing just hides the in-page element. Without
                                     ' AutoPostBack it returns false so the button does not submit.
-                                    _closeButton.Attributes.Add("onclick", "document.getElementById('" + Me.ID + "_Content').style.display='none';" & closeDiv)
+                                    _closeButton.Attributes.Add("onclick", "document.getElementById('" + Me.ClientID + "_Content').style.display='none';" & closeDiv)
                                 End If
                                 If FeedbackLocation <> ElementLocation.None Then
                                     _yesButton.Attributes.Add("href", "javascript:postFeedback('true','" & Me.ClientID & "');")
@@ -1288,6 +1288,7 @@ Namespace Web.UI.RichHelpTipControl
                             strBStyle.Append("overflow:auto;")
                         End If
                         writer.WriteAttribute("style", strBStyle.ToString())
+                        writer.Write(HtmlTextWriter.TagRightChar)
                         ' When HelpTipHtml is set, it replaces all built-in sections.
                         If HelpTipHtml <> String.Empty Then
                             writer.RenderBeginTag(HtmlTextWriterTag.Span)
@@ -1318,7 +1319,7 @@ Namespace Web.UI.RichHelpTipControl
                                 ' Heading tags already break the flow. Any other title tag is
                                 ' followed by a section break element.
                                 If Not TitleTag.ToString.StartsWith("H") Then
-                                    writer.RenderBeginTag(breakTag)
+                                    writer.WriteFullBeginTag(breakTag.ToString().ToLower())
                                 End If
 
                             End If
@@ -1339,7 +1340,7 @@ Namespace Web.UI.RichHelpTipControl
 
                                 _helpText.RenderControl(writer)
 
-                                writer.RenderBeginTag(breakTag)
+                                writer.WriteFullBeginTag(breakTag.ToString().ToLower())
                             End If
 
                             'Append HelpImages
@@ -1361,7 +1362,7 @@ Namespace Web.UI.RichHelpTipControl
                                 End If
                                 writer.RenderBeginTag(HtmlTextWriterTag.Img)
                                 writer.RenderEndTag()
-                                writer.RenderBeginTag(breakTag)
+                                writer.WriteFullBeginTag(breakTag.ToString().ToLower())
                             Next
 
                             'Pre render Feedback Link attributes
@@ -1414,8 +1415,8 @@ Namespace Web.UI.RichHelpTipControl
                                 End If
                             End If
                             'Render Feedback Inline
-                            If FeedbackLocation = ElementLocation.Inline Then
-                                ' Inline feedback is shifted 15% to the right. FeedbackCssStyle is
+                            If FeedbackLocation = ElementLocation.Right Then
+                                ' Feedback on the right is shifted 15% to the right. FeedbackCssStyle is
                                 ' appended after, so its declarations come later and win.
                                 Dim cssStyle1 As String = "position:relative; left:15%;"
                                 If FeedbackCssStyle <> String.Empty Then
@@ -1440,7 +1441,7 @@ Namespace Web.UI.RichHelpTipControl
                             'Render links with CssStyle set at the object. i.e not in a steadfast file
                             For Each lnk As Link In Links
                                 'builds <br/><a href="[rendered] StyleAttribute ClassAttribute>LinkText</a> 
-                                writer.RenderBeginTag(HtmlTextWriterTag.Br)
+                                writer.WriteFullBeginTag("br")
                                 ' Each link starts after a br. The target attribute takes the enum
                                 ' name, such as "_blank".
                                 writer.AddAttribute(HtmlTextWriterAttribute.Href, lnk.LinkUrl)
@@ -1470,7 +1471,7 @@ Namespace Web.UI.RichHelpTipControl
                                 writer.Write(lnk.LinkText)
                                 writer.RenderEndTag()
                             Next
-                            writer.RenderBeginTag(breakTag)
+                            writer.WriteFullBeginTag(breakTag.ToString().ToLower())
                             'Render Feedback Below
                             If FeedbackLocation = ElementLocation.Below OrElse FeedbackLocation = ElementLocation.SetInCssStyle Then
                                 ' SetInCssStyle renders the same markup as Below; its position is
@@ -1490,7 +1491,7 @@ Namespace Web.UI.RichHelpTipControl
                                 _noButton.Text = FeedbackNoResponse
                                 _noButton.RenderControl(writer)
                                 writer.RenderEndTag()
-                                writer.RenderBeginTag(breakTag)
+                                writer.WriteFullBeginTag(breakTag.ToString().ToLower())
                             End If
                         End If
                         'Render Controls if configured
@@ -1593,7 +1594,7 @@ Namespace Web.UI.RichHelpTipControl
             strBuilder.Append("showPopup('")
             strBuilder.Append(Me.ClientID)
             strBuilder.Append("','")
-            strBuilder.Append(Me.ID)
+            strBuilder.Append(Me.ClientID)
             strBuilder.Append("_Content','")
             strBuilder.Append(cssSheetPath)
             strBuilder.Append("','")

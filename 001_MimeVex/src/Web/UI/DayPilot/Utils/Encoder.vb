@@ -112,6 +112,21 @@ Public Class Encoder
     End Function
 
     ''' <summary>
+    ''' Encodes each item and joins them with "&amp;"; a Nothing item is written as "".
+    ''' </summary>
+    Public Shared Function UrlEncode(ByVal values As ArrayList) As String
+        Dim parts(values.Count - 1) As String
+        For i As Integer = 0 To values.Count - 1
+            If values(i) Is Nothing Then
+                parts(i) = ""
+            Else
+                parts(i) = UrlEncode(CStr(values(i)))
+            End If
+        Next
+        Return String.Join("&", parts)
+    End Function
+
+    ''' <summary>
     ''' Both conversions use code page 28592. Characters outside that page do not survive a round
     ''' trip.
     ''' </summary>
@@ -141,16 +156,16 @@ Public Class Encoder
             ' plus line separators, paragraph separators and surrogate halves. Characters outside
             ' the BMP are therefore lost.
             Select Case Char.GetUnicodeCategory(c)
-                Case Globalization.UnicodeCategory.Control
+                Case System.Globalization.UnicodeCategory.Control
                     Select Case AscW(c)
                         Case 9, 13, 10
                             result.Append(c)
                         Case Else
                             'nothing.. character not inserted (invalid content)
                     End Select
-                Case Globalization.UnicodeCategory.LineSeparator
-                Case Globalization.UnicodeCategory.ParagraphSeparator
-                Case Globalization.UnicodeCategory.Surrogate
+                Case System.Globalization.UnicodeCategory.LineSeparator
+                Case System.Globalization.UnicodeCategory.ParagraphSeparator
+                Case System.Globalization.UnicodeCategory.Surrogate
                     'nothing.. characters not inserted (invalid content
                 Case Else
                     ' The five markup characters become their named entities. Everything else is
