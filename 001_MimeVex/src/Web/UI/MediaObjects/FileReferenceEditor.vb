@@ -102,7 +102,7 @@ Namespace Web.UI.MediaObjects
 				Me.Close()
 			Else
 				Const msg As String = "Invalid property value. This value must be either empty, an http address, or a relative path and file."
-				MessageBox.Show(msg, "Invalid Property Value", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+				System.Windows.Forms.MessageBox.Show(msg, "Invalid Property Value", System.Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Warning)
 			End If
 		End Sub
 

@@ -905,7 +905,7 @@ Namespace Web.UI.MediaObjects
             ' recursion is one level deep.
             Select Case c_Player
             Case "Automatic"
-                returnValue = GetAutoPlayer("Ns")
+                Return GetAutoPlayer("Ns")
             Case "WMP"
                 with resultString
                     .Append(GetNsWMP_OpenTags)

@@ -329,7 +329,6 @@ Namespace Web.UI.MuddledHyperlink
             End Set
         End Property
 
-        <NonSerialized()> _
         Private _scrabmleMethod As Integer()
 
         Friend Property ScrambleMethod() As Integer()

@@ -76,12 +76,12 @@ Namespace Web.UI.Processer
             If hasCreated Then
                 If progress > MaxProgress Then
                     If Revolve Then
-                        Me.progress = progress Mod MaxProgress
+                        m_progress = progress Mod MaxProgress
                     Else
-                        Me.progress = MaxProgress
+                        m_progress = MaxProgress
                     End If
                 Else
-                    Me.progress = progress
+                    m_progress = progress
                 End If
                 Dim builderAdvance As StringBuilder = New StringBuilder(script_wp_advance)
                 builderAdvance.Replace("${id}", ClientID)
@@ -106,7 +106,7 @@ Namespace Web.UI.Processer
         ''' </summary>
         Public Overrides Sub [End](ByVal hide As Boolean)
             If hasCreated Then
-                progress = MaxProgress
+                m_progress = MaxProgress
                 Dim builderEnd As StringBuilder = New StringBuilder(script_wp_end)
                 builderEnd.Replace("${id}", ClientID)
                 builderEnd.Replace("${forward}", encodeBool(False))
@@ -128,7 +128,7 @@ Namespace Web.UI.Processer
         ''' </summary>
         Public Overrides Sub [End](ByVal forwardURL As String)
             If hasCreated Then
-                progress = MaxProgress
+                m_progress = MaxProgress
                 Dim builderEnd As StringBuilder = New StringBuilder(script_wp_end)
                 builderEnd.Replace("${id}", ClientID)
                 builderEnd.Replace("${forward}", encodeBool(True))
@@ -189,7 +189,7 @@ Namespace Web.UI.Processer
             Dim blockCount As Integer
             Dim blockLeft As Integer
             Dim blockTop As Integer
-            If Layout = Layout.LeftRight Then
+            If Layout = Layout.Horizontal Then
                 ' Integer division drops the remainder: an inner width of 196 with 10-pixel blocks
                 ' gives 19 blocks and leaves 6 pixels empty. On the cross axis the blocks are
                 ' centred.
@@ -197,7 +197,7 @@ Namespace Web.UI.Processer
                 blockTop = (innerHeight - blockHeight) \ 2
                 ' LeftRight and TopDown fill from the near edge. Other directions start at the far
                 ' edge and step backwards.
-                If Direction = Direction.LeftRight OrElse Direction = Direction.TopDown Then
+                If Direction = Direction.LeftToRight OrElse Direction = Direction.TopDown Then
                     blockLeft = 0
                 Else
                     blockLeft = innerWidth - blockWidth
@@ -205,7 +205,7 @@ Namespace Web.UI.Processer
             Else
                 blockCount = If(blockHeight = 0, 0, innerHeight \ blockHeight)
                 blockLeft = (innerWidth - blockWidth) \ 2
-                If Direction = Direction.LeftRight OrElse Direction = Direction.TopDown Then
+                If Direction = Direction.LeftToRight OrElse Direction = Direction.TopDown Then
                     blockTop = 0
                 Else
                     blockTop = innerHeight - blockHeight
@@ -239,14 +239,14 @@ Namespace Web.UI.Processer
                     ' size along the layout axis.
                     For i As Integer = 0 To blockCount - 1
                         If i > 0 Then
-                            If Layout = Layout.LeftRight Then
-                                If Direction = Direction.LeftRight OrElse Direction = Direction.TopDown Then
+                            If Layout = Layout.Horizontal Then
+                                If Direction = Direction.LeftToRight OrElse Direction = Direction.TopDown Then
                                     blockLeft += blockWidth
                                 Else
                                     blockLeft -= blockWidth
                                 End If
                             Else
-                                If Direction = Direction.LeftRight OrElse Direction = Direction.TopDown Then
+                                If Direction = Direction.LeftToRight OrElse Direction = Direction.TopDown Then
                                     blockTop += blockHeight
                                 Else
                                     blockTop -= blockHeight
@@ -300,14 +300,14 @@ Namespace Web.UI.Processer
                         Exit For
                     End If
                     If i > 0 Then
-                        If Layout = Layout.LeftRight Then
-                            If Direction = Direction.LeftRight OrElse Direction = Direction.TopDown Then
+                        If Layout = Layout.Horizontal Then
+                            If Direction = Direction.LeftToRight OrElse Direction = Direction.TopDown Then
                                 blockLeft += blockWidth
                             Else
                                 blockLeft -= blockWidth
                             End If
                         Else
-                            If Direction = Direction.LeftRight OrElse Direction = Direction.TopDown Then
+                            If Direction = Direction.LeftToRight OrElse Direction = Direction.TopDown Then
                                 blockTop += blockHeight
                             Else
                                 blockTop -= blockHeight
@@ -344,7 +344,7 @@ Namespace Web.UI.Processer
         ''' </summary>
         Public Overrides Sub Reset()
             If hasCreated Then
-                progress = 0
+                m_progress = 0
                 Dim builderReset As StringBuilder = New StringBuilder(script_wp_reset)
                 builderReset.Replace("${id}", ClientID)
                 Try

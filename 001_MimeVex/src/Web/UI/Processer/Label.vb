@@ -145,7 +145,7 @@ Partial Public Class Label
                 End If
                 Dim sb As New StringBuilder(Me.script_wl_update)
                 sb.Replace("${id}", s)
-                sb.Replace("${text}", If(text Is Nothing,"", text))
+                sb.Replace("${text}", encodeJs(text))
                 ' Write failures are swallowed, including a missing HttpContext, so a long task
                 ' calling Update keeps going.
                 Try

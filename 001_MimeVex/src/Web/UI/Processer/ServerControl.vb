@@ -150,6 +150,12 @@ Namespace Web.UI.Processer
 			End If
 		End Function
 
+		''' <summary>Escapes text for a quoted JavaScript string literal.</summary>
+		Protected Function encodeJs(ByVal text As String) As String
+			If text Is Nothing Then Return ""
+			Return text.Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace("</", "<\/")
+		End Function
+
 		''' <summary>Writes a scripting block with the common style.</summary>
 		''' <param name="writer">the HTML text writer</param>
 		''' <param name="script">the script to write</param>

@@ -80,12 +80,12 @@ Namespace Web.UI.Processer
             '
             If progress > MaxProgress Then
                 If Revolve Then
-                    Me.progress = progress Mod MaxProgress
+                    m_progress = progress Mod MaxProgress
                 Else
-                    Me.progress = MaxProgress
+                    m_progress = MaxProgress
                 End If
             Else
-                Me.progress = progress
+                m_progress = progress
             End If
             '
             'Generate script
@@ -152,7 +152,7 @@ Namespace Web.UI.Processer
             '
             'Set progress to maximum
             '
-            progress = MaxProgress
+            m_progress = MaxProgress
             '
             'Generate script
             '
@@ -186,7 +186,7 @@ Namespace Web.UI.Processer
             '
             'Set progress to maximum
             '
-            progress = MaxProgress
+            m_progress = MaxProgress
             '
             'Generate script
             '
@@ -253,14 +253,14 @@ Namespace Web.UI.Processer
                 'Fake the progress layout for Designer
                 '
                 Dim script As New StringBuilder(script_wp_create_designer)
-                progress = CInt(Fix(DEFAULT_PERCENT_DESIGNER * MaxProgress))
+                m_progress = CInt(Fix(DEFAULT_PERCENT_DESIGNER * MaxProgress))
                 Dim text As String
                 Dim percent As Integer = 25
                 If Layout = Layout.Horizontal Then
                     iw = CInt(Fix(DEFAULT_PERCENT_DESIGNER * innerWidth))
                     ih = innerHeight
                     it = 0
-                    If Direction = Direction.TopDown OrElse Direction = Direction.LeftRight Then
+                    If Direction = Direction.TopDown OrElse Direction = Direction.LeftToRight Then
                         il = 0
                     Else
                         il = innerWidth - iw
@@ -269,7 +269,7 @@ Namespace Web.UI.Processer
                     ih = CInt(Fix(DEFAULT_PERCENT_DESIGNER * innerHeight))
                     iw = innerWidth
                     il = 0
-                    If Direction = Direction.TopDown OrElse Direction = Direction.LeftRight Then
+                    If Direction = Direction.TopDown OrElse Direction = Direction.LeftToRight Then
                         it = 0
                     Else
                         it = innerHeight - ih
@@ -336,7 +336,7 @@ Namespace Web.UI.Processer
                 [lib].Replace("${textvalign}", encodeVAlign(_textVAlign))
                 [lib].Replace("${textstyle}", _textStyle)
                 [lib].Replace("${textcolor}", encodeColor(_textColor))
-                [lib].Replace("${text}", Me._text)
+                [lib].Replace("${text}", encodeJs(Me._text))
                 [lib].Replace("${revolve}", encodeBool(Revolve))
                 [lib].Replace("${maxprogress}", MaxProgress.ToString)
                 [lib].Replace("${hor}", encodeLayout(Layout))
@@ -361,7 +361,7 @@ Namespace Web.UI.Processer
             '
             'Set progress to minimum
             '
-            progress = 0
+            m_progress = 0
             '
             'Generate script
             '

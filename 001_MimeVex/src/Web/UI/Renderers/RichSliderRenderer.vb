@@ -242,7 +242,7 @@ Namespace Web.UI.Renderers
         ''' control is not Enabled.
         ''' </summary>
         Protected Overridable Sub RenderTableBegin(ByVal writer As HtmlTextWriter)
-            Dim strTableStyle As New Text.StringBuilder()
+            Dim strTableStyle As New StringBuilder()
             strTableStyle.AppendFormat("<table id='{0}_sliderTable' style='", _sliderControl.ClientID)
             For Each styleKey As String In _sliderControl.Style.Keys
                 strTableStyle.AppendFormat("{0}:{1};", styleKey, _sliderControl.Style(styleKey))
