@@ -39,19 +39,19 @@ Partial Public Class FindDialog
     Private Sub FindDialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim currFlags As System.Windows.Forms.RichTextBoxFinds = HelpViewer.SearchFlags
 
-        MatchCaseBtn.Checked = (currFlags And RichTextBoxFinds.MatchCase) > RichTextBoxFinds.None
-        WholeWordBtn.Checked = (currFlags And RichTextBoxFinds.WholeWord) > RichTextBoxFinds.None
-        SearchUpBtn.Checked = (currFlags And RichTextBoxFinds.Reverse) > RichTextBoxFinds.None
+        MatchCaseBtn.Checked = (currFlags And System.Windows.Forms.RichTextBoxFinds.MatchCase) > System.Windows.Forms.RichTextBoxFinds.None
+        WholeWordBtn.Checked = (currFlags And System.Windows.Forms.RichTextBoxFinds.WholeWord) > System.Windows.Forms.RichTextBoxFinds.None
+        SearchUpBtn.Checked = (currFlags And System.Windows.Forms.RichTextBoxFinds.Reverse) > System.Windows.Forms.RichTextBoxFinds.None
         ' This fires TextChanged, enabling Find Next when a saved search string exists.
         SearchText.Text = HelpViewer.SearchString
     End Sub
 
     Private Sub FindNextBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FindNextBtn.Click
-        Dim flags As RichTextBoxFinds = RichTextBoxFinds.None
+        Dim flags As System.Windows.Forms.RichTextBoxFinds = System.Windows.Forms.RichTextBoxFinds.None
 
-        If MatchCaseBtn.Checked Then flags = flags Or RichTextBoxFinds.MatchCase
-        If WholeWordBtn.Checked Then flags = flags Or RichTextBoxFinds.WholeWord
-        If SearchUpBtn.Checked Then flags = flags Or RichTextBoxFinds.Reverse
+        If MatchCaseBtn.Checked Then flags = flags Or System.Windows.Forms.RichTextBoxFinds.MatchCase
+        If WholeWordBtn.Checked Then flags = flags Or System.Windows.Forms.RichTextBoxFinds.WholeWord
+        If SearchUpBtn.Checked Then flags = flags Or System.Windows.Forms.RichTextBoxFinds.Reverse
 
         HelpViewer.SearchFlags = flags
         HelpViewer.SearchString = SearchText.Text

@@ -419,7 +419,7 @@ Friend Class SliderDesigner
     ''' </summary>
     Public Overrides Function GetDesignTimeHtml() As String
         Try
-            Dim designerSlider As Slider = CType(Component, Slider)
+            Dim designerSlider As RichSlider = CType(Component, RichSlider)
             Dim sb As StringBuilder = New StringBuilder()
             Dim sw As StringWriter = New StringWriter(sb)
             Dim tw As HtmlTextWriter = New HtmlTextWriter(sw)
