@@ -83,7 +83,7 @@ Public Class ExColumn
                 If Me._drawBorders Then
                     cell.Attributes.Add("style", "display:none")
                 Else
-                    cell.Attributes.Add("style", "display:none;border-style=none")
+                    cell.Attributes.Add("style", "display:none;border-style:none")
                 End If
                 If (Not (Me._backColor = "none")) Then
                     ' Attributes.Add on an existing key replaces the value, so the current style
@@ -100,7 +100,7 @@ Public Class ExColumn
                     ' Header is where the left and right borders need to be draw
                     cell.Attributes.Add("style", "display:none")
                 Else
-                    cell.Attributes.Add("style", "display:none;border-bottom-style=solid;border-left-style=none;border-right-style=none;border-top-style=none")
+                    cell.Attributes.Add("style", "display:none;border-bottom-style:solid;border-left-style:none;border-right-style:none;border-top-style:none")
                 End If
                 If (Not (Me._backColor = "none")) Then
                     cell.Attributes.Add("style", (cell.Attributes("style") & (";background-color:" & Me._backColor)))
@@ -118,7 +118,7 @@ Public Class ExColumn
                 If Me._drawBorders Then
                     cell.Attributes.Add("style", "display:none")
                 Else
-                    cell.Attributes.Add("style", "display:none;border-bottom-style=solid;border-left-style=none;border-right-style=none;border-top-style=solid")
+                    cell.Attributes.Add("style", "display:none;border-bottom-style:solid;border-left-style:none;border-right-style:none;border-top-style:solid")
                 End If
                 If (Not (Me._backColor = "none")) Then
                     cell.Attributes.Add("style", (cell.Attributes("style") & (";background-color:" & Me._backColor)))

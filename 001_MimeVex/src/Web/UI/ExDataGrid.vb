@@ -47,13 +47,10 @@ Namespace Web.UI
 
         Private Const _scriptToggle As String = "<script language=""JavaScript""> " & _
 "function ToggleExpand(idString, sender, dataGrid) { " & _
-"var innerS = document.getElementById(dataGrid); " & _
-"var oParent = innerS.firstChild; " & _
-"var oElement = oParent.firstChild; " & _
-"oParent = oElement; " & _
-"oElement = oElement.firstChild;  " & _
-"while (oParent != null) { " & _
-"while (oElement != null) { " & _
+"var rows = document.getElementById(dataGrid).rows; " & _
+"for (var i = 0; i < rows.length; i++) { " & _
+"for (var j = 0; j < rows[i].cells.length; j++) { " & _
+"var oElement = rows[i].cells[j]; " & _
 "if(oElement.id == idString) { " & _
 "if(oElement.style.display == ""none"") { " & _
 "oElement.style.display = """"; " & _
@@ -62,11 +59,6 @@ Namespace Web.UI
 " oElement.style.display = ""none""; " & _
 "} " & _
 "} " & _
-"oElement = oElement.nextSibling; " & _
-"} " & _
-"oParent = oParent.nextSibling; " & _
-"if (oParent != null) { " & _
-"oElement = oParent.firstChild; " & _
 "} " & _
 "} " & _
 "if(sender.src.toLowerCase().indexOf(""plus.gif"") > -1) { " & _
@@ -93,9 +85,8 @@ Namespace Web.UI
 "document.getElementsByName(""@ExDataGrid_ExpandedIDs_DataGrid"")[0].value.split("", ""); " & _
 "for(var index = 0; index < hiddenField.length; index++) { " & _
 "if(hiddenField[index].indexOf(""Icon"") > -1) { " & _
-"var idStringArray = hiddenField[index].split(""_ctl1_""); " & _
-"var idStringArray2 = idStringArray[1].split(""_ctl_""); " & _
-"ToggleExpand(idStringArray2[0],document.getElementById(hiddenField[index]) , """ & _
+"var group = /_ctl\d*_(.+)_ctl_Icon$/.exec(hiddenField[index])[1]; " & _
+"ToggleExpand(group,document.getElementById(hiddenField[index]) , """ & _
 "@DataGrid"")" & vbTab & "} } </script>"
 
 

@@ -406,7 +406,7 @@ Namespace Web.UI
          If Validate AndAlso ValidationExpression.Length > 0 Then
             'store the initial value and the change handler
             s.Append(vbLf & "<script language=""javascript"">" & vbLf)
-            s.Append("var MaskedTextBox_NS_" & m_tb.ClientID & "_OldVal = document.getElementById('" & JsStringEncode(m_tb.Text) & "');" & vbLf)
+            s.Append("var MaskedTextBox_NS_" & m_tb.ClientID & "_OldVal = '" & JsStringEncode(m_tb.Text) & "';" & vbLf)
             s.Append("function MaskedTextBox_NS_" & m_tb.ClientID & "_Change(e) {" & vbLf)
             s.Append(vbTab & "var val = e.target.value;" & vbLf)
             ' The expression is written as a script regex literal, so it must also be valid

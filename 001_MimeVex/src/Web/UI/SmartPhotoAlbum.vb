@@ -114,7 +114,10 @@ Public Class SmartPhotoAlbum
                 If Me.DataSource Is Nothing Then
                     ' Without a DataSource the slide data comes from the file at XmlPath,
                     ' "data.xml" by default.
-                    Me.Context.Server.Transfer(Me.XmlPath)
+                    Me.Context.Response.Clear()
+                    Me.Context.Response.ContentType = "text/xml"
+                    Me.Context.Response.WriteFile(Me.Context.Server.MapPath(Me.XmlPath))
+                    Me.Context.Response.End()
                 Else
                     Me.RenderXML()
                 End If
