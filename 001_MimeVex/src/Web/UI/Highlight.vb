@@ -56,10 +56,10 @@ Namespace Web.UI
         Catch
         End Try
 
-        ' An empty folder defaults to the application path plus /highlight/, e.g.
+        ' An empty folder defaults to the application's highlight/ folder, e.g.
         ' /shop/highlight/. The default is stored, so later renders reuse it.
         If m_sResourceFolder = "" Then
-            m_sResourceFolder = currentPage.Request.ApplicationPath + "/highlight/"
+            m_sResourceFolder = ResolveUrl("~/highlight/")
         End If
         ' sBase must end with a slash, since file names are appended directly.
         Dim sBase As String = m_sResourceFolder
@@ -86,13 +86,13 @@ Namespace Web.UI
         ' The textarea class (vb, c#, xml) selects the highlighter brush and must match the script
         ' loaded for the same Syntax.
         If Syntax = enSyntax.VB Then
-            ausgabe.Write("<span style='font-family:arial;font-size:11px;'>Page Source:</span><br><textarea style='height:100%' class='vb' name='code' id='code'>" + strTextToHighlight + "</textarea>")
+            ausgabe.Write("<span style='font-family:arial;font-size:11px;'>Page Source:</span><br><textarea style='height:100%' class='vb' name='code' id='code'>" + System.Web.HttpUtility.HtmlEncode(strTextToHighlight) + "</textarea>")
         End If
         If Syntax = enSyntax.CSharp Then
-            ausgabe.Write("<span style='font-family:arial;font-size:11px;'>Page Source:</span><br><textarea style='height:100%' class='c#' name='code' id='code'>" + strTextToHighlight + "</textarea>")
+            ausgabe.Write("<span style='font-family:arial;font-size:11px;'>Page Source:</span><br><textarea style='height:100%' class='c#' name='code' id='code'>" + System.Web.HttpUtility.HtmlEncode(strTextToHighlight) + "</textarea>")
         End If
         If Syntax = enSyntax.Xml Then
-            ausgabe.Write("<span style='font-family:arial;font-size:11px;'>Page Source:</span><br><textarea style='height:100%' class='xml' name='code' id='code'>" + strTextToHighlight + "</textarea>")
+            ausgabe.Write("<span style='font-family:arial;font-size:11px;'>Page Source:</span><br><textarea style='height:100%' class='xml' name='code' id='code'>" + System.Web.HttpUtility.HtmlEncode(strTextToHighlight) + "</textarea>")
         End If
         ausgabe.RenderEndTag()
 

@@ -143,12 +143,19 @@ Public Class SignName
 
 
                 ' Convert EMF to WMF
-                Dim henhmetafile As IntPtr = metafile.GetHenhmetafile()
-                ' Calling with a zero size and no buffer returns the byte count needed. The second
-                ' call fills the buffer.
-                Dim dwBytesRequired As UInteger = GdipEmfToWmfBits(henhmetafile, 0, Nothing, MM_ANISOTROPIC, EmfToWmfBitsFlags.EmfToWmfBitsFlagsDefault)
-                Dim wmfBuffer(dwBytesRequired - 1) As Byte
-                GdipEmfToWmfBits(henhmetafile, dwBytesRequired, wmfBuffer, MM_ANISOTROPIC, EmfToWmfBitsFlags.EmfToWmfBitsFlagsDefault)
+                Dim wmfBuffer As Byte()
+                Try
+                    Dim henhmetafile As IntPtr = metafile.GetHenhmetafile()
+                    ' Calling with a zero size and no buffer returns the byte count needed. The
+                    ' second call fills the buffer.
+                    Dim dwBytesRequired As UInteger = GdipEmfToWmfBits(henhmetafile, 0, Nothing, MM_ANISOTROPIC, EmfToWmfBitsFlags.EmfToWmfBitsFlagsDefault)
+                    ReDim wmfBuffer(dwBytesRequired - 1)
+                    GdipEmfToWmfBits(henhmetafile, dwBytesRequired, wmfBuffer, MM_ANISOTROPIC, EmfToWmfBitsFlags.EmfToWmfBitsFlagsDefault)
+                Catch ex As EntryPointNotFoundException
+                    ' libgdiplus has no EMF to WMF conversion: the same picture is written as WMF
+                    ' from the coordinates.
+                    wmfBuffer = WriteWmfFromCoordinates()
+                End Try
 
 
                 ' Each byte becomes two uppercase hex digits, so byte 10 gives "0A" and the text
@@ -177,6 +184,43 @@ Public Class SignName
         End If
 
         Return returnValue
+    End Function
+
+    ''' <summary>
+    ''' The signature as WMF records without a placeable header, as GdipEmfToWmfBits gives it: a
+    ''' white background, then a black 1-px rectangle per "x~y~w~h" entry.
+    ''' </summary>
+    Private Function WriteWmfFromCoordinates() As Byte()
+        Dim doc As New Oxage.Wmf.WmfDocument()
+        doc.Width = SignatureWidth
+        doc.Height = SignatureHeight
+        doc.AddCreateBrushIndirect(Color.White, Oxage.Wmf.BrushStyle.BS_SOLID, Oxage.Wmf.HatchStyle.HS_HORIZONTAL)
+        doc.AddCreatePenIndirect(Color.White, Oxage.Wmf.PenStyle.PS_SOLID, 1)
+        doc.AddCreatePenIndirect(Color.Black, Oxage.Wmf.PenStyle.PS_SOLID, 1)
+        doc.AddCreateBrushIndirect(Color.White, Oxage.Wmf.BrushStyle.BS_NULL, Oxage.Wmf.HatchStyle.HS_HORIZONTAL)
+        doc.AddSelectObject(0)
+        doc.AddSelectObject(1)
+        doc.AddRectangle(0, 0, SignatureWidth, SignatureHeight, 0)
+        doc.AddSelectObject(2)
+        doc.AddSelectObject(3)
+        Dim coords As String() = SignatureCoordinate.Split(":"c)
+        For j As Integer = 0 To coords.Length - 2
+            Dim xy As String() = coords(j).Split("~"c)
+            If xy.Length = 4 Then
+                doc.AddRectangle(CInt(Single.Parse(xy(0))), CInt(Single.Parse(xy(1))), CInt(Single.Parse(xy(2))), CInt(Single.Parse(xy(3))), 0)
+            End If
+        Next
+        Using ms As New IO.MemoryStream()
+            doc.Save(ms)
+            Dim bytes As Byte() = ms.ToArray()
+            ' Oxage.Wmf always writes the 22-byte placeable header (D7 CD C6 9A ...).
+            If bytes.Length > 22 AndAlso bytes(0) = &HD7 AndAlso bytes(1) = &HCD AndAlso bytes(2) = &HC6 AndAlso bytes(3) = &H9A Then
+                Dim records(bytes.Length - 23) As Byte
+                Array.Copy(bytes, 22, records, 0, records.Length)
+                Return records
+            End If
+            Return bytes
+        End Using
     End Function
 
     ''' <summary>
