@@ -62,7 +62,7 @@ Public Class ToolBarItemContentCollection
     ''' <summary>
     ''' Controls added through this collection become children of the given toolbar.
     ''' </summary>
-    Public Sub New(ByVal owner As ToolBar)
+    Public Sub New(ByVal owner As Control)
         MyBase.New(owner)
     End Sub
 
