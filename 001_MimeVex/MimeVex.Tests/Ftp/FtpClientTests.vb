@@ -302,13 +302,13 @@ Namespace FtpTests
         Public Sub TraceSwitchWritesEntriesToTheListeners()
             Dim output As New IO.StringWriter()
             Dim listener As New TextWriterTraceListener(output)
-            Trace.Listeners.Add(listener)
+            System.Diagnostics.Trace.Listeners.Add(listener)
             Try
                 Using client As FtpClient = server.Connect()
                     client.GetRemoteSystemInfo()
                 End Using
             Finally
-                Trace.Listeners.Remove(listener)
+                System.Diagnostics.Trace.Listeners.Remove(listener)
             End Try
             Dim text As String = output.ToString()
             Assert.Contains("Entering FtpClient.Connect(127.0.0.1, " & server.Port & ", user, Nothing, Nothing)", text)
