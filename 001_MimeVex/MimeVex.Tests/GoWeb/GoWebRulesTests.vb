@@ -281,6 +281,32 @@ Public Class GoWebRulesTests
         Assert.Equal(1, x.SelectNodes("//s:path", ns).Count - x.SelectNodes("//s:defs//s:path", ns).Count)
     End Sub
 
+    <Fact>
+    Public Sub PostBackEventsSelectClickAndScroll()
+        Dim doc As New GoDocument()
+        Dim a As GoNode = GoWebJobsTests.MakeNode(doc, "A", 0, 0)
+        Dim b As GoNode = GoWebJobsTests.MakeNode(doc, "B", 100, 100)
+        doc.Size = New SizeF(2000, 2000)
+        Dim view As New GoView(doc)
+        view.Width = System.Web.UI.WebControls.Unit.Pixel(300)
+        view.Height = System.Web.UI.WebControls.Unit.Pixel(200)
+        Dim clicked As GoObject = Nothing
+        AddHandler view.ObjectSingleClicked, Sub(s, e) clicked = e.GoObject
+        ' View points are offset by the 10-pixel scroll margin.
+        view.RaisePostBackEvent("e=click&x=20&y=20")
+        Assert.Same(a, view.Selection.Primary)
+        Assert.IsType(Of GoPort)(clicked)
+        ' A drag over the background selects what lies in the dragged box.
+        view.RaisePostBackEvent("e=down&x=80&y=80")
+        view.RaisePostBackEvent("e=move&x=250&y=180")
+        view.RaisePostBackEvent("e=up&x=250&y=180")
+        Assert.Equal(1, view.Selection.Count)
+        Assert.Same(b, view.Selection.Primary)
+        ' A click in the right margin scrolls right.
+        view.RaisePostBackEvent("e=click&x=295&y=100")
+        Assert.True(view.DocPosition.X > 0)
+    End Sub
+
     Private Class TippedRectangle
         Inherits GoRectangle
 

@@ -164,10 +164,6 @@ Namespace GoWeb
             Return View.PickObject(True, False, a, True) Is Nothing
         End Function
 
-        Public Overrides Sub Start()
-            DoMouseUp()
-        End Sub
-
         Public Overrides Sub DoMouseUp()
             Dim r As RectangleF = Box
             Dim evt As GoInputEventArgs = LastInput
