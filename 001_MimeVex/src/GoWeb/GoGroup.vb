@@ -35,7 +35,14 @@ Namespace GoWeb
             obj.SetParent(Me)
             myChanges += 1
             Changed(InsertedObject, 0, Nothing, NullRect, index, obj, obj.Bounds)
-            If Not Initializing AndAlso Not SuspendsUpdates Then LayoutChildren(obj)
+            If Not Initializing AndAlso Not SuspendsUpdates AndAlso Not myLayingOut Then
+                myLayingOut = True
+                Try
+                    LayoutChildren(obj)
+                Finally
+                    myLayingOut = False
+                End Try
+            End If
             InvalidBounds = True
         End Sub
 
@@ -62,6 +69,14 @@ Namespace GoWeb
             myChanges += 1
             Changed(RemovedObject, i, obj, obj.Bounds, 0, Nothing, NullRect)
             InvalidBounds = True
+            If Not Initializing AndAlso Not SuspendsUpdates AndAlso Not myLayingOut Then
+                myLayingOut = True
+                Try
+                    LayoutChildren(Nothing)
+                Finally
+                    myLayingOut = False
+                End Try
+            End If
         End Sub
 
         Public Overridable Sub Clear() Implements IGoCollection.Clear
