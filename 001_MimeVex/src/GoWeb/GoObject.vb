@@ -124,6 +124,8 @@ Namespace GoWeb
             Set(ByVal value As Boolean)
                 If value Then
                     myFlags = myFlags Or flagInvalidBounds
+                    ' a group's bounds are the union of its children's
+                    If myParent IsNot Nothing Then myParent.InvalidBounds = True
                 Else
                     myFlags = myFlags And Not flagInvalidBounds
                 End If
