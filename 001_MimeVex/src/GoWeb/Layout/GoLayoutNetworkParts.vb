@@ -246,19 +246,10 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        ''' <summary>Swaps the ends, keeping the nodes' link lists in step.</summary>
+        ''' <summary>Swaps the ends; the network keeps the nodes' link lists in step.</summary>
         Public Sub ReverseLink()
             Dim f As GoLayoutNetworkNode = myFromNode
-            Dim t As GoLayoutNetworkNode = myToNode
-            If f IsNot Nothing Then
-                f.DeleteDestinationLink(Me)
-                f.AddSourceLink(Me)
-            End If
-            If t IsNot Nothing Then
-                t.DeleteSourceLink(Me)
-                t.AddDestinationLink(Me)
-            End If
-            myFromNode = t
+            myFromNode = myToNode
             myToNode = f
         End Sub
 
