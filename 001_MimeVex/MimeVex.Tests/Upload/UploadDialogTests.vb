@@ -3,7 +3,12 @@ Imports System.Drawing
 Namespace Upload
 
     Public Class UploadSiteFixture
+        Implements IDisposable
         Public ReadOnly Site As New UploadSite()
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Directory.Delete(Site.Root, True)
+        End Sub
     End Class
 
     ''' <summary>The upload dialog (Web.UploadHandler at UploadDialog.aspx) opened by UploadDialogButton.</summary>
