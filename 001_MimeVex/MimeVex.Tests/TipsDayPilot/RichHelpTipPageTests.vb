@@ -71,13 +71,16 @@ Public Class RichHelpTipPageTests
             "document.getElementById('Tip1_Close').onclick(); state('close');" &
             "box.dispatchEvent(new KeyboardEvent('keydown', {keyCode: 112, bubbles: true, cancelable: true})); state('f1');" &
             "box.dispatchEvent(new FocusEvent('focusout', {bubbles: true})); state('blur');" &
+            "var opened = ''; window.open = function (u, n, f) { opened = f + '|'; return { document: { open: function () {}, write: function (h) { opened += h; }, close: function () {} }, focus: function () {} }; };" &
+            "div.setAttribute('type', 'Window'); document.getElementById('Tip1_show').click();" &
+            "log.push('window=' + /^resizable,scrollbars,width=100,height=100\|<html><head><title>Name help<\/title>[\s\S]*Type your full name/.test(opened) + ',' + div.style.display);" &
             "document.getElementById('Tip1_Yes').onclick();" &
             "log.push('data=' + document.getElementById('Tip1_Data').value + ',submitted=' + submitted);" &
             "document.getElementById('out').textContent = log.join(';');" &
             "</script></body>"
         Dim dom As String = TipSite.RunInChromium(html.Substring(0, html.LastIndexOf("</body>")) & script)
         Dim result As String = TipSite.Result(dom, "out")
-        Assert.Equal("show=block+popup;left=true,width=100px;close=none;f1=block+popup;blur=none;data=true,submitted=1", result)
+        Assert.Equal("show=block+popup;left=true,width=100px;close=none;f1=block+popup;blur=none;window=true,none;data=true,submitted=1", result)
 
         ' The answer the script put in the hidden field reaches the server as Response.
         Dim posted As String = Fetch("Tip.aspx", TipSite.PostBody(html, "Tip1$Data", "true"))
