@@ -47,7 +47,7 @@ Namespace WebMisc
         Protected Overrides Sub OnLoad(ByVal e As EventArgs)
             MyBase.OnLoad(e)
             Dim link As MuddledHyperlink.MuddledHyperlink = CType(FindControl("link"), MuddledHyperlink.MuddledHyperlink)
-            link.NavigateUrl = Request.QueryString("u")
+            If Not IsPostBack Then link.NavigateUrl = Request.QueryString("u")
             Dim methods As String() = Request.QueryString("m").Split(","c)
             link.ObscuringIterations = CByte(methods.Length)
             Dim steps(methods.Length - 1) As Integer

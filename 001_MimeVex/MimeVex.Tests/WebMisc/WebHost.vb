@@ -56,8 +56,8 @@ Namespace WebMisc
             Return Send(page, query, userAgent, Nothing, Nothing)
         End Function
 
-        Public Function Post(ByVal page As String, ByVal userAgent As String, ByVal form As String, ByVal cookie As String) As WebResult
-            Return Send(page, "", userAgent, form, cookie)
+        Public Function Post(ByVal page As String, ByVal query As String, ByVal userAgent As String, ByVal form As String, ByVal cookie As String) As WebResult
+            Return Send(page, query, userAgent, form, cookie)
         End Function
 
         Private Function Send(ByVal page As String, ByVal query As String, ByVal userAgent As String, ByVal form As String, ByVal cookie As String) As WebResult

@@ -383,7 +383,7 @@ Namespace Web.UI.MuddledHyperlink
                     address = MuddleFunction(iLoop).Invoke(address)
                 Next
 
-                code &= "'" & address & "'"
+                code &= "'" & address.Replace("\", "\\").Replace("'", "\'") & "'"
                 For iLoop As Integer = 0 To _obscuringIterations - 1
                     code &= ")"
                 Next
