@@ -30,12 +30,12 @@ Namespace Web.UI.SkinManager
         ''' text throws.
         ''' </summary>
         Public Sub FromXml(ByVal node As XmlNode)
-            If Not node.Attributes.Item("url") Is Nothing Then
+            If Not node.Attributes("url") Is Nothing Then
                 Url = node.Attributes("url").Value
             End If
 
-            If node.Attributes.Item("width") IsNot Nothing Then Width = New Unit(node.Attributes("width").Value)
-            If node.Attributes.Item("height") IsNot Nothing Then Height = New Unit(node.Attributes("height").Value)
+            If node.Attributes("width") IsNot Nothing Then Width = New Unit(node.Attributes("width").Value)
+            If node.Attributes("height") IsNot Nothing Then Height = New Unit(node.Attributes("height").Value)
         End Sub
 
         <XmlElement("height")> _
