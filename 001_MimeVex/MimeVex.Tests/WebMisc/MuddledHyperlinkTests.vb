@@ -47,3 +47,25 @@ Namespace WebMisc
         End Sub
     End Class
 End Namespace
+
+Namespace WebMisc
+
+    ''' <summary>Sets the link from the query: u (address), m (scramblers, comma separated).</summary>
+    Public Class LinkPage
+        Inherits System.Web.UI.Page
+
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+            MyBase.OnLoad(e)
+            Dim link As Web.UI.MuddledHyperlink.MuddledHyperlink = CType(FindControl("link"), Web.UI.MuddledHyperlink.MuddledHyperlink)
+            If Not IsPostBack Then link.NavigateUrl = Request.QueryString("u")
+            Dim methods As String() = Request.QueryString("m").Split(","c)
+            link.ObscuringIterations = CByte(methods.Length)
+            Dim steps(methods.Length - 1) As Integer
+            For i As Integer = 0 To methods.Length - 1
+                steps(i) = Integer.Parse(methods(i))
+            Next
+            GetType(Web.UI.MuddledHyperlink.MuddledHyperlink).GetProperty("ScrambleMethod", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(link, steps, Nothing)
+        End Sub
+    End Class
+
+End Namespace

@@ -150,3 +150,23 @@ Namespace WebMisc
         End Sub
     End Class
 End Namespace
+
+Namespace WebMisc
+
+    ''' <summary>Sets the player from the query: type, version, url, text.</summary>
+    Public Class PlayerPage
+        Inherits System.Web.UI.Page
+
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+            MyBase.OnLoad(e)
+            Dim p As Web.UI.MediaObjects.WebPlayer = CType(FindControl("player"), Web.UI.MediaObjects.WebPlayer)
+            p.MediaUrl = Request.QueryString("url")
+            p.PlayerType = CType([Enum].Parse(GetType(Web.UI.MediaObjects.WebPlayer.TypeOfPlayer), Request.QueryString("type")), Web.UI.MediaObjects.WebPlayer.TypeOfPlayer)
+            If Request.QueryString("version") IsNot Nothing Then
+                p.PlayerVersion = CType([Enum].Parse(GetType(Web.UI.MediaObjects.WebPlayer.VersionOfAutoPlayer), Request.QueryString("version")), Web.UI.MediaObjects.WebPlayer.VersionOfAutoPlayer)
+            End If
+            If Request.QueryString("text") IsNot Nothing Then p.DisplayText = Request.QueryString("text")
+        End Sub
+    End Class
+
+End Namespace
