@@ -359,7 +359,8 @@ Namespace Web.UI
             Dim xsdstrm As Stream = Nothing
 
             ' With no resolver, DTDs and other external resources referenced by the theme file are
-            ' not fetched on either parse below.
+            ' not fetched when it is loaded below. The validating pass keeps the readers' resolvers:
+            ' without one it takes no schema from its collection and reports every element.
             x.XmlResolver = Nothing
 
             Dim themeFile As String
@@ -384,9 +385,7 @@ Namespace Web.UI
                 osc.Add(Nothing, xr)
 
                 xr2 = New XmlTextReader(themeFile)
-                xr2.XmlResolver = Nothing
                 xvr = New XmlValidatingReader(xr2)
-                xvr.XmlResolver = Nothing
                 xvr.ValidationType = ValidationType.Schema
                 xvr.Schemas.Add(osc)
 

@@ -1,0 +1,188 @@
+Imports System.Collections.Specialized
+Imports System.Text.RegularExpressions
+Imports System.Web
+Imports System.Web.Hosting
+
+''' <summary>
+''' One response of the in-process host: status, headers and the body's bytes.
+''' </summary>
+<Serializable>
+Public Class HostResponse
+    Public Status As Integer = 200
+    Public Headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Public Body As Byte() = New Byte() {}
+
+    Public ReadOnly Property Text() As String
+        Get
+            Return System.Text.Encoding.UTF8.GetString(Body)
+        End Get
+    End Property
+End Class
+
+''' <summary>
+''' A SimpleWorkerRequest that also carries a POST body, a User-Agent and a cookie, and keeps the
+''' response's status, headers and bytes.
+''' </summary>
+Public Class TestWorkerRequest
+    Inherits SimpleWorkerRequest
+
+    Private ReadOnly _body As Byte()
+    Private ReadOnly _userAgent As String
+    Private ReadOnly _cookie As String
+    Private ReadOnly _out As New MemoryStream
+    Public ReadOnly Response As New HostResponse
+
+    Public Sub New(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String)
+        MyBase.New(page, query, TextWriter.Null)
+        If body IsNot Nothing Then _body = System.Text.Encoding.UTF8.GetBytes(body)
+        _userAgent = userAgent
+        _cookie = cookie
+    End Sub
+
+    Public Overrides Function GetHttpVerbName() As String
+        Return If(_body Is Nothing, "GET", "POST")
+    End Function
+
+    Public Overrides Function GetPreloadedEntityBody() As Byte()
+        Return _body
+    End Function
+
+    Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
+        Return True
+    End Function
+
+    Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
+        Select Case index
+            Case HeaderContentType
+                If _body IsNot Nothing Then Return "application/x-www-form-urlencoded"
+            Case HeaderContentLength
+                If _body IsNot Nothing Then Return CStr(_body.Length)
+            Case HeaderUserAgent
+                Return _userAgent
+            Case HeaderCookie
+                Return _cookie
+        End Select
+        Return MyBase.GetKnownRequestHeader(index)
+    End Function
+
+    Public Overrides Sub SendStatus(ByVal statusCode As Integer, ByVal statusDescription As String)
+        Response.Status = statusCode
+    End Sub
+
+    Public Overrides Sub SendKnownResponseHeader(ByVal index As Integer, ByVal value As String)
+        Response.Headers(GetKnownResponseHeaderName(index)) = value
+    End Sub
+
+    Public Overrides Sub SendUnknownResponseHeader(ByVal name As String, ByVal value As String)
+        Response.Headers(name) = value
+    End Sub
+
+    Public Overrides Sub SendResponseFromMemory(ByVal data As Byte(), ByVal length As Integer)
+        _out.Write(data, 0, length)
+    End Sub
+
+    Public Overrides Sub SendResponseFromFile(ByVal filename As String, ByVal offset As Long, ByVal length As Long)
+        Dim bytes As Byte() = File.ReadAllBytes(filename)
+        _out.Write(bytes, CInt(offset), CInt(If(length < 0, bytes.Length - offset, length)))
+    End Sub
+
+    Public Overrides Sub EndOfRequest()
+        Response.Body = _out.ToArray()
+        MyBase.EndOfRequest()
+    End Sub
+End Class
+
+''' <summary>
+''' Lives in the hosted application's domain and runs one request there.
+''' </summary>
+Public Class PageHost
+    Inherits MarshalByRefObject
+
+    Public Function Run(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String) As HostResponse
+        Dim wr As New TestWorkerRequest(page, query, body, userAgent, cookie)
+        HttpRuntime.ProcessRequest(wr)
+        ' ProcessRequest may return before EndOfRequest on some paths.
+        If wr.Response.Body.Length = 0 Then wr.EndOfRequest()
+        Return wr.Response
+    End Function
+
+    Public Overrides Function InitializeLifetimeService() As Object
+        Return Nothing
+    End Function
+End Class
+
+''' <summary>
+''' Lays out a site for the test pages (ControlsSite, plus the app-side files the 002_Demos site
+''' ships and bin/ with this build's DLLs) in a temporary folder and hosts it at "/".
+''' </summary>
+Public Class ControlsSiteFixture
+    Implements IDisposable
+
+    Public Const Chrome As String = "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0 Safari/537.36"
+    Public ReadOnly Folder As String
+    Private ReadOnly _host As PageHost
+    Public Cookie As String
+
+    Public Sub New()
+        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not Directory.Exists(Path.Combine(root, "002_Demos"))
+            root = Path.GetDirectoryName(root.TrimEnd("/"c))
+        End While
+        Folder = Path.Combine(Path.GetTempPath(), "mv-controls-" & Guid.NewGuid().ToString("N"))
+        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests/WebUI/ControlsSite"), Folder)
+        Dim site As String = Path.Combine(root, "002_Demos/src")
+        For Each d As String In New String() {"highlight", "images", "JS"}
+            CopyTree(Path.Combine(site, d), Path.Combine(Folder, d))
+        Next
+        File.Copy(Path.Combine(site, "MBThemes.xml"), Path.Combine(Folder, "MBThemes.xml"))
+        Directory.CreateDirectory(Path.Combine(Folder, "bin"))
+        For Each dll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
+            File.Copy(dll, Path.Combine(Folder, "bin", Path.GetFileName(dll)))
+        Next
+        _host = CType(ApplicationHost.CreateApplicationHost(GetType(PageHost), "/", Folder), PageHost)
+    End Sub
+
+    Private Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
+        Directory.CreateDirectory([to])
+        For Each f As String In Directory.GetFiles(from)
+            File.Copy(f, Path.Combine([to], Path.GetFileName(f)))
+        Next
+        For Each d As String In Directory.GetDirectories(from)
+            CopyTree(d, Path.Combine([to], Path.GetFileName(d)))
+        Next
+    End Sub
+
+    Public Function Request(ByVal page As String, Optional ByVal query As String = "", Optional ByVal body As String = Nothing, Optional ByVal userAgent As String = Chrome) As HostResponse
+        Dim r As HostResponse = _host.Run(page, query, body, userAgent, Cookie)
+        Return r
+    End Function
+
+    Public Function [Get](ByVal page As String, Optional ByVal query As String = "", Optional ByVal userAgent As String = Chrome) As String
+        Return Request(page, query, Nothing, userAgent).Text
+    End Function
+
+    ''' <summary>
+    ''' Posts the page back as a browser would: its hidden fields, then the given fields.
+    ''' </summary>
+    Public Function PostBack(ByVal page As String, ByVal html As String, ByVal fields As NameValueCollection, Optional ByVal userAgent As String = Chrome) As String
+        Dim form As New NameValueCollection
+        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
+            form(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For Each k As String In fields.AllKeys
+            form(k) = fields(k)
+        Next
+        Dim parts As New List(Of String)
+        For Each k As String In form.AllKeys
+            parts.Add(HttpUtility.UrlEncode(k) & "=" & HttpUtility.UrlEncode(form(k)))
+        Next
+        Return Request(page, "", String.Join("&", parts), userAgent).Text
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(Folder, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class
