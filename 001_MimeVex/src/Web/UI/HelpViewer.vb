@@ -19,6 +19,7 @@ Friend Class HelpViewer
     Public Sub New(ByVal topicName As String)
         MyBase.New()
         TopicText = New System.Windows.Forms.RichTextBox
+        TopicText.Name = "TopicText"
         TopicText.Dock = System.Windows.Forms.DockStyle.Fill
         TopicText.ReadOnly = True
         TopicText.HideSelection = False
@@ -86,8 +87,6 @@ Friend Class HelpViewer
         End If
         If found >= 0 Then
             TopicText.Select(found, SearchString.Length)
-        Else
-            System.Media.SystemSounds.Beep.Play()
         End If
     End Sub
 
