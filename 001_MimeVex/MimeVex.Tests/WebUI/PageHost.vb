@@ -1,4 +1,5 @@
 Imports System.Collections.Specialized
+Imports System.Diagnostics
 Imports System.Text.RegularExpressions
 Imports System.Web
 Imports System.Web.Hosting
@@ -177,6 +178,26 @@ Public Class ControlsSiteFixture
             parts.Add(HttpUtility.UrlEncode(k) & "=" & HttpUtility.UrlEncode(form(k)))
         Next
         Return Request(page, "", String.Join("&", parts), userAgent).Text
+    End Function
+
+    ''' <summary>
+    ''' Renders the page here, then opens it from the site folder in headless Chromium with the
+    ''' given script run after load; what the script leaves in &lt;pre id="out"&gt; comes back.
+    ''' </summary>
+    Public Function Browse(ByVal page As String, ByVal script As String) As String
+        Dim html As String = [Get](page).Replace("'/highlight/", "'highlight/")
+        Dim file As String = Path.Combine(Folder, Path.GetFileNameWithoutExtension(page) & "-client.html")
+        IO.File.WriteAllText(file, html & "<pre id=""out""></pre><script>window.addEventListener('load', function () { setTimeout(function () { var out = document.getElementById('out'); " & script & " }, 0); });</script>")
+        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --allow-file-access-from-files --virtual-time-budget=3000 --dump-dom file://" & file)
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        Using p As Process = Process.Start(info)
+            p.StandardError.ReadToEndAsync()
+            Dim dom As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return HttpUtility.HtmlDecode(Regex.Match(dom, "<pre id=""out"">([\s\S]*?)</pre>").Groups(1).Value)
+        End Using
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
