@@ -1,3 +1,5 @@
+Imports System.Text.RegularExpressions
+
 ''' <summary>
 ''' The controls' client scripts in headless Chromium (Debian chromium) on pages rendered by the
 ''' in-process host: each script drives the page and leaves its findings in &lt;pre id="out"&gt;.
@@ -56,5 +58,32 @@ Public Class ClientTests
     Public Sub HighlightTurnsTheTextareaIntoHighlightedCode()
         Assert.Equal("0|language-vbnet hljs|true|Module M", _site.Browse("Highlight.aspx", _
             "var code = document.querySelector('pre code'); out.textContent = document.getElementsByTagName('textarea').length + '|' + code.className + '|' + (code.querySelectorAll('span').length > 0) + '|' + code.textContent.split('\n')[0];"))
+    End Sub
+End Class
+
+''' <summary>
+''' The album's player in the iframe page, served over HTTP on 127.0.0.1 so that it can call back
+''' to its page for its config, slide XML and photos.
+''' </summary>
+Public Class AlbumClientTests
+    Implements IClassFixture(Of ControlsSiteFixture)
+
+    Private ReadOnly _site As ControlsSiteFixture
+
+    Public Sub New(ByVal site As ControlsSiteFixture)
+        _site = site
+    End Sub
+
+    <Fact>
+    Public Sub PlayerLoadsTheSlidesAndShowsTheFirst()
+        _site.Serve(18471)
+        Dim dom As String = _site.Chromium("http://127.0.0.1:18471/Album.aspx?A1Iframe=true")
+        Assert.Contains("<div id=""spaSplash"" style=""display: none;"">", dom)
+        Assert.Contains("<div id=""spaPlayer"" style="""">", dom)
+        Assert.Contains("<img id=""spaBig"" alt="""" src=""http://127.0.0.1:18471/Album.aspx?A1Iframe=true&amp;A1data=true&amp;A1ShowPhoto=true&amp;A1PhotoID=1"">", dom)
+        Assert.Contains("<span id=""spaCounter"">1 of 2</span>", dom)
+        Assert.Contains("<div id=""spaDetails"">Sea &amp; sky</div>", dom)
+        Assert.Equal(2, Regex.Matches(dom, "<img height=""60""").Count)
+        Assert.Contains("<input type=""button"" id=""spaNext"" value=""Next &gt;"">", dom)
     End Sub
 End Class

@@ -30,11 +30,13 @@ Public Class TestWorkerRequest
     Private ReadOnly _body As Byte()
     Private ReadOnly _userAgent As String
     Private ReadOnly _cookie As String
+    Private ReadOnly _port As Integer
     Private ReadOnly _out As New MemoryStream
     Public ReadOnly Response As New HostResponse
 
-    Public Sub New(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String)
+    Public Sub New(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer)
         MyBase.New(page, query, TextWriter.Null)
+        _port = port
         If body IsNot Nothing Then _body = System.Text.Encoding.UTF8.GetBytes(body)
         _userAgent = userAgent
         _cookie = cookie
@@ -46,6 +48,10 @@ Public Class TestWorkerRequest
 
     Public Overrides Function GetPreloadedEntityBody() As Byte()
         Return _body
+    End Function
+
+    Public Overrides Function GetLocalPort() As Integer
+        Return _port
     End Function
 
     Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
@@ -99,8 +105,8 @@ End Class
 Public Class PageHost
     Inherits MarshalByRefObject
 
-    Public Function Run(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String) As HostResponse
-        Dim wr As New TestWorkerRequest(page, query, body, userAgent, cookie)
+    Public Function Run(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer) As HostResponse
+        Dim wr As New TestWorkerRequest(page, query, body, userAgent, cookie, port)
         HttpRuntime.ProcessRequest(wr)
         ' ProcessRequest may return before EndOfRequest on some paths.
         If wr.Response.Body.Length = 0 Then wr.EndOfRequest()
@@ -153,9 +159,8 @@ Public Class ControlsSiteFixture
         Next
     End Sub
 
-    Public Function Request(ByVal page As String, Optional ByVal query As String = "", Optional ByVal body As String = Nothing, Optional ByVal userAgent As String = Chrome) As HostResponse
-        Dim r As HostResponse = _host.Run(page, query, body, userAgent, Cookie)
-        Return r
+    Public Function Request(ByVal page As String, Optional ByVal query As String = "", Optional ByVal body As String = Nothing, Optional ByVal userAgent As String = Chrome, Optional ByVal port As Integer = 80) As HostResponse
+        Return _host.Run(page, query, body, userAgent, Cookie, port)
     End Function
 
     Public Function [Get](ByVal page As String, Optional ByVal query As String = "", Optional ByVal userAgent As String = Chrome) As String
@@ -188,7 +193,14 @@ Public Class ControlsSiteFixture
         Dim html As String = [Get](page).Replace("'/highlight/", "'highlight/")
         Dim file As String = Path.Combine(Folder, Path.GetFileNameWithoutExtension(page) & "-client.html")
         IO.File.WriteAllText(file, html & "<pre id=""out""></pre><script>window.addEventListener('load', function () { setTimeout(function () { var out = document.getElementById('out'); " & script & " }, 0); });</script>")
-        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --allow-file-access-from-files --virtual-time-budget=3000 --dump-dom file://" & file)
+        Return HttpUtility.HtmlDecode(Regex.Match(Chromium("file://" & file), "<pre id=""out"">([\s\S]*?)</pre>").Groups(1).Value)
+    End Function
+
+    ''' <summary>
+    ''' The DOM of the URL after its scripts ran (in virtual time).
+    ''' </summary>
+    Public Function Chromium(ByVal url As String) As String
+        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --allow-file-access-from-files --virtual-time-budget=3000 --dump-dom " & url)
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
         info.RedirectStandardError = True
@@ -196,11 +208,39 @@ Public Class ControlsSiteFixture
             p.StandardError.ReadToEndAsync()
             Dim dom As String = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
-            Return HttpUtility.HtmlDecode(Regex.Match(dom, "<pre id=""out"">([\s\S]*?)</pre>").Groups(1).Value)
+            Return dom
         End Using
     End Function
 
+    ''' <summary>
+    ''' Serves GET requests for the hosted pages over HTTP on 127.0.0.1:port until Dispose, for
+    ''' client scripts that call back to their page.
+    ''' </summary>
+    Public Sub Serve(ByVal port As Integer)
+        _listener = New System.Net.HttpListener()
+        _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        _listener.Start()
+        Dim t As New Threading.Thread(Sub()
+                                          While _listener.IsListening
+                                              Try
+                                                  Dim c As System.Net.HttpListenerContext = _listener.GetContext()
+                                                  Dim r As HostResponse = Request(c.Request.Url.AbsolutePath.TrimStart("/"c), c.Request.Url.Query.TrimStart("?"c), Nothing, Chrome, port)
+                                                  c.Response.StatusCode = r.Status
+                                                  If r.Headers.ContainsKey("Content-Type") Then c.Response.ContentType = r.Headers("Content-Type")
+                                                  c.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
+                                                  c.Response.Close()
+                                              Catch ex As Exception
+                                              End Try
+                                          End While
+                                      End Sub)
+        t.IsBackground = True
+        t.Start()
+    End Sub
+
+    Private _listener As System.Net.HttpListener
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        If _listener IsNot Nothing Then _listener.Close()
         Try
             Directory.Delete(Folder, True)
         Catch ex As IOException
