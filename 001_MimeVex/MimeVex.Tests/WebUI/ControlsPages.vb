@@ -92,7 +92,13 @@ Public Class SignPage
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
-        If IsPostBack Then Log.Text = "Hex=" & S1.signatureHex & ";"
+        If IsPostBack Then
+            Log.Text = "Hex=" & S1.signatureHex & ";"
+            ' What an application keeps for DisplayImage.aspx, which the View mode shows.
+            Session("SignatureCoordinate") = S1.SignatureCoordinate
+            Session("SignatureSize") = New Drawing.Size(S1.SignatureWidth, S1.SignatureHeight)
+            S1.DisplayMode = SignName.DisplayModeEnum.View
+        End If
     End Sub
 End Class
 

@@ -110,7 +110,9 @@ Public Class ControlsTests
         Assert.Contains("<div id=""Canvas"" style=""background-color: white; width: 100px; height: 40px""></div>", html)
         Assert.Contains("src='./JS/SignatureCapture.js'", html)
         Assert.Contains(" load('txtCoords');}", html)
-        Dim hex As String = Regex.Match(LogOf(_site.PostBack("Sign.aspx", html, Fields("txtCoords", "3~4~1~1:10~12~1~1:bad:"))), "Hex=(\w*);").Groups(1).Value
+        _site.Cookie = Nothing
+        Dim back As HostResponse = _site.Request("Sign.aspx", "", _site.FormOf(html, Fields("txtCoords", "3~4~1~1:10~12~1~1:bad:")))
+        Dim hex As String = Regex.Match(LogOf(back.Text), "Hex=(\w*);").Groups(1).Value
         Dim wmf As Byte() = New Byte(hex.Length \ 2 - 1) {}
         For i As Integer = 0 To wmf.Length - 1
             wmf(i) = Convert.ToByte(hex.Substring(i * 2, 2), 16)
@@ -131,6 +133,15 @@ Public Class ControlsTests
             at += words * 2
         End While
         Assert.Equal(New String() {"0,0,100,40", "3,4,4,5", "10,12,11,13"}, rects.ToArray())
+        ' View mode shows DisplayImage.aspx, which draws the strokes the page kept in the session.
+        Assert.Contains("<img src ='DisplayImage.aspx' width=100 height=40 />", back.Text)
+        _site.Cookie = back.Headers("Set-Cookie").Split(";"c)(0)
+        Using png As New Drawing.Bitmap(New MemoryStream(_site.Request("DisplayImage.aspx").Body))
+            Assert.Equal(New Drawing.Size(100, 40), png.Size)
+            Assert.Equal(Drawing.Color.Black.ToArgb(), png.GetPixel(10, 12).ToArgb())
+            Assert.Equal(Drawing.Color.White.ToArgb(), png.GetPixel(11, 12).ToArgb())
+        End Using
+        _site.Cookie = Nothing
     End Sub
 
     <Fact>

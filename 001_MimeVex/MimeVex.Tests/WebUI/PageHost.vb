@@ -141,7 +141,9 @@ Public Class ControlsSiteFixture
         For Each d As String In New String() {"highlight", "images", "JS"}
             CopyTree(Path.Combine(site, d), Path.Combine(Folder, d))
         Next
-        File.Copy(Path.Combine(site, "MBThemes.xml"), Path.Combine(Folder, "MBThemes.xml"))
+        For Each f As String In New String() {"MBThemes.xml", "DisplayImage.aspx"}
+            File.Copy(Path.Combine(site, f), Path.Combine(Folder, f))
+        Next
         Directory.CreateDirectory(Path.Combine(Folder, "bin"))
         For Each dll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
             File.Copy(dll, Path.Combine(Folder, "bin", Path.GetFileName(dll)))
@@ -168,9 +170,16 @@ Public Class ControlsSiteFixture
     End Function
 
     ''' <summary>
-    ''' Posts the page back as a browser would: its hidden fields, then the given fields.
+    ''' Posts the page back as a browser would.
     ''' </summary>
     Public Function PostBack(ByVal page As String, ByVal html As String, ByVal fields As NameValueCollection, Optional ByVal userAgent As String = Chrome) As String
+        Return Request(page, "", FormOf(html, fields), userAgent).Text
+    End Function
+
+    ''' <summary>
+    ''' The urlencoded form a browser posts back: the page's hidden fields, then the given fields.
+    ''' </summary>
+    Public Function FormOf(ByVal html As String, ByVal fields As NameValueCollection) As String
         Dim form As New NameValueCollection
         For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
             form(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
@@ -182,7 +191,7 @@ Public Class ControlsSiteFixture
         For Each k As String In form.AllKeys
             parts.Add(HttpUtility.UrlEncode(k) & "=" & HttpUtility.UrlEncode(form(k)))
         Next
-        Return Request(page, "", String.Join("&", parts), userAgent).Text
+        Return String.Join("&", parts)
     End Function
 
     ''' <summary>
