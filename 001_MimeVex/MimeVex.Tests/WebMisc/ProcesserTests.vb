@@ -16,6 +16,7 @@ Namespace WebMisc
             ' The bar markup goes out before the first call, each call in its own flush.
             Assert.True(r.Chunks.Count >= 8, String.Join("|", r.Chunks))
             Assert.Contains("id=""bar_fill""", r.Chunks(0) & r.Chunks(1))
+            Assert.True(html.IndexOf("<html>") < html.IndexOf("bar_fill"))
             Assert.Contains("wp_bar.start(100,2);", html)
             Assert.Contains("wp_bar.set(40);", html)
             Assert.Contains("wp_bar.set(41);", html)

@@ -283,6 +283,8 @@ Namespace Web.UI.Processer
 
                     ' Buffering is switched off before the bar is written so that it shows while
                     ' the request is still running. hasCreated is set only after the write.
+                    ' The page's buffered markup goes out first: Mono sends unbuffered writes ahead of it.
+                    HttpContext.Current.Response.Flush()
                     HttpContext.Current.Response.Buffer = False
                     writer.Write(builderCreate.ToString)
                     writeScript(writer, builderLib.ToString)

@@ -113,6 +113,8 @@ Partial Public Class Label
 					' Unbuffered output sends the create script, and every later Update, to the
 					' browser while the long task still runs. With buffering on, all text would
 					' arrive at the end.
+					' The page's buffered markup goes out first: Mono sends unbuffered writes ahead of it.
+					HttpContext.Current.Response.Flush()
 					HttpContext.Current.Response.Buffer = false
 					
 					writer.Write(sb.ToString)

@@ -342,6 +342,8 @@ Namespace Web.UI.Processer
                 [lib].Replace("${hor}", encodeLayout(Layout))
                 [lib].Replace("${l2r}", encodeDirection(Direction))
                 [lib].Replace("${b2t}", encodeDirection(Direction))
+                ' The page's buffered markup goes out first: Mono sends unbuffered writes ahead of it.
+                HttpContext.Current.Response.Flush()
                 HttpContext.Current.Response.Buffer = False
                 writer.Write(create.ToString)
                 writeScript(writer, [lib].ToString)
