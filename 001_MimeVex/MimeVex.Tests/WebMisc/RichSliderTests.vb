@@ -86,5 +86,28 @@ Namespace WebMisc
                 "console.log(out.join('|'));"
             Assert.Equal("50px|-8px|visible|7.5|7.5|null|150px|slider|0.0", NodeJs.Run(js))
         End Sub
+        <Fact> Public Sub ThumbDragsInChromium()
+            ' The rendered page in headless Chromium: the thumb shows, a drag to three quarters of
+            ' the track gives 7.5 in the input and the label, and the postback call runs.
+            Dim html As String = _site.Modern.Get("Slider.aspx", "", WebHost.Chrome).Text
+            Dim driver As String = "<div id=""out""></div><script>window.addEventListener('load',function(){setTimeout(function(){" & _
+                "var d=document,t=d.getElementById('slider_slider'),tr=d.getElementById('slider_div').getBoundingClientRect(),o=[t.style.visibility];" & _
+                "window.__doPostBack=function(a){o.push('post:'+a);};" & _
+                "t.dispatchEvent(new MouseEvent('mousedown',{bubbles:true,clientX:t.getBoundingClientRect().left+2,clientY:tr.top}));" & _
+                "d.dispatchEvent(new MouseEvent('mousemove',{bubbles:true,clientX:tr.left+0.75*tr.width,clientY:tr.top}));" & _
+                "d.dispatchEvent(new MouseEvent('mouseup',{bubbles:true}));" & _
+                "o.push(d.getElementById('slider').value,d.getElementById('slider_label').innerHTML);" & _
+                "d.getElementById('out').textContent=o.join('|');},0);});</script></body>"
+            Dim file As String = Path.Combine(Path.GetTempPath(), "mv-slider-" & Guid.NewGuid().ToString("N") & ".html")
+            System.IO.File.WriteAllText(file, html.Replace("</body>", driver))
+            Dim psi As New Diagnostics.ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --virtual-time-budget=2000 --dump-dom file://" & file) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+            Dim dom As String
+            Using p As Diagnostics.Process = Diagnostics.Process.Start(psi)
+                p.BeginErrorReadLine()
+                dom = p.StandardOutput.ReadToEnd()
+                p.WaitForExit(60000)
+            End Using
+            Assert.Equal("visible|post:slider|7.5|7.5", Regex.Match(dom, "<div id=""out"">([^<]*)</div>").Groups(1).Value)
+        End Sub
     End Class
 End Namespace
