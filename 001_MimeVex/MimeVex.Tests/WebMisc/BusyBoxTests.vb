@@ -105,7 +105,8 @@ Namespace WebMisc
                 "MimeVex.Web.UI.Processer.ImageBlockProgressor.resources", "MimeVex.Web.UI.Processer.Label.resources", _
                 "MimeVex.Web.UI.MuddledHyperlink.Resources.resources", "MimeVex.Web.UI.RichSlider.JavaScript.Ie.js", _
                 "MimeVex.Web.UI.RichSlider.JavaScript.Mozilla.js", "MimeVex.Web.UI.RichSlider.JavaScript.Konqueror.js", _
-                "MimeVex.Web.UI.BusyBox.Scripts.busybox.js"}
+                "MimeVex.Web.UI.BusyBox.Scripts.busybox.js", "MimeVex.Web.UI.Ico.TextProgressor.bmp", "MimeVex.Web.UI.Ico.ImageBlockProgressor.bmp", _
+                "MimeVex.Web.UI.Ico.Label.bmp", "MimeVex.Web.UI.Ico.WebPlayer.bmp", "MimeVex.Web.UI.Ico.BusyBoxButton.bmp"}
                 Assert.Contains(n, names)
             Next
             For Each t As String In [Enum].GetNames(GetType(ImageTemplate))
