@@ -115,6 +115,7 @@ Namespace WebMisc
         Private Class EditorContext
             Implements System.ComponentModel.ITypeDescriptorContext, IServiceProvider, System.Windows.Forms.Design.IWindowsFormsEditorService
             Public Answer As String
+            Public HelpShown As Boolean
             Public ReadOnly Property Container As System.ComponentModel.IContainer Implements System.ComponentModel.ITypeDescriptorContext.Container
             Public ReadOnly Property Instance As Object Implements System.ComponentModel.ITypeDescriptorContext.Instance
             Public ReadOnly Property PropertyDescriptor As System.ComponentModel.PropertyDescriptor Implements System.ComponentModel.ITypeDescriptorContext.PropertyDescriptor
@@ -136,6 +137,8 @@ Namespace WebMisc
             End Sub
             Public Function ShowDialog(ByVal dialog As System.Windows.Forms.Form) As System.Windows.Forms.DialogResult Implements System.Windows.Forms.Design.IWindowsFormsEditorService.ShowDialog
                 WithDialog("FileReferenceEditor", Sub(f)
+                                                      Find(Of System.Windows.Forms.Button)(f, "Help").PerformClick()
+                                                      HelpShown = f.OwnedForms.Any(Function(o) o.GetType().Name = "HelpViewer" AndAlso o.Visible)
                                                       Find(Of System.Windows.Forms.TextBox)(f, Nothing).Text = Answer
                                                       Find(Of System.Windows.Forms.Button)(f, "OK").PerformClick()
                                                   End Sub, Sub() dialog.ShowDialog())
@@ -143,10 +146,11 @@ Namespace WebMisc
             End Function
         End Class
 
-        <Fact> Public Sub MediaUrlEditorReturnsTheTypedReference()
+        <Fact> Public Sub MediaUrlEditorOpensHelpAndReturnsTheTypedReference()
             Dim editor As System.Drawing.Design.UITypeEditor = CType(System.ComponentModel.TypeDescriptor.GetProperties(GetType(WebPlayer))("MediaUrl").GetEditor(GetType(System.Drawing.Design.UITypeEditor)), System.Drawing.Design.UITypeEditor)
             Dim ctx As New EditorContext With {.Answer = "media/song.mp3"}
             Assert.Equal("media/song.mp3", editor.EditValue(ctx, ctx, "old.wmv"))
+            Assert.True(ctx.HelpShown)
         End Sub
     End Class
 End Namespace
