@@ -6,7 +6,9 @@ Namespace RapidSpell
 
     ''' <summary>
     ''' Runs the pages of the RapidSpell test site (RapidSpell/Site) in-process: a copy of the site
-    ''' with the test output's assemblies in bin/, hosted by ApplicationHost.
+    ''' with the client files (002_Demos/src/MimeVex_RapidSpell_Web_Common) and the test output's
+    ''' assemblies in bin/, hosted by ApplicationHost. Serve puts it behind an HttpListener on
+    ''' 127.0.0.1 for a browser.
     ''' </summary>
     Public Class SiteHost
         Inherits MarshalByRefObject
@@ -30,6 +32,11 @@ Namespace RapidSpell
                 Directory.CreateDirectory(Path.Combine(_folder, "dict"))
                 For Each f As String In Directory.GetFiles(source)
                     File.Copy(f, Path.Combine(_folder, Path.GetFileName(f)))
+                Next
+                Dim client As String = Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "..", "..", "002_Demos", "src", "MimeVex_RapidSpell_Web_Common"))
+                Directory.CreateDirectory(Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common"))
+                For Each f As String In Directory.GetFiles(client)
+                    File.Copy(f, Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common", Path.GetFileName(f)))
                 Next
                 For Each f As String In Directory.GetFiles(baseDir, "*.dll")
                     File.Copy(f, Path.Combine(_folder, "bin", Path.GetFileName(f)))
@@ -65,6 +72,60 @@ Namespace RapidSpell
             Next
             Return Instance().Request(page, "", b.ToString(), "application/x-www-form-urlencoded", "Mozilla/5.0 (X11; Linux x86_64; rv:115.0) Gecko/20100101 Firefox/115.0")
         End Function
+
+        Private Shared _listener As System.Net.HttpListener
+
+        ''' <summary>
+        ''' The base URL (http://127.0.0.1:port/) of the site served to a browser.
+        ''' </summary>
+        Public Shared Function Serve() As String
+            Const port As Integer = 18713
+            If _listener Is Nothing Then
+                Instance()
+                _listener = New System.Net.HttpListener
+                _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+                _listener.Start()
+                Dim t As New Threading.Thread(AddressOf Listen)
+                t.IsBackground = True
+                t.Start()
+            End If
+            Return "http://127.0.0.1:" & port & "/"
+        End Function
+
+        Private Shared Sub Listen()
+            While _listener.IsListening
+                Dim ctx As System.Net.HttpListenerContext = _listener.GetContext()
+                Try
+                    Dim body As String = Nothing
+                    If ctx.Request.HttpMethod = "POST" Then
+                        Using r As New StreamReader(ctx.Request.InputStream, Encoding.UTF8)
+                            body = r.ReadToEnd()
+                        End Using
+                    End If
+                    Dim page As String = ctx.Request.Url.AbsolutePath
+                    ' Static files straight from the folder: the worker request passes on no file.
+                    Dim file As String = Path.Combine(_folder, page.TrimStart("/"c))
+                    Dim answer As String
+                    If Path.GetExtension(page).ToLower() <> ".aspx" AndAlso IO.File.Exists(file) Then
+                        answer = IO.File.ReadAllText(file)
+                    Else
+                        answer = _host.Request(page, ctx.Request.Url.Query.TrimStart("?"c), body, ctx.Request.ContentType, ctx.Request.UserAgent)
+                    End If
+                    Select Case Path.GetExtension(page).ToLower()
+                        Case ".js"
+                            ctx.Response.ContentType = "application/javascript"
+                        Case ".css"
+                            ctx.Response.ContentType = "text/css"
+                        Case Else
+                            ctx.Response.ContentType = "text/html; charset=utf-8"
+                    End Select
+                    Dim data As Byte() = Encoding.UTF8.GetBytes(answer)
+                    ctx.Response.OutputStream.Write(data, 0, data.Length)
+                Finally
+                    ctx.Response.Close()
+                End Try
+            End While
+        End Sub
 
         Private Class Worker
             Inherits SimpleWorkerRequest
