@@ -15,6 +15,7 @@ Namespace RapidSpell
 
         Private Shared _host As SiteHost
         Private Shared _folder As String
+        Private Shared ReadOnly lock As New Object
 
         Public Shared ReadOnly Property Folder() As String
             Get
@@ -24,25 +25,27 @@ Namespace RapidSpell
         End Property
 
         Public Shared Function Instance() As SiteHost
-            If _host Is Nothing Then
-                Dim baseDir As String = AppDomain.CurrentDomain.BaseDirectory
-                Dim source As String = Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "RapidSpell", "Site"))
-                _folder = Path.Combine(Path.GetTempPath(), "rssite" & Guid.NewGuid().ToString("N"))
-                Directory.CreateDirectory(Path.Combine(_folder, "bin"))
-                Directory.CreateDirectory(Path.Combine(_folder, "dict"))
-                For Each f As String In Directory.GetFiles(source)
-                    File.Copy(f, Path.Combine(_folder, Path.GetFileName(f)))
-                Next
-                Dim client As String = Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "..", "..", "002_Demos", "src", "MimeVex_RapidSpell_Web_Common"))
-                Directory.CreateDirectory(Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common"))
-                For Each f As String In Directory.GetFiles(client)
-                    File.Copy(f, Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common", Path.GetFileName(f)))
-                Next
-                For Each f As String In Directory.GetFiles(baseDir, "*.dll")
-                    File.Copy(f, Path.Combine(_folder, "bin", Path.GetFileName(f)))
-                Next
-                _host = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", _folder), SiteHost)
-            End If
+            SyncLock lock
+                If _host Is Nothing Then
+                    Dim baseDir As String = AppDomain.CurrentDomain.BaseDirectory
+                    Dim source As String = Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "RapidSpell", "Site"))
+                    _folder = Path.Combine(Path.GetTempPath(), "rssite" & Guid.NewGuid().ToString("N"))
+                    Directory.CreateDirectory(Path.Combine(_folder, "bin"))
+                    Directory.CreateDirectory(Path.Combine(_folder, "dict"))
+                    For Each f As String In Directory.GetFiles(source)
+                        File.Copy(f, Path.Combine(_folder, Path.GetFileName(f)))
+                    Next
+                    Dim client As String = Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "..", "..", "002_Demos", "src", "MimeVex_RapidSpell_Web_Common"))
+                    Directory.CreateDirectory(Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common"))
+                    For Each f As String In Directory.GetFiles(client)
+                        File.Copy(f, Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common", Path.GetFileName(f)))
+                    Next
+                    For Each f As String In Directory.GetFiles(baseDir, "*.dll")
+                        File.Copy(f, Path.Combine(_folder, "bin", Path.GetFileName(f)))
+                    Next
+                    _host = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", _folder), SiteHost)
+                End If
+            End SyncLock
             Return _host
         End Function
 
@@ -80,15 +83,17 @@ Namespace RapidSpell
         ''' </summary>
         Public Shared Function Serve() As String
             Const port As Integer = 18713
-            If _listener Is Nothing Then
-                Instance()
-                _listener = New System.Net.HttpListener
-                _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-                _listener.Start()
-                Dim t As New Threading.Thread(AddressOf Listen)
-                t.IsBackground = True
-                t.Start()
-            End If
+            Instance()
+            SyncLock lock
+                If _listener Is Nothing Then
+                    _listener = New System.Net.HttpListener
+                    _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+                    _listener.Start()
+                    Dim t As New Threading.Thread(AddressOf Listen)
+                    t.IsBackground = True
+                    t.Start()
+                End If
+            End SyncLock
             Return "http://127.0.0.1:" & port & "/"
         End Function
 
