@@ -14,6 +14,7 @@ Namespace RapidSpell
             Dim main As String = SiteHost.Get("/Main.aspx")
             Assert.Contains("function popUpCheckSpellingL1(", main)
             Assert.Contains("var rsTCIntL1 = new RSStandardInterface('TextBox1');", main)
+            Assert.Contains("'IgnoreURLsAndEmailAddresses', 'AllowMixedCase'],", main)
             Dim page As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "This sentense is fine", "mode", "popup", "InterfaceObject", "rsTCIntL1")
             Assert.Contains("var badWords = [{text:""sentense"",e:""sentense"",start:5,end:13,suggestions:[""sentence""", page)
             Assert.Contains("name='documentTextPanel'", page)
@@ -22,6 +23,10 @@ Namespace RapidSpell
 
         <Fact>
         Public Sub SeparateCheckerPostsCorrectedTextToCallBack()
+            Dim host As String = SiteHost.Get("/Separate.aspx")
+            Assert.Contains("<form name=""f1""", host)
+            Assert.Contains("separateCheckSpelling(document.f1, &#39;rsTCIntS1&#39;)", host)
+            Assert.Contains("thisForm.textToCheck.value=eval(interfaceObjectName+'.getText()');", host)
             Dim page As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "a <b> & ""teh""", "mode", "separate", "callBack", "Done.aspx", "InterfaceObject", "rsTCIntL1")
             Assert.Contains("<form name='RapidSpellCheckerForm' method='POST' action='Done.aspx'", page)
             Assert.Contains("<input type='hidden' name='CorrectedText' value=''>", page)
