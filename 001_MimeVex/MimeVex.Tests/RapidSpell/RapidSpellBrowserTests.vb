@@ -10,8 +10,9 @@ Namespace RapidSpell
     Public Class RapidSpellBrowserTests
 
         Private Shared Function Run(ByVal page As String) As String
+            Dim profile As String = Path.Combine(Path.GetTempPath(), "rsprofile" & Guid.NewGuid().ToString("N"))
             Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-popup-blocking --user-data-dir=" & _
-                Path.Combine(Path.GetTempPath(), "rsprofile" & Guid.NewGuid().ToString("N")) & " --virtual-time-budget=15000 --dump-dom " & SiteHost.Serve() & page)
+                profile & " --virtual-time-budget=15000 --dump-dom " & SiteHost.Serve() & page)
             info.UseShellExecute = False
             info.RedirectStandardOutput = True
             info.RedirectStandardError = True
@@ -19,6 +20,10 @@ Namespace RapidSpell
                 p.BeginErrorReadLine()
                 Dim dom As String = p.StandardOutput.ReadToEnd()
                 p.WaitForExit(60000)
+                Try
+                    Directory.Delete(profile, True)
+                Catch
+                End Try
                 Dim m As Match = Regex.Match(dom, "<pre id=""result"">([^<]*)</pre>")
                 Return m.Groups(1).Value
             End Using
