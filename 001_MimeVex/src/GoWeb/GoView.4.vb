@@ -859,9 +859,15 @@ Namespace GoWeb
         End Property
 
         Private Sub EnsureToolLists()
-            If myMouseDownTools Is Nothing Then myMouseDownTools = New ArrayList()
+            If myMouseDownTools Is Nothing Then
+                myMouseDownTools = New ArrayList()
+                myMouseDownTools.Add(New GoToolAction(Me))
+                myMouseDownTools.Add(New GoToolResizing(Me))
+            End If
             If myMouseMoveTools Is Nothing Then
                 myMouseMoveTools = New ArrayList()
+                myMouseMoveTools.Add(New GoToolLinking(Me))
+                myMouseMoveTools.Add(New GoToolDragging(Me))
                 myMouseMoveTools.Add(New GoToolRubberBanding(Me))
             End If
             If myMouseUpTools Is Nothing Then
@@ -999,6 +1005,14 @@ Namespace GoWeb
 
         ''' <summary>The key of this view in the session's view table.</summary>
         Public Function MakeSessionViewID() As String
+            If SessionViewID.Length = 0 AndAlso Page IsNot Nothing Then
+                ' stable across requests of one page: the page's path and the control's UniqueID
+                Dim sb As New System.Text.StringBuilder()
+                For Each c As Char In If(Page.AppRelativeVirtualPath, Page.GetType().Name) & "_" & UniqueID
+                    sb.Append(If(Char.IsLetterOrDigit(c) AndAlso AscW(c) < 128, c, "_"c))
+                Next
+                SessionViewID = sb.ToString()
+            End If
             GenerateUniqueSessionViewID()
             Return SessionViewID
         End Function
@@ -1037,6 +1051,7 @@ Namespace GoWeb
                     Next
                 End If
             Next
+            RaisePropertyChangedEvent("Document")
         End Sub
 
         ''' <summary>
@@ -1103,6 +1118,12 @@ Namespace GoWeb
 
         ''' <summary>A request without a page: only the Load handlers run.</summary>
         Public Overridable Sub OnNoPostLoad()
+            ' an overview's copy carries its own copy of the observed view: use the session's
+            Dim ov As GoOverview = TryCast(Me, GoOverview)
+            If ov IsNot Nothing AndAlso ov.Observed IsNot Nothing AndAlso System.Web.HttpContext.Current IsNot Nothing AndAlso System.Web.HttpContext.Current.Session IsNot Nothing Then
+                Dim obs As GoView = TryCast(GetSessionViewsTable()(ov.Observed.MakeSessionViewID()), GoView)
+                If obs IsNot Nothing Then ov.Observed = obs
+            End If
             MyBase.OnLoad(EventArgs.Empty)
         End Sub
 
