@@ -226,12 +226,20 @@ Namespace GoWeb
             MyBase.New(view)
         End Sub
 
-        ''' <summary>The enabled action object at p or among its parents.</summary>
+        ''' <summary>The enabled action object at p, among its parents or their children.</summary>
         Public Function PickActionObject(ByVal p As PointF) As IGoActionObject
             Dim obj As GoObject = View.PickObject(True, False, p, False)
             While obj IsNot Nothing
                 Dim a As IGoActionObject = TryCast(obj, IGoActionObject)
                 If a IsNot Nothing AndAlso a.ActionEnabled Then Return a
+                ' a press anywhere on a gauge drives its enabled indicator
+                Dim g As GoGroup = TryCast(obj, GoGroup)
+                If g IsNot Nothing Then
+                    For Each child As GoObject In g.Backwards
+                        a = TryCast(child, IGoActionObject)
+                        If a IsNot Nothing AndAlso a.ActionEnabled AndAlso child.CanView() Then Return a
+                    Next
+                End If
                 obj = obj.Parent
             End While
             Return Nothing

@@ -1067,6 +1067,7 @@ Namespace GoWeb
                 params(System.Web.HttpUtility.UrlDecode(CStr(de.Key))) = System.Web.HttpUtility.UrlDecode(CStr(de.Value))
             Next
             Dim kind As String = CStr(params("e"))
+            Dim disp As Rectangle = DisplayRectangle ' the conversions read the field it sets
             Dim vp As New Point(SafeParse(CStr(params("x")), 0), SafeParse(CStr(params("y")), 0))
             Dim evt As New GoInputEventArgs()
             evt.ViewPoint = vp
