@@ -225,6 +225,12 @@ Namespace GoWeb
             End Set
         End Property
 
+        ''' <summary>The Changed handlers are not serialised: a copy (the view kept in the session) listens to its undo manager again.</summary>
+        <System.Runtime.Serialization.OnDeserialized()> _
+        Private Sub OnDeserializedDocument(ByVal context As System.Runtime.Serialization.StreamingContext)
+            If myUndoManager IsNot Nothing Then AddHandler Changed, AddressOf myUndoManager.DocumentChanged
+        End Sub
+
         Public Property SkipsUndoManager() As Boolean
             Get
                 Return mySkipsUndoManager

@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.Globalization
 Imports System.IO
 Imports System.Runtime.Serialization
@@ -40,6 +41,7 @@ Namespace GoWeb
         ''' </summary>
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
             Dim id As String = MakeSessionViewID()
+            Dim disp As Rectangle = DisplayRectangle ' the conversions read the field it sets
             RenderScriptAndCss(writer)
 
             writer.AddAttribute(HtmlTextWriterAttribute.Id, SafeID)
