@@ -26,7 +26,7 @@ Public Class GoWebSite
 
     Public Cookie As String
 
-    Private Shared Function Host() As Upload.SiteHost
+    Friend Shared Function Host() As Upload.SiteHost
         If _host Is Nothing Then
             Dim dir As String = Path.Combine(Path.GetTempPath(), "mimevex-goweb-site-" & Guid.NewGuid().ToString("N"))
             Directory.CreateDirectory(Path.Combine(dir, "bin"))
@@ -128,6 +128,10 @@ Public Class GoWebTestPage
     Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
         MyBase.Render(writer)
         writer.Write("<pre id=""log"">" & HttpUtility.HtmlEncode(CStr(Session("log"))) & "</pre>")
+        ' ?drive= (kept in the session across postbacks) adds GoWebChromiumTests' driver script
+        If Request.QueryString("drive") IsNot Nothing Then Session("drive") = Request.QueryString("drive")
+        Dim drive As String = CStr(Session("drive"))
+        If drive IsNot Nothing Then writer.Write("<script type=""text/javascript"">" & If(drive = "post", GoWebChromiumTests.PostBackDriver, GoWebChromiumTests.NoPostDriver) & "</script>")
     End Sub
 
     Public Shared Sub Log(ByVal s As String)
@@ -141,7 +145,7 @@ Public Class GoWebTestPage
         Dim doc As GoDocument = View.Document
         doc.Size = New SizeF(2000, 2000)
         Dim a As New TipNode()
-        Dim r As New GoRectangle()
+        Dim r As New HandRectangle()
         r.Bounds = New RectangleF(20, 20, 60, 30)
         r.Brush = Brushes.Blue
         a.Add(r)
@@ -176,17 +180,23 @@ Public Class GoWebTestPage
     End Sub
 End Class
 
-''' <summary>A node with a tooltip, a hand cursor, a context menu whose item calls Hit, and a part info.</summary>
+''' <summary>A rectangle with a hand cursor.</summary>
+<Serializable()> _
+Public Class HandRectangle
+    Inherits GoRectangle
+
+    Public Overrides Function GetCursorName(ByVal view As GoView) As String
+        Return "Hand"
+    End Function
+End Class
+
+''' <summary>A node with a tooltip, a context menu whose item calls Hit, and a part info.</summary>
 <Serializable()> _
 Public Class TipNode
     Inherits GoNode
 
     Public Overrides Function GetToolTip(ByVal view As GoView) As String
         Return "tip A"
-    End Function
-
-    Public Overrides Function GetCursorName(ByVal view As GoView) As String
-        Return "Hand"
     End Function
 
     Public Overrides Function GetContextMenu(ByVal view As GoView) As GoContextMenu

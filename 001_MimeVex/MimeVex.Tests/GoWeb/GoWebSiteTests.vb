@@ -47,7 +47,7 @@ Public Class GoWebSiteTests
         html = site.PostBack(html, "view", "e=click&x=40&y=40&dbl=1").Text
         html = site.PostBack(html, "view", "e=click&x=40&y=40&b=2097152").Text
         html = site.PostBack(html, "view", "e=click&sx=230&sy=175&x=330&y=195").Text
-        Assert.True(html.Contains("started;single GoRectangle;double GoRectangle;context GoRectangle;moved;"), html)
+        Assert.True(html.Contains("started;single HandRectangle;double HandRectangle;context HandRectangle;moved;"), html)
         Assert.Contains("r=4", ImageSrc(html, "view"))
         ' The overview's rectangle (the observed extent at 1/8 scale) gets the move cursor.
         Assert.Contains("goview_ov.Cursors = new Array(0,11,11,46,33,'',0,10,10,48,35,'move');", html)
@@ -58,7 +58,7 @@ Public Class GoWebSiteTests
             Assert.NotEqual(Color.Red.ToArgb(), bmp.GetPixel(215, 165).ToArgb())
         End Using
         ' A new GET of the page finds the view in the session: no second start.
-        Assert.DoesNotContain("started;single GoRectangle;double GoRectangle;context GoRectangle;moved;started", site.Request("GoPage.aspx", "").Text)
+        Assert.DoesNotContain("started;single HandRectangle;double HandRectangle;context HandRectangle;moved;started", site.Request("GoPage.aspx", "").Text)
     End Sub
 
     <Fact>
@@ -144,7 +144,7 @@ Public Class GoWebSiteTests
     Public Sub MenusTooltipsAndPartInfosComeFromTheObjects()
         Dim site As New GoWebSite()
         Dim html As String = site.Request("GoPage.aspx", "").Text
-        Assert.Contains("goview_view.Cursors = new Array(0,30,30,60,30,'',0,30,30,60,30,'pointer');", html)
+        Assert.Contains("goview_view.Cursors = new Array(0,30,30,60,30,'pointer');", html)
         Assert.Contains(",0,30,30,60,30,'tip A');", html)
         Assert.Contains("goview_view.Menus = new Array(0,30,30,60,30,'0');", html)
         Assert.Contains("go_[0]=new Array('',new Array('Hit',11,'TipNode.Hit'));", html)
