@@ -131,6 +131,10 @@ Public Class GoWebChromiumTests
             Dim err As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
             Dim out As String = p.StandardOutput.ReadToEnd()
             If Not p.WaitForExit(90000) Then p.Kill()
+            Try
+                Directory.Delete(profile, True)
+            Catch ex As IOException
+            End Try
             Return out
         End Using
     End Function

@@ -27,18 +27,22 @@ Public Class GoWebSite
     Public Cookie As String
 
     Friend Shared Function Host() As Upload.SiteHost
-        If _host Is Nothing Then
-            Dim dir As String = Path.Combine(Path.GetTempPath(), "mimevex-goweb-site-" & Guid.NewGuid().ToString("N"))
-            Directory.CreateDirectory(Path.Combine(dir, "bin"))
-            For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-                File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)))
-            Next
-            File.WriteAllText(Path.Combine(dir, "web.config"), WebConfig)
-            File.WriteAllText(Path.Combine(dir, "GoPage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.Tests.GoWebTestPage"" %>")
-            File.WriteAllText(Path.Combine(dir, "ImagePage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.GoWeb.GoWebImage"" %>")
-            _host = CType(ApplicationHost.CreateApplicationHost(GetType(Upload.SiteHost), "/", dir), Upload.SiteHost)
-        End If
+        SyncLock GetType(GoWebSite)
+            If _host Is Nothing Then _host = StartHost()
+        End SyncLock
         Return _host
+    End Function
+
+    Private Shared Function StartHost() As Upload.SiteHost
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "mimevex-goweb-site-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(dir, "bin"))
+        For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
+            File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)))
+        Next
+        File.WriteAllText(Path.Combine(dir, "web.config"), WebConfig)
+        File.WriteAllText(Path.Combine(dir, "GoPage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.Tests.GoWebTestPage"" %>")
+        File.WriteAllText(Path.Combine(dir, "ImagePage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.GoWeb.GoWebImage"" %>")
+        Return CType(ApplicationHost.CreateApplicationHost(GetType(Upload.SiteHost), "/", dir), Upload.SiteHost)
     End Function
 
     ''' <summary>A GET, or a form POST of name/value pairs; keeps the session cookie.</summary>
