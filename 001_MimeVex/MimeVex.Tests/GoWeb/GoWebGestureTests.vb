@@ -102,6 +102,16 @@ Public Class GoWebGestureTests
         Assert.Same(GoWebJobsTests.PortOf(b), lnk.ToPort)
         Assert.Same(doc.LinksLayer, created.Layer)
         Assert.Same(created, view.Selection.Primary)
+        ' Dragging the selected link's end from b's port onto c relinks it.
+        Dim c As GoNode = MakeNode(doc, 300, 20)
+        Dim relinked As GoObject = Nothing
+        AddHandler view.LinkRelinked, Sub(s, e) relinked = e.GoObject
+        Dim tip As PointF = CType(created, GoStroke).GetPoint(CType(created, GoStroke).PointsCount - 1)
+        view.RaisePostBackEvent(String.Format("e=click&sx={0}&sy={1}&x=330&y=45", CInt(tip.X) + 10, CInt(tip.Y) + 10))
+        Assert.Same(created, relinked)
+        Assert.Same(GoWebJobsTests.PortOf(c), lnk.ToPort)
+        Assert.Same(GoWebJobsTests.PortOf(a), lnk.FromPort)
+        Assert.Equal(0, GoWebJobsTests.PortOf(b).LinksCount)
         ' Released over the background, no link is made; nor without AllowLink.
         created = Nothing
         view.RaisePostBackEvent("e=click&sx=86&sy=45&x=300&y=60")

@@ -215,6 +215,73 @@ Namespace GoWeb
     End Class
 
     ''' <summary>
+    ''' Reconnects an end of a selected link: a drag from that end to another port (or node);
+    ''' raises LinkRelinked.
+    ''' </summary>
+    <Serializable()> _
+    Public Class GoToolRelinking
+        Inherits GoToolLinking
+
+        Public Sub New(ByVal view As GoView)
+            MyBase.New(view)
+        End Sub
+
+        ''' <summary>The selected link with an end at p; atEnd tells which.</summary>
+        Private Function PickLinkEnd(ByVal p As PointF, ByRef atEnd As Boolean) As IGoLink
+            Dim d As Single = Math.Max(View.ResizeHandleSize.Width, View.ResizeHandleSize.Height)
+            For Each obj As GoObject In Selection
+                Dim lnk As IGoLink = TryCast(obj, IGoLink)
+                Dim s As GoStroke = TryCast(obj, GoStroke)
+                If s Is Nothing AndAlso TypeOf obj Is GoLabeledLink Then s = CType(obj, GoLabeledLink).RealLink
+                If lnk Is Nothing OrElse s Is Nothing OrElse s.PointsCount < 2 Then Continue For
+                Dim a As PointF = s.GetPoint(0), b As PointF = s.GetPoint(s.PointsCount - 1)
+                If Math.Abs(b.X - p.X) <= d AndAlso Math.Abs(b.Y - p.Y) <= d Then
+                    atEnd = True
+                    Return lnk
+                End If
+                If Math.Abs(a.X - p.X) <= d AndAlso Math.Abs(a.Y - p.Y) <= d Then
+                    atEnd = False
+                    Return lnk
+                End If
+            Next
+            Return Nothing
+        End Function
+
+        Public Overrides Function CanStart() As Boolean
+            If FirstInput.DocPoint = LastInput.DocPoint OrElse Not View.CanLinkObjects() Then Return False
+            Return PickLinkEnd(FirstInput.DocPoint, False) IsNot Nothing
+        End Function
+
+        Public Overrides Sub Start()
+            myLink = PickLinkEnd(FirstInput.DocPoint, myAtEnd)
+        End Sub
+
+        Public Overrides Sub DoMouseUp()
+            Try
+                Dim port As IGoPort = FindTargetPort(LastInput.DocPoint)
+                If myLink Is Nothing OrElse port Is Nothing Then Return
+                Dim other As IGoPort = If(myAtEnd, myLink.FromPort, myLink.ToPort)
+                If port Is If(myAtEnd, myLink.ToPort, myLink.FromPort) Then Return
+                If other IsNot Nothing AndAlso Not If(myAtEnd, other.IsValidLink(port), port.IsValidLink(other)) Then Return
+                View.StartTransaction()
+                Try
+                    If myAtEnd Then myLink.ToPort = port Else myLink.FromPort = port
+                    Dim r As IGoRoutable = TryCast(myLink, IGoRoutable)
+                    If r IsNot Nothing Then r.UpdateRoute()
+                    View.RaiseLinkRelinked(myLink.GoObject)
+                Finally
+                    View.FinishTransaction("Relink")
+                End Try
+            Finally
+                StopTool()
+            End Try
+        End Sub
+
+        Private myLink As IGoLink
+        Private myAtEnd As Boolean
+    End Class
+
+    ''' <summary>
     ''' Drives an IGoActionObject (a gauge's indicator) pressed on: activated on the press,
     ''' adjusted while dragging, acted on at the release, cancelled on cancel.
     ''' </summary>

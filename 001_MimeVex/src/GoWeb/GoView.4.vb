@@ -866,6 +866,7 @@ Namespace GoWeb
             End If
             If myMouseMoveTools Is Nothing Then
                 myMouseMoveTools = New ArrayList()
+                myMouseMoveTools.Add(New GoToolRelinking(Me))
                 myMouseMoveTools.Add(New GoToolLinking(Me))
                 myMouseMoveTools.Add(New GoToolDragging(Me))
                 myMouseMoveTools.Add(New GoToolRubberBanding(Me))
