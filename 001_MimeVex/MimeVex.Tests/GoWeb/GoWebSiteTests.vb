@@ -125,6 +125,15 @@ Public Class GoWebSiteTests
         Dim html As String = site.Request("GoPage.aspx", "nopost=1").Text
         Dim before As String = site.State()(ViewId)(4)
         Assert.Equal("0,0", before)
+        ' The overview (1/8 scale) follows a change in the observed view: B moves right.
+        Using bmp As Bitmap = GoWebSite.ToBitmap(site.Request("GoWebImage.aspx", "GoView=" & OverviewId & "&r=1"))
+            Assert.True(IsRed(bmp.GetPixel(38, 30)))
+        End Using
+        site.Request("GoWebImage.aspx", "GoView=" & ViewId & "&go=1&e=click&sx=230&sy=175&x=330&y=195")
+        Using bmp As Bitmap = GoWebSite.ToBitmap(site.Request("GoWebImage.aspx", "GoView=" & OverviewId & "&r=2"))
+            Assert.False(IsRed(bmp.GetPixel(38, 30)))
+            Assert.True(IsRed(bmp.GetPixel(50, 33)))
+        End Using
         ' Dragging the rectangle (view 10..58) right by 30 pixels scrolls 240 units.
         site.Request("GoWebImage.aspx", "GoView=" & OverviewId & "&go=1&e=click&sx=30&sy=30&x=60&y=30")
         Assert.Equal("240,0", site.State()(ViewId)(4))
@@ -157,6 +166,10 @@ Public Class GoWebSiteTests
         Assert.EndsWith("hit;", site.State()("log")(1))
         Assert.DoesNotContain("hit;hit;", site.State()("log")(1))
     End Sub
+
+    Private Shared Function IsRed(ByVal c As Color) As Boolean
+        Return c.R > 200 AndAlso c.G < 60 AndAlso c.B < 60
+    End Function
 
     Private Shared Function Header(ByVal r As SiteResponse, ByVal name As String) As String
         For Each h As String In r.Headers
