@@ -40,6 +40,17 @@ Public Class ClientTests
     End Sub
 
     <Fact>
+    Public Sub ExDataGridRestoresExpandedGroupsAfterPostback()
+        Dim html As String = _site.Get("ExGrid.aspx")
+        Dim f As New Specialized.NameValueCollection
+        f("ExDataGrid_ExpandedIDs_g") = ", g_ctl00_grp_ctl_Icon"
+        Dim back As String = _site.PostBack("ExGrid.aspx", html, f)
+        Assert.Equal(",,|minus.gif", _site.Browse("ExGrid.aspx", _
+            "var c = document.querySelectorAll('#g td[id=grp]'), s = []; for (var i = 0; i < c.length; i++) s.push(c[i].style.display); " & _
+            "out.textContent = s.join(',') + '|' + document.querySelector('#g img').src.split('/').pop();", back))
+    End Sub
+
+    <Fact>
     Public Sub ListBoxShowsAllOptionsInItsScrollingDiv()
         Assert.Equal("3|true", _site.Browse("ListBox.aspx", _
             "var l = document.getElementById('L1'), d = document.getElementById('L1_div'); out.textContent = l.size + '|' + (l.offsetWidth >= d.clientWidth);"))

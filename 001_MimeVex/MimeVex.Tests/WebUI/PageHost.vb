@@ -195,11 +195,11 @@ Public Class ControlsSiteFixture
     End Function
 
     ''' <summary>
-    ''' Renders the page here, then opens it from the site folder in headless Chromium with the
+    ''' Renders the page here (or takes its html), then opens it from the site folder in headless Chromium with the
     ''' given script run after load; what the script leaves in &lt;pre id="out"&gt; comes back.
     ''' </summary>
-    Public Function Browse(ByVal page As String, ByVal script As String) As String
-        Dim html As String = [Get](page).Replace("'/highlight/", "'highlight/")
+    Public Function Browse(ByVal page As String, ByVal script As String, Optional ByVal html As String = Nothing) As String
+        html = If(html, [Get](page)).Replace("'/highlight/", "'highlight/")
         Dim file As String = Path.Combine(Folder, Path.GetFileNameWithoutExtension(page) & "-client.html")
         IO.File.WriteAllText(file, html & "<pre id=""out""></pre><script>window.addEventListener('load', function () { setTimeout(function () { var out = document.getElementById('out'); " & script & " }, 0); });</script>")
         Return HttpUtility.HtmlDecode(Regex.Match(Chromium("file://" & file), "<pre id=""out"">([\s\S]*?)</pre>").Groups(1).Value)
