@@ -238,7 +238,7 @@ Namespace Web.UI.XGrid.Components.Grid
         <Description("Specifies if sorting is enabled on a given Column. Specifies if sorting is enabled on that column.")> _
         Public Property SortEnabled() As Boolean
             Get
-                SetDefaultValue("visible", True)
+                SetDefaultValue("sortenabled", True)
                 Return Me.GetBoolAttribute("sortenabled")
             End Get
             Set(ByVal Value As Boolean)

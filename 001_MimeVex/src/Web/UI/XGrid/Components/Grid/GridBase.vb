@@ -97,6 +97,10 @@ Namespace Web.UI.XGrid.Components.Grid
             ' replaced XML.
             Me.objectHash.Clear()
             Me._xmlNode.InnerXml = Xml
+            ' Markup without data sources still gets them, as the constructors ensure.
+            If GetSerializer(Model.ComponentModelRegistry.Registrants(GetType(Model.DataSources))) Is Nothing Then
+                AddNewSerializer(Model.ComponentModelRegistry.Registrants(GetType(Model.DataSources)).TagName)
+            End If
         End Sub
 #End Region
     End Class
