@@ -70,7 +70,9 @@ Public Class PageHost
         For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(html, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
             form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
         Next
-        form.Add(fields)
+        For Each key As String In fields.AllKeys
+            form(key) = fields(key)
+        Next
         Dim body As New StringBuilder
         For Each key As String In form.AllKeys
             If body.Length > 0 Then body.Append("&")

@@ -15,6 +15,7 @@ Namespace Web.UI.pinToolbar
             Text
             Value
             Tag
+            [Nothing]
         End Enum
 
         Private m_enDisplayValue As enDisplayValue
