@@ -2,6 +2,7 @@ Imports System.Net
 Imports System.Text
 Imports System.Web
 Imports System.Web.Hosting
+Imports System.Linq
 
 ''' <summary>
 ''' Runs the pages of a site folder in-process (ApplicationHost) and, for a browser, serves them
@@ -85,6 +86,7 @@ Public Class PageHost
     ''' Serves the site over HTTP on 127.0.0.1:port, for a browser.
     ''' </summary>
     Public Sub Listen(ByVal port As Integer)
+        If _listener IsNot Nothing Then Return
         _listener = New HttpListener
         _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         _listener.Start()
@@ -126,6 +128,10 @@ Public Class PageHost
             _listener.Close()
             _listener = Nothing
         End If
+        Try
+            Directory.Delete(SiteDir, True)
+        Catch ex As IOException
+        End Try
     End Sub
 End Class
 
@@ -159,6 +165,7 @@ Public Class PageWorkerRequest
     Inherits SimpleWorkerRequest
 
     Private ReadOnly _verb As String
+    Private ReadOnly _page As String
     Private ReadOnly _body As Byte()
     Private ReadOnly _contentType As String
     Private ReadOnly _output As StreamWriter
@@ -169,10 +176,31 @@ Public Class PageWorkerRequest
     Public Sub New(ByVal verb As String, ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal output As StreamWriter)
         MyBase.New(page, query, output)
         _verb = verb
+        _page = page
         _body = body
         _contentType = contentType
         _output = output
     End Sub
+
+    ''' <summary>
+    ''' The whole page path is the file (SimpleWorkerRequest alone takes what follows its first
+    ''' slash as path info).
+    ''' </summary>
+    Public Overrides Function GetUriPath() As String
+        Return "/" & _page
+    End Function
+
+    Public Overrides Function GetFilePath() As String
+        Return "/" & _page
+    End Function
+
+    Public Overrides Function GetPathInfo() As String
+        Return ""
+    End Function
+
+    Public Overrides Function GetFilePathTranslated() As String
+        Return Path.Combine(GetAppPathTranslated(), _page)
+    End Function
 
     Public Overrides Function GetHttpVerbName() As String
         Return _verb
@@ -215,6 +243,12 @@ Public Class PageWorkerRequest
     Public Overrides Sub SendResponseFromMemory(ByVal data As Byte(), ByVal length As Integer)
         _output.Flush()
         _output.BaseStream.Write(data, 0, length)
+    End Sub
+
+    Public Overrides Sub SendResponseFromFile(ByVal filename As String, ByVal offset As Long, ByVal length As Long)
+        Dim data As Byte() = File.ReadAllBytes(filename)
+        If length < 0 Then length = data.Length - offset
+        SendResponseFromMemory(data.Skip(CInt(offset)).Take(CInt(length)).ToArray(), CInt(length))
     End Sub
 
     Public Overrides Sub EndOfRequest()

@@ -46,5 +46,19 @@ void g_SaveData(object sender, GridSaveEventArgs e) {
   </ntb:columns>
 </ntb:grid>
 </form>
+<script>
+// Browser test steps named in the URL's hash: "next" pages on, "edit" renames Bob and saves.
+window.addEventListener('load', function () {
+  var grid = document.getElementById('g_grid');
+  if (location.hash == '#next') grid.querySelector('button.next').click();
+  if (location.hash == '#edit') {
+    var cell = grid.querySelectorAll('tbody tr')[1].cells[1];
+    cell.click();
+    cell.firstChild.value = 'Bobby';
+    cell.firstChild.blur();
+    grid.querySelector('button.save').click();
+  }
+});
+</script>
 </body>
 </html>

@@ -44,5 +44,13 @@ void pt_TextEntered(object sender, EventArgs e) { Log("TextEntered", sender); }
 </pin:pinToolbar>
 <div id="log"><asp:Literal id="log" runat="server" /></div>
 </form>
+<script>
+// Browser test: "#italic" clicks the check button in the toolbar's frame once it is built.
+var pinTest = window.toolbarCreatept;
+window.toolbarCreatept = function (objToolbars, id) {
+  pinTest(objToolbars, id);
+  if (location.hash == '#italic') setTimeout(function () { frames['pt'].document.querySelectorAll('button')[1].click(); }, 0);
+};
+</script>
 </body>
 </html>
