@@ -18,7 +18,7 @@ Public Class RichSliderDesigner
 			Dim c As RichSlider = CType(MyBase.Component, RichSlider)
 			Dim renderer As RichSliderRenderer
 
-			If c.Orientation = SliderOrientation.Vertical Then
+			If c.Orientation = SliderOientation.Vertical Then
 				renderer = New DesignerVerticalRenderer(c)
 			Else
 				renderer = New DesignerHorizontalRenderer(c)
