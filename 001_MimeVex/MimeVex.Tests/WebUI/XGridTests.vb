@@ -34,6 +34,14 @@ Public Class XGridTests
     End Sub
 
     <Fact>
+    Public Sub CallbackForAnotherGridGetsThePage()
+        Dim r As String() = _host.Request("GET", "XGrid.aspx", "RequestType=GET&GridId=other&StartRecordIndex=0&PageSize=2&TableId=_default")
+        Assert.StartsWith("text/html", r(1))
+        Assert.Contains("<form method=""post""", r(2))
+        Assert.Contains("<ntb:grid ", r(2))
+    End Sub
+
+    <Fact>
     Public Sub SaveCallbackHandsTheEditedRowsToSaveData()
         Dim body As String = "<ntb:grid xmlns:ntb='" & MimeVex.Web.UI.XGrid.XmlNamespace.Uri & "' id='g'><ntb:datasources><ntb:datasource id='_default'><ntb:data>" & _
             "<ntb:e xi='0' a='1' b='Ann'/><ntb:e xi='1' a='2' b='Bobby' xac='u'/></ntb:data></ntb:datasource></ntb:datasources></ntb:grid>"
