@@ -8,9 +8,6 @@ Namespace Web.UI
     Public Class SqlWhereBuilderValue
         Private _name, _value As String
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(ByVal node As XmlNode)
             If Not node.Attributes("name") Is Nothing Then
                 _name = node.Attributes("name").Value
