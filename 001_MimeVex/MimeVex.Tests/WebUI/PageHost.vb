@@ -1,116 +1,155 @@
-Imports System.Collections.Specialized
-Imports System.Diagnostics
-Imports System.Text.RegularExpressions
+Imports System.Net
+Imports System.Text
 Imports System.Web
 Imports System.Web.Hosting
+Imports System.Linq
 
 ''' <summary>
-''' One response of the in-process host: status, headers and the body's bytes.
-''' </summary>
-<Serializable>
-Public Class HostResponse
-    Public Status As Integer = 200
-    Public Headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-    Public Body As Byte() = New Byte() {}
-
-    Public ReadOnly Property Text() As String
-        Get
-            Return System.Text.Encoding.UTF8.GetString(Body)
-        End Get
-    End Property
-End Class
-
-''' <summary>
-''' A SimpleWorkerRequest that also carries a POST body, a User-Agent and a cookie, and keeps the
-''' response's status, headers and bytes.
-''' </summary>
-Public Class TestWorkerRequest
-    Inherits SimpleWorkerRequest
-
-    Private ReadOnly _body As Byte()
-    Private ReadOnly _userAgent As String
-    Private ReadOnly _cookie As String
-    Private ReadOnly _port As Integer
-    Private ReadOnly _out As New MemoryStream
-    Public ReadOnly Response As New HostResponse
-
-    Public Sub New(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer)
-        MyBase.New(page, query, TextWriter.Null)
-        _port = port
-        If body IsNot Nothing Then _body = System.Text.Encoding.UTF8.GetBytes(body)
-        _userAgent = userAgent
-        _cookie = cookie
-    End Sub
-
-    Public Overrides Function GetHttpVerbName() As String
-        Return If(_body Is Nothing, "GET", "POST")
-    End Function
-
-    Public Overrides Function GetPreloadedEntityBody() As Byte()
-        Return _body
-    End Function
-
-    Public Overrides Function GetLocalPort() As Integer
-        Return _port
-    End Function
-
-    Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
-        Return True
-    End Function
-
-    Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
-        Select Case index
-            Case HeaderContentType
-                If _body IsNot Nothing Then Return "application/x-www-form-urlencoded"
-            Case HeaderContentLength
-                If _body IsNot Nothing Then Return CStr(_body.Length)
-            Case HeaderUserAgent
-                Return _userAgent
-            Case HeaderCookie
-                Return _cookie
-        End Select
-        Return MyBase.GetKnownRequestHeader(index)
-    End Function
-
-    Public Overrides Sub SendStatus(ByVal statusCode As Integer, ByVal statusDescription As String)
-        Response.Status = statusCode
-    End Sub
-
-    Public Overrides Sub SendKnownResponseHeader(ByVal index As Integer, ByVal value As String)
-        Response.Headers(GetKnownResponseHeaderName(index)) = value
-    End Sub
-
-    Public Overrides Sub SendUnknownResponseHeader(ByVal name As String, ByVal value As String)
-        Response.Headers(name) = value
-    End Sub
-
-    Public Overrides Sub SendResponseFromMemory(ByVal data As Byte(), ByVal length As Integer)
-        _out.Write(data, 0, length)
-    End Sub
-
-    Public Overrides Sub SendResponseFromFile(ByVal filename As String, ByVal offset As Long, ByVal length As Long)
-        Dim bytes As Byte() = File.ReadAllBytes(filename)
-        _out.Write(bytes, CInt(offset), CInt(If(length < 0, bytes.Length - offset, length)))
-    End Sub
-
-    Public Overrides Sub EndOfRequest()
-        Response.Body = _out.ToArray()
-        MyBase.EndOfRequest()
-    End Sub
-End Class
-
-''' <summary>
-''' Lives in the hosted application's domain and runs one request there.
+''' Runs the pages of a site folder in-process (ApplicationHost) and, for a browser, serves them
+''' over HTTP on 127.0.0.1. The folder is a copy of WebUI/Site plus the 002_Demos site's client
+''' files, with bin/ holding MimeVex.dll and this assembly.
 ''' </summary>
 Public Class PageHost
+    Implements IDisposable
+
+    Public ReadOnly SiteDir As String
+    Private ReadOnly _host As PageHostProxy
+    Private _listener As HttpListener
+
+    Public Sub New()
+        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(root, ".ci/start"))
+            root = Path.GetDirectoryName(root.TrimEnd("/"c))
+        End While
+        SiteDir = Path.Combine(Path.GetTempPath(), "mimevex-site-" & Guid.NewGuid().ToString("N"))
+        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests/WebUI/Site"), SiteDir)
+        Dim demos As String = Path.Combine(root, "002_Demos/src")
+        For Each client As String In New String() {"mimevex.grid.js", "styles", "toolbar"}
+            Dim source As String = Path.Combine(demos, client)
+            If Directory.Exists(source) Then
+                CopyTree(source, Path.Combine(SiteDir, client))
+            ElseIf File.Exists(source) Then
+                File.Copy(source, Path.Combine(SiteDir, client))
+            End If
+        Next
+        Dim bin As String = Path.Combine(SiteDir, "bin")
+        Directory.CreateDirectory(bin)
+        For Each dll As String In New String() {GetType(PageHost).Assembly.Location, GetType(MimeVex.Web.UI.WebControl).Assembly.Location}
+            File.Copy(dll, Path.Combine(bin, Path.GetFileName(dll)))
+        Next
+        _host = CType(ApplicationHost.CreateApplicationHost(GetType(PageHostProxy), "/", SiteDir), PageHostProxy)
+    End Sub
+
+    Private Shared Sub CopyTree(ByVal source As String, ByVal target As String)
+        Directory.CreateDirectory(target)
+        For Each f As String In Directory.GetFiles(source)
+            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
+        Next
+        For Each d As String In Directory.GetDirectories(source)
+            CopyTree(d, Path.Combine(target, Path.GetFileName(d)))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs one request; returns the status, content type and body.
+    ''' </summary>
+    Public Function Request(ByVal verb As String, ByVal page As String, ByVal query As String, Optional ByVal body As String = Nothing, Optional ByVal contentType As String = Nothing) As String()
+        Dim bytes As Byte() = If(body Is Nothing, Nothing, Encoding.UTF8.GetBytes(body))
+        Dim r As Object() = _host.Process(verb, page, If(query, ""), bytes, contentType)
+        Return New String() {CStr(r(0)), CStr(r(1)), Encoding.UTF8.GetString(CType(r(2), Byte()))}
+    End Function
+
+    Public Function [Get](ByVal page As String, Optional ByVal query As String = "") As String
+        Return Request("GET", page, query)(2)
+    End Function
+
+    ''' <summary>
+    ''' Posts a form back: the hidden fields of html plus the given fields.
+    ''' </summary>
+    Public Function PostBack(ByVal page As String, ByVal html As String, ByVal fields As Specialized.NameValueCollection) As String
+        Dim form As New Specialized.NameValueCollection
+        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(html, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
+            form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For Each key As String In fields.AllKeys
+            form(key) = fields(key)
+        Next
+        Dim body As New StringBuilder
+        For Each key As String In form.AllKeys
+            If body.Length > 0 Then body.Append("&")
+            body.Append(HttpUtility.UrlEncode(key) & "=" & HttpUtility.UrlEncode(form(key)))
+        Next
+        Return Request("POST", page, "", body.ToString(), "application/x-www-form-urlencoded")(2)
+    End Function
+
+    ''' <summary>
+    ''' Serves the site over HTTP on 127.0.0.1:port, for a browser.
+    ''' </summary>
+    Public Sub Listen(ByVal port As Integer)
+        If _listener IsNot Nothing Then Return
+        _listener = New HttpListener
+        _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        _listener.Start()
+        Dim t As New Threading.Thread(AddressOf Serve)
+        t.IsBackground = True
+        t.Start()
+    End Sub
+
+    Private Sub Serve()
+        While _listener IsNot Nothing AndAlso _listener.IsListening
+            Dim ctx As HttpListenerContext
+            Try
+                ctx = _listener.GetContext()
+            Catch
+                Return
+            End Try
+            Try
+                Dim body As Byte() = Nothing
+                If ctx.Request.HasEntityBody Then
+                    Using ms As New MemoryStream
+                        ctx.Request.InputStream.CopyTo(ms)
+                        body = ms.ToArray()
+                    End Using
+                End If
+                Dim r As Object() = _host.Process(ctx.Request.HttpMethod, ctx.Request.Url.AbsolutePath.TrimStart("/"c), ctx.Request.Url.Query.TrimStart("?"c), body, ctx.Request.ContentType)
+                ctx.Response.StatusCode = CInt(r(0))
+                If CStr(r(1)) <> "" Then ctx.Response.ContentType = CStr(r(1))
+                Dim data As Byte() = CType(r(2), Byte())
+                ctx.Response.OutputStream.Write(data, 0, data.Length)
+            Catch ex As Exception
+                ctx.Response.StatusCode = 500
+            End Try
+            ctx.Response.Close()
+        End While
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If _listener IsNot Nothing Then
+            _listener.Close()
+            _listener = Nothing
+        End If
+        Try
+            Directory.Delete(SiteDir, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' Lives in the site's AppDomain and runs requests there.
+''' </summary>
+Public Class PageHostProxy
     Inherits MarshalByRefObject
 
-    Public Function Run(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer) As HostResponse
-        Dim wr As New TestWorkerRequest(page, query, body, userAgent, cookie, port)
-        HttpRuntime.ProcessRequest(wr)
-        ' ProcessRequest may return before EndOfRequest on some paths.
-        If wr.Response.Body.Length = 0 Then wr.EndOfRequest()
-        Return wr.Response
+    Public Function Process(ByVal verb As String, ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String) As Object()
+        Using output As New MemoryStream
+            Dim writer As New StreamWriter(output, New UTF8Encoding(False))
+            Dim wr As New PageWorkerRequest(verb, page, query, body, contentType, writer)
+            HttpRuntime.ProcessRequest(wr)
+            wr.Done.WaitOne(60000)
+            writer.Flush()
+            Return New Object() {wr.Status, wr.ResponseContentType, output.ToArray()}
+        End Using
     End Function
 
     Public Overrides Function InitializeLifetimeService() As Object
@@ -119,140 +158,101 @@ Public Class PageHost
 End Class
 
 ''' <summary>
-''' Lays out a site for the test pages (ControlsSite, plus the app-side files the 002_Demos site
-''' ships and bin/ with this build's DLLs) in a temporary folder and hosts it at "/".
+''' A SimpleWorkerRequest that also carries a verb, a body and its content type, and records the
+''' status and content type of the response.
 ''' </summary>
-Public Class ControlsSiteFixture
-    Implements IDisposable
+Public Class PageWorkerRequest
+    Inherits SimpleWorkerRequest
 
-    Public Const Chrome As String = "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0 Safari/537.36"
-    Public ReadOnly Folder As String
-    Private ReadOnly _host As PageHost
-    Public Cookie As String
+    Private ReadOnly _verb As String
+    Private ReadOnly _page As String
+    Private ReadOnly _body As Byte()
+    Private ReadOnly _contentType As String
+    Private ReadOnly _output As StreamWriter
+    Public Status As Integer = 200
+    Public ResponseContentType As String = ""
+    Public ReadOnly Done As New Threading.ManualResetEvent(False)
 
-    Public Sub New()
-        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not Directory.Exists(Path.Combine(root, "002_Demos"))
-            root = Path.GetDirectoryName(root.TrimEnd("/"c))
-        End While
-        Folder = Path.Combine(Path.GetTempPath(), "mv-controls-" & Guid.NewGuid().ToString("N"))
-        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests/WebUI/ControlsSite"), Folder)
-        Dim site As String = Path.Combine(root, "002_Demos/src")
-        For Each d As String In New String() {"highlight", "images", "JS"}
-            CopyTree(Path.Combine(site, d), Path.Combine(Folder, d))
-        Next
-        For Each f As String In New String() {"MBThemes.xml", "DisplayImage.aspx"}
-            File.Copy(Path.Combine(site, f), Path.Combine(Folder, f))
-        Next
-        Directory.CreateDirectory(Path.Combine(Folder, "bin"))
-        For Each dll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-            File.Copy(dll, Path.Combine(Folder, "bin", Path.GetFileName(dll)))
-        Next
-        _host = CType(ApplicationHost.CreateApplicationHost(GetType(PageHost), "/", Folder), PageHost)
+    Public Sub New(ByVal verb As String, ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal output As StreamWriter)
+        MyBase.New(page, query, output)
+        _verb = verb
+        _page = page
+        _body = body
+        _contentType = contentType
+        _output = output
     End Sub
 
-    Private Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
-        Directory.CreateDirectory([to])
-        For Each f As String In Directory.GetFiles(from)
-            File.Copy(f, Path.Combine([to], Path.GetFileName(f)))
-        Next
-        For Each d As String In Directory.GetDirectories(from)
-            CopyTree(d, Path.Combine([to], Path.GetFileName(d)))
-        Next
+    ''' <summary>
+    ''' The whole page path is the file (SimpleWorkerRequest alone takes what follows its first
+    ''' slash as path info).
+    ''' </summary>
+    Public Overrides Function GetUriPath() As String
+        Return "/" & _page
+    End Function
+
+    Public Overrides Function GetFilePath() As String
+        Return "/" & _page
+    End Function
+
+    Public Overrides Function GetPathInfo() As String
+        Return ""
+    End Function
+
+    Public Overrides Function GetFilePathTranslated() As String
+        Return Path.Combine(GetAppPathTranslated(), _page)
+    End Function
+
+    Public Overrides Function GetHttpVerbName() As String
+        Return _verb
+    End Function
+
+    Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
+        Select Case index
+            Case HeaderContentType
+                Return _contentType
+            Case HeaderContentLength
+                Return If(_body Is Nothing, Nothing, CStr(_body.Length))
+            Case HeaderUserAgent
+                Return "Mozilla/5.0 (X11; Linux x86_64) Gecko/20100101"
+        End Select
+        Return MyBase.GetKnownRequestHeader(index)
+    End Function
+
+    Public Overrides Function GetPreloadedEntityBody() As Byte()
+        Return _body
+    End Function
+
+    Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
+        Return True
+    End Function
+
+    Public Overrides Function GetTotalEntityBodyLength() As Integer
+        Return If(_body Is Nothing, 0, _body.Length)
+    End Function
+
+    Public Overrides Sub SendStatus(ByVal statusCode As Integer, ByVal statusDescription As String)
+        Status = statusCode
+        MyBase.SendStatus(statusCode, statusDescription)
     End Sub
 
-    Public Function Request(ByVal page As String, Optional ByVal query As String = "", Optional ByVal body As String = Nothing, Optional ByVal userAgent As String = Chrome, Optional ByVal port As Integer = 80) As HostResponse
-        Return _host.Run(page, query, body, userAgent, Cookie, port)
-    End Function
-
-    Public Function [Get](ByVal page As String, Optional ByVal query As String = "", Optional ByVal userAgent As String = Chrome) As String
-        Return Request(page, query, Nothing, userAgent).Text
-    End Function
-
-    ''' <summary>
-    ''' Posts the page back as a browser would.
-    ''' </summary>
-    Public Function PostBack(ByVal page As String, ByVal html As String, ByVal fields As NameValueCollection, Optional ByVal userAgent As String = Chrome) As String
-        Return Request(page, "", FormOf(html, fields), userAgent).Text
-    End Function
-
-    ''' <summary>
-    ''' The urlencoded form a browser posts back: the page's hidden fields, then the given fields.
-    ''' </summary>
-    Public Function FormOf(ByVal html As String, ByVal fields As NameValueCollection) As String
-        Dim form As New NameValueCollection
-        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
-            form(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
-        Next
-        For Each k As String In fields.AllKeys
-            form(k) = fields(k)
-        Next
-        Dim parts As New List(Of String)
-        For Each k As String In form.AllKeys
-            parts.Add(HttpUtility.UrlEncode(k) & "=" & HttpUtility.UrlEncode(form(k)))
-        Next
-        Return String.Join("&", parts)
-    End Function
-
-    ''' <summary>
-    ''' Renders the page here (or takes its html), then opens it from the site folder in headless Chromium with the
-    ''' given script run after load; what the script leaves in &lt;pre id="out"&gt; comes back.
-    ''' </summary>
-    Public Function Browse(ByVal page As String, ByVal script As String, Optional ByVal html As String = Nothing) As String
-        html = If(html, [Get](page)).Replace("'/highlight/", "'highlight/")
-        Dim file As String = Path.Combine(Folder, Path.GetFileNameWithoutExtension(page) & "-client.html")
-        IO.File.WriteAllText(file, html & "<pre id=""out""></pre><script>window.addEventListener('load', function () { setTimeout(function () { var out = document.getElementById('out'); " & script & " }, 0); });</script>")
-        Return HttpUtility.HtmlDecode(Regex.Match(Chromium("file://" & file), "<pre id=""out"">([\s\S]*?)</pre>").Groups(1).Value)
-    End Function
-
-    ''' <summary>
-    ''' The DOM of the URL after its scripts ran (in virtual time).
-    ''' </summary>
-    Public Function Chromium(ByVal url As String) As String
-        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --allow-file-access-from-files --virtual-time-budget=3000 --dump-dom " & url)
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        info.RedirectStandardError = True
-        Using p As Process = Process.Start(info)
-            p.StandardError.ReadToEndAsync()
-            Dim dom As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return dom
-        End Using
-    End Function
-
-    ''' <summary>
-    ''' Serves GET requests for the hosted pages over HTTP on 127.0.0.1:port until Dispose, for
-    ''' client scripts that call back to their page.
-    ''' </summary>
-    Public Sub Serve(ByVal port As Integer)
-        _listener = New System.Net.HttpListener()
-        _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        _listener.Start()
-        Dim t As New Threading.Thread(Sub()
-                                          While _listener.IsListening
-                                              Try
-                                                  Dim c As System.Net.HttpListenerContext = _listener.GetContext()
-                                                  Dim r As HostResponse = Request(c.Request.Url.AbsolutePath.TrimStart("/"c), c.Request.Url.Query.TrimStart("?"c), Nothing, Chrome, port)
-                                                  c.Response.StatusCode = r.Status
-                                                  If r.Headers.ContainsKey("Content-Type") Then c.Response.ContentType = r.Headers("Content-Type")
-                                                  c.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
-                                                  c.Response.Close()
-                                              Catch ex As Exception
-                                              End Try
-                                          End While
-                                      End Sub)
-        t.IsBackground = True
-        t.Start()
+    Public Overrides Sub SendKnownResponseHeader(ByVal index As Integer, ByVal value As String)
+        If index = HeaderContentType Then ResponseContentType = value
+        MyBase.SendKnownResponseHeader(index, value)
     End Sub
 
-    Private _listener As System.Net.HttpListener
+    Public Overrides Sub SendResponseFromMemory(ByVal data As Byte(), ByVal length As Integer)
+        _output.Flush()
+        _output.BaseStream.Write(data, 0, length)
+    End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If _listener IsNot Nothing Then _listener.Close()
-        Try
-            Directory.Delete(Folder, True)
-        Catch ex As IOException
-        End Try
+    Public Overrides Sub SendResponseFromFile(ByVal filename As String, ByVal offset As Long, ByVal length As Long)
+        Dim data As Byte() = File.ReadAllBytes(filename)
+        If length < 0 Then length = data.Length - offset
+        SendResponseFromMemory(data.Skip(CInt(offset)).Take(CInt(length)).ToArray(), CInt(length))
+    End Sub
+
+    Public Overrides Sub EndOfRequest()
+        MyBase.EndOfRequest()
+        Done.Set()
     End Sub
 End Class
