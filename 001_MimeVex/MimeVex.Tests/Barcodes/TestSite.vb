@@ -36,14 +36,14 @@ Public Class TestSite
                 "<%@ Page Language=""C#"" %>" & vbLf &
                 "<%@ Register TagPrefix=""mv"" Namespace=""MimeVex.Barcode"" Assembly=""MimeVex"" %>" & vbLf &
                 "<html><body><mv:EaseWebControl id=""ez"" runat=""server"" /></body></html>")
-            _host = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", dir), SiteHost)
+            _host = CType(HostedApp.Create(GetType(SiteHost), dir), SiteHost)
         End If
         Return _host
     End Function
 End Class
 
 Public Class SiteHost
-    Inherits MarshalByRefObject
+    Inherits HostedApp
 
     ''' <summary>
     ''' Runs one GET and returns status, content type and body.

@@ -45,13 +45,14 @@ Public Class UIFactoryTests
     Public Sub PageFormIsFilledReadLockedAndClearedFromARow()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "mimevex-uifactory-site-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(dir, "bin"))
+        Dim host As SiteHost = Nothing
         Try
             For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
                 File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)))
             Next
             File.WriteAllText(Path.Combine(dir, "web.config"), "<?xml version=""1.0""?><configuration><system.web><compilation debug=""false"" /></system.web></configuration>")
             File.WriteAllText(Path.Combine(dir, "Form.aspx"), FormPage)
-            Dim host As SiteHost = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", dir), SiteHost)
+            host = CType(HostedApp.Create(GetType(SiteHost), dir), SiteHost)
 
             Dim filled As String = Body(host, "")
             Assert.Contains("status=True;Body=&lt;b&gt;hi&lt;/b&gt;;Born=2020-05-17;City=Oslo;Count=3;Kind=b;Name=Ann;Note=memo;Price=12.5;Rate=0.25;UIStatic=True;errMsg=;", filled)
@@ -72,6 +73,7 @@ Public Class UIFactoryTests
             Dim cleared As String = Body(host, "op=clear")
             Assert.Contains("status=True;Body=;Born=" & Date.Now.ToString("yyyy-MM-dd") & ";City=;Count=0;Kind=b;Name=;Note=;Price=0;Rate=0;", cleared)
         Finally
+            If host IsNot Nothing Then HostedApp.Unload(host)
             Directory.Delete(dir, True)
         End Try
     End Sub

@@ -61,6 +61,7 @@ Public Class GoWebChromiumTests
         Private ReadOnly _listener As New HttpListener()
         Private ReadOnly _site As New GoWebSite()
         Public ReadOnly Port As Integer
+        Private ReadOnly _serving As Thread
 
         Public Sub New()
             Dim probe As New TcpListener(IPAddress.Loopback, 0)
@@ -69,9 +70,9 @@ Public Class GoWebChromiumTests
             probe.Stop()
             _listener.Prefixes.Add("http://127.0.0.1:" & Port & "/")
             _listener.Start()
-            Dim t As New Thread(AddressOf Serve)
-            t.IsBackground = True
-            t.Start()
+            _serving = New Thread(AddressOf Serve)
+            _serving.IsBackground = True
+            _serving.Start()
         End Sub
 
         Private Sub Serve()
@@ -116,7 +117,8 @@ Public Class GoWebChromiumTests
         End Sub
 
         Public Sub [Stop]()
-            _listener.Stop()
+            _listener.Close()
+            _serving.Join(10000)
         End Sub
     End Class
 

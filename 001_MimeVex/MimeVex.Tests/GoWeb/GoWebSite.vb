@@ -42,7 +42,7 @@ Public Class GoWebSite
         File.WriteAllText(Path.Combine(dir, "web.config"), WebConfig)
         File.WriteAllText(Path.Combine(dir, "GoPage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.Tests.GoWebTestPage"" %>")
         File.WriteAllText(Path.Combine(dir, "ImagePage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.GoWeb.GoWebImage"" %>")
-        Return CType(ApplicationHost.CreateApplicationHost(GetType(Upload.SiteHost), "/", dir), Upload.SiteHost)
+        Return CType(HostedApp.Create(GetType(Upload.SiteHost), dir), Upload.SiteHost)
     End Function
 
     ''' <summary>A GET, or a form POST of name/value pairs; keeps the session cookie.</summary>

@@ -11,7 +11,7 @@ Namespace RapidSpell
     ''' 127.0.0.1 for a browser.
     ''' </summary>
     Public Class SiteHost
-        Inherits MarshalByRefObject
+        Inherits HostedApp
 
         Private Shared _host As SiteHost
         Private Shared _folder As String
@@ -43,7 +43,7 @@ Namespace RapidSpell
                     For Each f As String In Directory.GetFiles(baseDir, "*.dll")
                         File.Copy(f, Path.Combine(_folder, "bin", Path.GetFileName(f)))
                     Next
-                    _host = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", _folder), SiteHost)
+                    _host = CType(HostedApp.Create(GetType(SiteHost), _folder), SiteHost)
                 End If
             End SyncLock
             Return _host
@@ -92,6 +92,10 @@ Namespace RapidSpell
                     Dim t As New Threading.Thread(AddressOf Listen)
                     t.IsBackground = True
                     t.Start()
+                    HostedApp.AtEnd(Sub()
+                                        _listener.Close()
+                                        t.Join(10000)
+                                    End Sub)
                 End If
             End SyncLock
             Return "http://127.0.0.1:" & port & "/"
@@ -99,7 +103,12 @@ Namespace RapidSpell
 
         Private Shared Sub Listen()
             While _listener.IsListening
-                Dim ctx As System.Net.HttpListenerContext = _listener.GetContext()
+                Dim ctx As System.Net.HttpListenerContext
+                Try
+                    ctx = _listener.GetContext()
+                Catch ex As Exception
+                    Return
+                End Try
                 Try
                     Dim body As String = Nothing
                     If ctx.Request.HttpMethod = "POST" Then
@@ -126,8 +135,10 @@ Namespace RapidSpell
                     End Select
                     Dim data As Byte() = Encoding.UTF8.GetBytes(answer)
                     ctx.Response.OutputStream.Write(data, 0, data.Length)
-                Finally
                     ctx.Response.Close()
+                Catch ex As Exception
+                    ' The browser went away (or the site failed): drop the connection, serve on.
+                    ctx.Response.Abort()
                 End Try
             End While
         End Sub

@@ -24,7 +24,7 @@ Public Class TipSite
             For Each f As String In Directory.GetFiles(baseDir, "*.dll")
                 File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)))
             Next
-            _host = CType(ApplicationHost.CreateApplicationHost(GetType(TipSiteHost), "/", dir), TipSiteHost)
+            _host = CType(HostedApp.Create(GetType(TipSiteHost), dir), TipSiteHost)
         End If
         Return _host
     End Function
@@ -82,7 +82,7 @@ Public Class TipSite
 End Class
 
 Public Class TipSiteHost
-    Inherits MarshalByRefObject
+    Inherits HostedApp
 
     ''' <summary>
     ''' Runs one request (a POST when body is not Nothing) and returns status and body text.

@@ -7,6 +7,7 @@ Namespace Upload
         Public ReadOnly Site As New UploadSite()
 
         Public Sub Dispose() Implements IDisposable.Dispose
+            Site.Unload()
             Directory.Delete(Site.Root, True)
         End Sub
     End Class

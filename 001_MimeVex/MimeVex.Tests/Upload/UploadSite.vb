@@ -99,7 +99,7 @@ Namespace Upload
 
     ''' <summary>Lives in the test site's application domain and runs its requests.</summary>
     Public Class SiteHost
-        Inherits MarshalByRefObject
+        Inherits HostedApp
 
         Public Function Run(page As String, query As String, verb As String, contentType As String, body As Byte(), cookie As String) As SiteResponse
             Dim wr As New BodyWorkerRequest(page, query, verb, contentType, body, cookie)
@@ -133,7 +133,11 @@ Namespace Upload
             Next
             Files = Path.Combine(Root, "files")
             Directory.CreateDirectory(Files)
-            _host = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", Root), SiteHost)
+            _host = CType(HostedApp.Create(GetType(SiteHost), Root), SiteHost)
+        End Sub
+
+        Public Sub Unload()
+            HostedApp.Unload(_host)
         End Sub
 
         Public Shared Function MakeImage(width As Integer, height As Integer, color As Color) As Byte()

@@ -20,7 +20,7 @@ Namespace WebMisc
 
     ''' <summary>Runs requests against a site folder in its own application domain.</summary>
     Public Class WebHost
-        Inherits MarshalByRefObject
+        Inherits HostedApp
 
         Public Const Chrome As String = "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0.0.0 Safari/537.36"
         Public Const Firefox As String = "Mozilla/5.0 (X11; Linux x86_64; rv:120.0) Gecko/20100101 Firefox/120.0"
@@ -35,7 +35,7 @@ Namespace WebMisc
             For Each f As String In Directory.GetFiles(outDir, "*.dll")
                 File.Copy(f, Path.Combine(site, "bin", Path.GetFileName(f)))
             Next
-            Return CType(ApplicationHost.CreateApplicationHost(GetType(WebHost), "/", site), WebHost)
+            Return CType(HostedApp.Create(GetType(WebHost), site), WebHost)
         End Function
 
         Private Shared Sub CopyTree(ByVal src As String, ByVal dst As String)

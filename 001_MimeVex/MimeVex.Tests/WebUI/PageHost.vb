@@ -103,7 +103,7 @@ End Class
 ''' Lives in the hosted application's domain and runs one request there.
 ''' </summary>
 Public Class PageHost
-    Inherits MarshalByRefObject
+    Inherits HostedApp
 
     Public Function Run(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer) As HostResponse
         Dim wr As New TestWorkerRequest(page, query, body, userAgent, cookie, port)
@@ -148,7 +148,7 @@ Public Class ControlsSiteFixture
         For Each dll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
             File.Copy(dll, Path.Combine(Folder, "bin", Path.GetFileName(dll)))
         Next
-        _host = CType(ApplicationHost.CreateApplicationHost(GetType(PageHost), "/", Folder), PageHost)
+        _host = CType(HostedApp.Create(GetType(PageHost), Folder), PageHost)
     End Sub
 
     Private Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
@@ -229,10 +229,15 @@ Public Class ControlsSiteFixture
         _listener = New System.Net.HttpListener()
         _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         _listener.Start()
-        Dim t As New Threading.Thread(Sub()
-                                          While _listener.IsListening
+        _serving = New Threading.Thread(Sub()
+                                          While True
+                                              Dim c As System.Net.HttpListenerContext
                                               Try
-                                                  Dim c As System.Net.HttpListenerContext = _listener.GetContext()
+                                                  c = _listener.GetContext()
+                                              Catch ex As Exception
+                                                  Exit While ' closed by Dispose (Mono's Close leaves IsListening True)
+                                              End Try
+                                              Try
                                                   Dim r As HostResponse = Request(c.Request.Url.AbsolutePath.TrimStart("/"c), c.Request.Url.Query.TrimStart("?"c), Nothing, Chrome, port)
                                                   c.Response.StatusCode = r.Status
                                                   If r.Headers.ContainsKey("Content-Type") Then c.Response.ContentType = r.Headers("Content-Type")
@@ -242,14 +247,19 @@ Public Class ControlsSiteFixture
                                               End Try
                                           End While
                                       End Sub)
-        t.IsBackground = True
-        t.Start()
+        _serving.IsBackground = True
+        _serving.Start()
     End Sub
 
     Private _listener As System.Net.HttpListener
+    Private _serving As Threading.Thread
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _listener IsNot Nothing Then _listener.Close()
+        If _listener IsNot Nothing Then
+            _listener.Close()
+            _serving.Join(10000)
+        End If
+        HostedApp.Unload(_host)
         Try
             Directory.Delete(Folder, True)
         Catch ex As IOException
