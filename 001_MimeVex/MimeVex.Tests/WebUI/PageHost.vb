@@ -37,7 +37,7 @@ Public Class PageHost
         For Each dll As String In New String() {GetType(PageHost).Assembly.Location, GetType(MimeVex.Web.UI.WebControl).Assembly.Location}
             File.Copy(dll, Path.Combine(bin, Path.GetFileName(dll)))
         Next
-        _host = CType(ApplicationHost.CreateApplicationHost(GetType(PageHostProxy), "/", SiteDir), PageHostProxy)
+        _host = CType(HostedApp.Create(GetType(PageHostProxy), SiteDir), PageHostProxy)
     End Sub
 
     Private Shared Sub CopyTree(ByVal source As String, ByVal target As String)
@@ -90,10 +90,12 @@ Public Class PageHost
         _listener = New HttpListener
         _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         _listener.Start()
-        Dim t As New Threading.Thread(AddressOf Serve)
-        t.IsBackground = True
-        t.Start()
+        _serving = New Threading.Thread(AddressOf Serve)
+        _serving.IsBackground = True
+        _serving.Start()
     End Sub
+
+    Private _serving As Threading.Thread
 
     Private Sub Serve()
         While _listener IsNot Nothing AndAlso _listener.IsListening
@@ -126,8 +128,10 @@ Public Class PageHost
     Public Sub Dispose() Implements IDisposable.Dispose
         If _listener IsNot Nothing Then
             _listener.Close()
+            _serving.Join(10000)
             _listener = Nothing
         End If
+        HostedApp.Unload(_host)
         Try
             Directory.Delete(SiteDir, True)
         Catch ex As IOException
@@ -139,7 +143,7 @@ End Class
 ''' Lives in the site's AppDomain and runs requests there.
 ''' </summary>
 Public Class PageHostProxy
-    Inherits MarshalByRefObject
+    Inherits HostedApp
 
     Public Function Process(ByVal verb As String, ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String) As Object()
         Using output As New MemoryStream
@@ -150,10 +154,6 @@ Public Class PageHostProxy
             writer.Flush()
             Return New Object() {wr.Status, wr.ResponseContentType, output.ToArray()}
         End Using
-    End Function
-
-    Public Overrides Function InitializeLifetimeService() As Object
-        Return Nothing
     End Function
 End Class
 
