@@ -8,6 +8,7 @@
 <!DOCTYPE html>
 <html>
 <head>
+  <meta http-equiv="Content-Type" content="text/html; charset=utf-8" />
   <title>MimeVex Live Demos</title>
 </head>
 <body>
