@@ -88,5 +88,37 @@ Namespace RapidSpell
             Next
             Assert.Contains("finished", SiteHost.PostForm("/Validate.aspx", fields.Concat({"TextBox1", "fine", "L1$HAS_RUN", "true"}).ToArray()))
         End Sub
+        <Fact>
+        Public Sub InlineTextBoxIsAFrameOnlyForCompatibleBrowsers()
+            Dim firefox As String = SiteHost.Get("/Main.aspx")
+            Assert.Contains("<iframe id=""IB1_IF"" src='/MimeVex_RapidSpell_Web_Common/blank.html'", firefox)
+            Assert.Contains("rsw_config[rsw_config.length] = {keys:[""elementID"",""enabled"",""multiline"",", firefox)
+            Assert.Contains("values:[""IB1_IF"",true,false,""'RS_SingleLineTB'"",""'21px'"",""'155px'""", firefox)
+            Assert.Contains("<input type=""text"" name=""IB1"" id=""IB1"" style=""height:21px;width:155px;display:none;"" />", firefox)
+            Dim chromium As String = SiteHost.Instance().Request("Main.aspx", "", Nothing, Nothing, "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0.0.0 Safari/537.36")
+            Assert.DoesNotContain("IB1_IF", chromium)
+            Assert.Contains("<input type=""text"" name=""IB1"" id=""IB1"" style=""height:22px;width:155px;"" />", chromium)
+        End Sub
+
+        <Fact>
+        Public Sub MultipleChecksEachBoxInTurnThenFinishes()
+            Dim main As String = SiteHost.Get("/Main.aspx")
+            Assert.Contains("<input type='hidden' name='FinishedListener' value='M1_NotifyDone'>", main)
+            Assert.Contains("I1_SpellChecker.finishedListener = 'M1_NotifyDone';", main)
+            Assert.Contains("onClick=""M1_RunSpellCheck(true)""", main)
+            ' The multiple's own script, run with the launcher, the inline checker and the window
+            ' standing in for the page: the button, then each box's Finish.
+            Dim script As String = Regex.Match(main, "<span id=""M1""><script type=text/javascript>(.*?)</script>", RegexOptions.Singleline).Groups(1).Value
+            Dim steps As String = WebMisc.NodeJs.Run("var log = [];" & _
+                "var window = {open: function () { log.push('open'); return {closed: false, focus: function () {}, close: function () { log.push('close'); } }; }};" & _
+                "function alert(m) { log.push('alert ' + m); }" & _
+                "function popUpCheckSpellingL1(o) { log.push('popup ' + o); }" & _
+                "var rsTCIntL1 = {getText: function () { return 'teh'; }};" & _
+                "var I1_SpellChecker = {state: 'edit', OnSpellButtonClicked: function () { log.push('inline I1'); }};" & _
+                script & vbLf & "M1_RunSpellCheck(true); M1_NotifyDone(true); M1_NotifyDone(true); console.log(log.join('|'));")
+            Assert.Equal("open|popup rsTCIntL1|inline I1|close|alert The Spelling Check Is Complete.", steps)
+            Dim checker As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "teh", "mode", "popup", "InterfaceObject", "rsTCIntL1", "FinishedListener", "M1_NotifyDone", "InformFinishListenerOfState", "True")
+            Assert.Contains("if (window.opener.M1_NotifyDone) window.opener.M1_NotifyDone(spellCheckFinished);", checker)
+        End Sub
     End Class
 End Namespace
