@@ -1,6 +1,4 @@
 Imports System.Diagnostics
-Imports System.Net.Sockets
-Imports System.Threading
 
 ''' <summary>
 ''' Starts dnsmasq (UDP 127.0.0.1:15353, no upstream) and an aiosmtpd peer (127.0.0.1:25, the port
@@ -17,7 +15,7 @@ Public Class NetworkPeers
 
     Public Sub New()
         Directory.CreateDirectory(folder)
-        Start("/usr/sbin/dnsmasq", "-k --no-resolv --no-hosts --listen-address=127.0.0.1 --bind-interfaces --port=" & DnsPort &
+        processes.Add(StartPeer("/usr/sbin/dnsmasq", "-k --no-resolv --no-hosts --listen-address=127.0.0.1 --bind-interfaces --port=" & DnsPort &
               " --user=root --pid-file=" & Path.Combine(folder, "dnsmasq.pid") & " --local=/test/" &
               " --mx-host=example.test,mail.example.test,10 --host-record=mail.example.test,127.0.0.1" &
               " --host-record=nomx.example.test,127.0.0.9 --txt-record=example.test,""v=spf1 -all""" &
@@ -29,11 +27,7 @@ Public Class NetworkPeers
               " --dns-rr=rr.example.test,14,0172076578616D706C650474657374000165076578616D706C65047465737400" &
               " --dns-rr=rr.example.test,17,027270076578616D706C650474657374000174076578616D706C65047465737400" &
               " --dns-rr=rr.example.test,20,0F31353038363230323830303332313703303034" &
-              " --dns-rr=rr.example.test,33,0000000513C403736970076578616D706C65047465737400 --dns-rr=rr.example.test,25,010003050102")
-        For i As Integer = 1 To 100
-            If File.Exists(Path.Combine(folder, "dnsmasq.pid")) Then Exit For
-            Thread.Sleep(100)
-        Next
+              " --dns-rr=rr.example.test,33,0000000513C403736970076578616D706C65047465737400 --dns-rr=rr.example.test,25,010003050102", DnsPort))
         File.WriteAllText(Path.Combine(folder, "rcpt.py"),
             "class Handler:" & vbLf &
             "    async def handle_RCPT(self, server, session, envelope, address, rcpt_options):" & vbLf &
@@ -41,44 +35,12 @@ Public Class NetworkPeers
             "            return '550 5.1.1 unknown user'" & vbLf &
             "        envelope.rcpt_tos.append(address)" & vbLf &
             "        return '250 OK'" & vbLf)
-        Dim smtp As ProcessStartInfo = Info("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:25 -c rcpt.Handler")
-        smtp.EnvironmentVariables("PYTHONPATH") = folder
-        processes.Add(Process.Start(smtp))
-        WaitForTcp(25)
-    End Sub
-
-    Private Shared Function Info(ByVal file As String, ByVal arguments As String) As ProcessStartInfo
-        Dim psi As New ProcessStartInfo(file, arguments)
-        psi.UseShellExecute = False
-        psi.RedirectStandardOutput = True
-        psi.RedirectStandardError = True
-        Return psi
-    End Function
-
-    Private Sub Start(ByVal file As String, ByVal arguments As String)
-        processes.Add(Process.Start(Info(file, arguments)))
-    End Sub
-
-    Private Shared Sub WaitForTcp(ByVal port As Integer)
-        For i As Integer = 1 To 100
-            Try
-                Using client As New TcpClient()
-                    client.Connect("127.0.0.1", port)
-                    Return
-                End Using
-            Catch ex As SocketException
-                Thread.Sleep(100)
-            End Try
-        Next
+        processes.Add(StartPeer("/usr/bin/env", "PYTHONPATH=" & folder & " /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:25 -c rcpt.Handler", 25))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each p As Process In processes
-            Try
-                If Not p.HasExited Then p.Kill()
-                p.WaitForExit(5000)
-            Catch ex As Exception
-            End Try
+            StopPeer(p)
         Next
         Try
             Directory.Delete(folder, True)

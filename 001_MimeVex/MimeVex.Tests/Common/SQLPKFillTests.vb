@@ -1,6 +1,4 @@
 Imports System.Diagnostics
-Imports System.Net.Sockets
-Imports System.Threading
 Imports MimeVex.Common
 
 ''' <summary>
@@ -21,44 +19,10 @@ Public Class SQLPKFillTests
         Run("/bin/chmod", "777 " & folder)
         Dim bin As String = "/usr/lib/postgresql/15/bin/"
         Run("/usr/sbin/runuser", "-u postgres -- " & bin & "initdb -A trust -U postgres -D " & folder & "/data")
-        Start("/usr/sbin/runuser", "-u postgres -- " & bin & "postgres -D " & folder & "/data -h 127.0.0.1 -p " & PgPort & " -k " & folder)
-        WaitForTcp(PgPort)
+        processes.Add(StartPeer("/usr/sbin/runuser", "-u postgres -- " & bin & "postgres -D " & folder & "/data -h 127.0.0.1 -p " & PgPort & " -k " & folder, PgPort))
         Run("/usr/bin/psql", "-h 127.0.0.1 -p " & PgPort & " -U postgres -c ""create table codes (code varchar(20)); insert into codes values ('AB0041'), ('AB0007'), ('CD0099');""")
         Dim stub As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/tds_standin.py"))
-        Start("/usr/bin/python3", stub & " " & TdsPort & " ""host=127.0.0.1 port=" & PgPort & " user=postgres dbname=postgres""")
-        WaitForTcp(TdsPort)
-    End Sub
-
-    Private Shared Function Info(ByVal file As String, ByVal arguments As String) As ProcessStartInfo
-        Dim psi As New ProcessStartInfo(file, arguments)
-        psi.UseShellExecute = False
-        psi.RedirectStandardOutput = True
-        psi.RedirectStandardError = True
-        Return psi
-    End Function
-
-    Private Shared Sub Run(ByVal file As String, ByVal arguments As String)
-        Using p As Process = Process.Start(Info(file, arguments))
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-        End Using
-    End Sub
-
-    Private Sub Start(ByVal file As String, ByVal arguments As String)
-        processes.Add(Process.Start(Info(file, arguments)))
-    End Sub
-
-    Private Shared Sub WaitForTcp(ByVal port As Integer)
-        For i As Integer = 1 To 150
-            Try
-                Using client As New TcpClient()
-                    client.Connect("127.0.0.1", port)
-                    Return
-                End Using
-            Catch ex As SocketException
-                Thread.Sleep(100)
-            End Try
-        Next
+        processes.Add(StartPeer("/usr/bin/python3", stub & " " & TdsPort & " ""host=127.0.0.1 port=" & PgPort & " user=postgres dbname=postgres""", TdsPort))
     End Sub
 
     <Fact>

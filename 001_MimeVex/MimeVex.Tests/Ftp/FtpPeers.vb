@@ -8,71 +8,14 @@ Imports MimeVex.Web.UI.Ftp
 Namespace FtpTests
 
     ''' <summary>
-    ''' Starts the loopback peers of the FTP tests (pyftpdlib, microsocks, tinyproxy, danted) on
-    ''' free ports of 127.0.0.1 and stops them again.
+    ''' Host, account and folders of the FTP tests' loopback peers (pyftpdlib, microsocks,
+    ''' tinyproxy, danted), which Peers starts on free ports of 127.0.0.1 and stops again.
     ''' </summary>
     Friend Module FtpPeers
 
         Public Const Host As String = "127.0.0.1"
         Public Const UserName As String = "user"
         Public Const Password As String = "pass"
-
-        Public Function FreePort() As Integer
-            Dim listener As New TcpListener(IPAddress.Loopback, 0)
-            listener.Start()
-            Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-            listener.Stop()
-            Return port
-        End Function
-
-        ''' <summary>
-        ''' Starts a program and waits until it accepts connections on the port.
-        ''' </summary>
-        Public Function StartPeer(fileName As String, arguments As String, port As Integer) As Process
-            Dim info As New ProcessStartInfo(fileName, arguments)
-            info.UseShellExecute = False
-            info.RedirectStandardOutput = True
-            info.RedirectStandardError = True
-            Dim peer As Process = Process.Start(info)
-            AddHandler peer.OutputDataReceived, Sub(s, e)
-                                                End Sub
-            AddHandler peer.ErrorDataReceived, Sub(s, e)
-                                               End Sub
-            peer.BeginOutputReadLine()
-            peer.BeginErrorReadLine()
-
-            Dim deadline As Date = Date.Now.AddSeconds(15)
-            Do
-                Try
-                    Using probe As New TcpClient()
-                        probe.Connect(Host, port)
-                    End Using
-                    Return peer
-                Catch ex As SocketException
-                    If peer.HasExited OrElse Date.Now > deadline Then
-                        StopPeer(peer)
-                        Throw New InvalidOperationException(fileName & " did not start on port " & port, ex)
-                    End If
-                    Thread.Sleep(100)
-                End Try
-            Loop
-        End Function
-
-        Public Sub StopPeer(peer As Process)
-            If peer Is Nothing Then Exit Sub
-            Try
-                ' SIGTERM lets a peer that forks (danted) take its children down with it.
-                If Not peer.HasExited Then
-                    Try
-                        Process.Start("/bin/kill", "-TERM " & peer.Id).WaitForExit()
-                    Catch ex As ComponentModel.Win32Exception
-                    End Try
-                End If
-                If Not peer.WaitForExit(5000) Then peer.Kill()
-                peer.WaitForExit(5000)
-            Catch ex As InvalidOperationException
-            End Try
-        End Sub
 
         Public Function NewTempDirectory() As String
             Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "mimevex-ftp-" & Guid.NewGuid().ToString("N"))

@@ -1,5 +1,4 @@
 Imports System.Diagnostics
-Imports System.Net.Sockets
 Imports System.Threading
 
 ''' <summary>
@@ -68,38 +67,8 @@ Public Class MailPeers
         smtpd_ = Process.Start(p)
         If smtpd_.StandardOutput.ReadLine() <> "ready" Then Throw New Exception("aiosmtpd did not start")
         For Each port As Integer In New Integer() {10110, 10143, 10995}
-            WaitPort(port)
+            WaitForPort(port)
         Next
-    End Sub
-
-    Public Shared Function Run(ByVal file As String, ByVal args As String) As String
-        Return Run(New ProcessStartInfo(file, args))
-    End Function
-
-    Public Shared Function Run(ByVal psi As ProcessStartInfo) As String
-        psi.UseShellExecute = False
-        psi.RedirectStandardOutput = True
-        psi.RedirectStandardError = True
-        Using p As Process = Process.Start(psi)
-            Dim err As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
-            Dim out As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New Exception(psi.FileName & " " & psi.Arguments & ": " & err.Result)
-            Return out
-        End Using
-    End Function
-
-    Private Shared Sub WaitPort(ByVal port As Integer)
-        For i As Integer = 1 To 100
-            Try
-                Using c As New TcpClient("127.0.0.1", port)
-                    Return
-                End Using
-            Catch
-                Thread.Sleep(100)
-            End Try
-        Next
-        Throw New Exception("port " & port & " not listening")
     End Sub
 
     ''' <summary>Puts a message into a user's maildir (new/).</summary>

@@ -190,28 +190,17 @@ Public Class ImportFromUriTests
         Dim dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         File.WriteAllText(Path.Combine(dir, "page.html"), "<a href=""/top.html"">t</a><img src=""img/a.gif""><a href=""http://example.test/x"">x</a> Grüße", Encoding.UTF8)
-        Dim psi As New ProcessStartInfo("/usr/bin/python3", "-m http.server 10080 --bind 127.0.0.1 --directory " & dir)
-        psi.UseShellExecute = False
-        psi.RedirectStandardError = True
-        psi.RedirectStandardOutput = True
-        Dim server As Process = Process.Start(psi)
+        Dim server As Process = StartPeer("/usr/bin/python3", "-m http.server 10080 --bind 127.0.0.1 --directory " & dir, 10080)
         Try
             Dim part As New Build.BodyPart
-            For i As Integer = 1 To 50
-                Try
-                    part.ImportFromURI("http://127.0.0.1:10080/page.html", "http://127.0.0.1:10080/base")
-                    Exit For
-                Catch e As MimeVex.Mail.Smtp.SMTPImportException When i < 50
-                    Threading.Thread.Sleep(100)
-                End Try
-            Next
+            part.ImportFromURI("http://127.0.0.1:10080/page.html", "http://127.0.0.1:10080/base")
             Assert.Equal(Build.BodyPartFormat.HTML, part.Format)
             Assert.Contains("href=""http://127.0.0.1:10080/base/top.html""", part.Body)
             Assert.Contains("src=""http://127.0.0.1:10080/base/img/a.gif""", part.Body)
             Assert.Contains("href=""http://example.test/x""", part.Body)
             Assert.Contains("Grüße", part.Body)
         Finally
-            server.Kill()
+            StopPeer(server)
         End Try
     End Sub
 End Class
