@@ -1,61 +1,14 @@
 Imports System.IO
 Imports System.Text
-Imports System.Text.RegularExpressions
 
 Namespace Mail.Message.Parse
     Friend Class EncodingUtils
-        Private Shared ReadOnly word_ As New Regex("=\?([^?]+)\?([BbQq])\?([^?]*)\?=")
-
         ''' <summary>
         ''' Decodes RFC 2047 encoded words; whitespace between two encoded words is dropped.
         ''' </summary>
         Public Shared Function unMime(ByVal str As String) As String
             If str Is Nothing Then Return Nothing
-            Dim sb As New StringBuilder
-            Dim last As Integer = 0
-            Dim lastWasWord As Boolean = False
-            For Each m As Match In word_.Matches(str)
-                Dim between As String = str.Substring(last, m.Index - last)
-                If Not (lastWasWord AndAlso between.Trim().Length = 0) Then sb.Append(between)
-                sb.Append(decodeWord(m))
-                last = m.Index + m.Length
-                lastWasWord = True
-            Next
-            sb.Append(str.Substring(last))
-            Return sb.ToString()
-        End Function
-
-        Private Shared Function decodeWord(ByVal m As Match) As String
-            Try
-                Dim charset As String = m.Groups(1).Value
-                Dim star As Integer = charset.IndexOf("*"c)
-                If star <> -1 Then charset = charset.Substring(0, star)
-                Dim enc As Encoding = Encoding.GetEncoding(charset)
-                Dim text As String = m.Groups(3).Value
-                Dim bytes() As Byte
-                If m.Groups(2).Value.ToUpperInvariant() = "B" Then
-                    bytes = Convert.FromBase64String(text)
-                Else
-                    Dim ms As New MemoryStream
-                    Dim i As Integer = 0
-                    Do While i < text.Length
-                        Dim c As Char = text.Chars(i)
-                        If c = "_"c Then
-                            ms.WriteByte(32)
-                        ElseIf c = "="c AndAlso i + 2 < text.Length Then
-                            ms.WriteByte(Convert.ToByte(text.Substring(i + 1, 2), 16))
-                            i += 2
-                        Else
-                            ms.WriteByte(CByte(AscW(c) And 255))
-                        End If
-                        i += 1
-                    Loop
-                    bytes = ms.ToArray()
-                End If
-                Return enc.GetString(bytes)
-            Catch
-                Return m.Value
-            End Try
+            Return MimeVex.Mail.Imap.IMAP.decodeParameter(str)
         End Function
 
         Public Shared Function qpCopy(ByVal out As Stream, ByVal [in] As Stream, ByVal length As Long) As Long
