@@ -12,9 +12,6 @@ Namespace Common.EmailChecker
     Friend Class MailServer
 
         Private Const SmtpPort As Integer = 25
-        Private Const MxType As UShort = 15
-        Private Const AType As UShort = 1
-        Private Const InClass As UShort = 1
 
         ' Addresses seen in the additional section of MX answers, and the DNS servers that gave
         ' them, so that New(hostName) can reach the exchange without the machine's resolver.
@@ -66,7 +63,7 @@ Namespace Common.EmailChecker
             Dim lastError As Exception = Nothing
             For Each server As IPEndPoint In servers
                 Try
-                    response = Query(server, domain, MxType, timeout)
+                    response = Query(server, domain, timeout)
                     Exit For
                 Catch ex As DnsLookupException
                     Throw
@@ -100,12 +97,12 @@ Namespace Common.EmailChecker
             Return names
         End Function
 
-        Private Shared Function Query(ByVal server As IPEndPoint, ByVal name As String, ByVal type As UShort, ByVal timeout As Integer) As DnsMessage
+        Private Shared Function Query(ByVal server As IPEndPoint, ByVal name As String, ByVal timeout As Integer) As DnsMessage
             Using client As New DnsClient(server)
                 client.ReceiveTimeout = timeout
                 Dim request As New DnsMessage
                 request.RecursionDesired = True
-                request.DnsQuestions.Add(New DnsQuestion(name, type, InClass))
+                request.DnsQuestions.Add(New DnsQuestion(name, DnsTypes.MX, DnsClasses.IN))
                 client.Send(request)
                 Dim response As DnsMessage = client.Receive()
                 If response.ResponseCode <> 0 Then
@@ -116,7 +113,7 @@ Namespace Common.EmailChecker
         End Function
 
         ''' <summary>
-        ''' The exchange's address: from the MX answer's additional section, else an A query on the
+        ''' The exchange's address: from the MX answer's additional section, else a lookup on the
         ''' DNS servers that named it.
         ''' </summary>
         Private Function GetAddress() As IPAddress
@@ -132,10 +129,11 @@ Namespace Common.EmailChecker
                 Dim list As IPAddress() = DnsClient.DnsServerList
                 servers = New IPEndPoint() {New IPEndPoint(list(0), 53)}
             End If
-            Dim response As DnsMessage = Query(servers(0), Me._hostName, AType, Me._timeout)
-            For Each record As ResourceRecord In response.AnswerResourceRecords
-                If TypeOf record Is ARecord Then Return New IPAddress(CLng(DirectCast(record, ARecord).Address))
-            Next
+            Using client As New DnsClient(servers(0))
+                client.ReceiveTimeout = Me._timeout
+                Dim addresses As IPAddress() = client.Lookup(Me._hostName)
+                If addresses.Length > 0 Then Return addresses(0)
+            End Using
             Throw New EmailCheckerException("The mail server " & Me._hostName & " has no address.")
         End Function
 
