@@ -1,5 +1,5 @@
 ' GoLayoutForceDirectedNetwork: the network of GoLayoutNetwork.vb over the force-directed node
-' and link classes, which GoLayoutForceDirected builds and walks.
+' and link classes, with the members GoLayoutForceDirected and those classes call.
 Imports System.Runtime.InteropServices
 Imports System.Security.Permissions
 
@@ -31,7 +31,7 @@ Namespace GoWeb.Layout
                 nllink = CreateNetworkLink()
                 nllink.GoObject = ilink.GoObject
                 ' An end is filled only when that node's GoObject is a GoGroup. For any other node
-                ' the end stays Nothing, and DeleteUselessLinks later drops such a link.
+                ' the end stays Nothing.
                 If ilink.FromNode IsNot Nothing Then
                     Dim g As GoGroup = TryCast(ilink.FromNode.GoObject, GoGroup)
                     If g IsNot Nothing Then
@@ -182,41 +182,6 @@ Namespace GoWeb.Layout
             Return New GoLayoutForceDirectedNode()
         End Function
 
-        Public Sub DeleteArtificialNodes()
-            ' first find all of the nodes with no objects
-            Dim nodestobedeleted As New NodeArrayList
-            ' Candidates are collected first because DeleteNode removes from the live list that
-            ' Nodes walks. Deleting inside this loop would shift elements and skip some.
-            For Each node As GoLayoutForceDirectedNode In Nodes
-                If node.GoObject Is Nothing Then
-                    nodestobedeleted.Add(node)
-                End If
-            Next
-            For Each nodetobedeleted As GoLayoutForceDirectedNode In nodestobedeleted
-                DeleteNode(nodetobedeleted)
-            Next
-
-            ' Links are collected only after the nodes are deleted, so links already removed along
-            ' with those nodes are not visited.
-            Dim linkstobedeleted As New LinkArrayList
-            For Each link As GoLayoutForceDirectedLink In Links
-                If link.GoObject Is Nothing Then
-                    linkstobedeleted.Add(link)
-                End If
-            Next
-            For Each linktobedeleted As GoLayoutForceDirectedLink In linkstobedeleted
-                DeleteLink(linktobedeleted)
-            Next
-        End Sub
-
-        Public Sub DeleteLink(ByVal ilink As IGoLink)
-            If ilink Is Nothing Then Return
-            Dim nllink As GoLayoutForceDirectedLink = FindLink(ilink.GoObject)
-            If nllink IsNot Nothing Then
-                DeleteLink(nllink)
-            End If
-        End Sub
-
         Public Sub DeleteLink(ByVal link As GoLayoutForceDirectedLink)
             If link Is Nothing Then Return
             ' FromNode and ToNode stay set on the link. Only the nodes' lists and this network's
@@ -233,58 +198,12 @@ Namespace GoWeb.Layout
             RemoveLink(link)
         End Sub
 
-        Public Sub DeleteNode(ByVal node As GoObject)
-            If node Is Nothing Then Return
-            Dim nlnode As GoLayoutForceDirectedNode = FindNode(node)
-            If nlnode IsNot Nothing Then
-                DeleteNode(nlnode)
-            End If
-        End Sub
-
-        Public Sub DeleteNode(ByVal node As GoLayoutForceDirectedNode)
-            If node Is Nothing Then Return
-            Dim i As Integer = myNetworkNodes.IndexOf(node)
-            If i <> -1 Then
-                ' The node is removed before its links. RemoveNode leaves the node's link lists
-                ' alone, and they are read below.
-                RemoveNode(node, i)
-                ' automatically remove any links connected to this node
-                Dim linkList As LinkArrayList = node.SourceLinksList
-                ' Walks backward so that entries DeleteLink removes from this list do not shift
-                ' the ones still to visit. A self link sits in both lists; on its second
-                ' DeleteLink, RemoveLink does nothing because the link is no longer listed.
-                For j As Integer = linkList.Count - 1 To 0 Step -1
-                    Dim link As GoLayoutForceDirectedLink = linkList(j)
-                    DeleteLink(link)
-                Next
-                linkList = node.DestinationLinksList
-                For j As Integer = linkList.Count - 1 To 0 Step -1
-                    Dim link As GoLayoutForceDirectedLink = linkList(j)
-                    DeleteLink(link)
-                Next
-            End If
-        End Sub
-
         Public Sub DeleteSelfLinks()
             Dim linkstobedeleted As New LinkArrayList
             For Each link As GoLayoutForceDirectedLink In Links
                 ' This is also true when both ends are Nothing, so such links are removed here as
                 ' well.
                 If link.FromNode Is link.ToNode Then
-                    linkstobedeleted.Add(link)
-                End If
-            Next
-            For i As Integer = 0 To linkstobedeleted.Count - 1
-                DeleteLink(linkstobedeleted(i))
-            Next
-        End Sub
-
-        Friend Sub DeleteUselessLinks()
-            Dim linkstobedeleted As New LinkArrayList
-            For Each link As GoLayoutForceDirectedLink In Links
-                ' Catches links from AddLink(IGoLink) whose end node was not a GoGroup or whose
-                ' end was Nothing.
-                If link.FromNode Is Nothing OrElse link.ToNode Is Nothing Then
                     linkstobedeleted.Add(link)
                 End If
             Next
@@ -324,15 +243,8 @@ Namespace GoWeb.Layout
             Return coll
         End Function
 
-        Friend Shared Function IsSingleton(ByVal n As GoLayoutForceDirectedNode) As Boolean
-            ' True only for a node with no links in either direction.
-            If n.SourceLinksList.Count > 0 Then Return False
-            Return n.DestinationLinksList.Count <= 0
-        End Function
-
         Public Function LinkNodes(ByVal fromNode As GoLayoutForceDirectedNode, ByVal toNode As GoLayoutForceDirectedNode, ByVal obj As GoObject) As GoLayoutForceDirectedLink
-            ' Also returns Nothing when either node belongs to another network. obj may be
-            ' Nothing; such a link counts as artificial and DeleteArtificialNodes removes it.
+            ' Also returns Nothing when either node belongs to another network.
             If fromNode IsNot Nothing AndAlso toNode IsNot Nothing AndAlso fromNode.Network Is Me AndAlso toNode.Network Is Me Then
                 Dim link As GoLayoutForceDirectedLink = CreateNetworkLink()
                 link.GoObject = obj
@@ -361,16 +273,6 @@ Namespace GoWeb.Layout
             Return FindNode(node)
         End Function
 
-        Public Sub RemoveAllNodesAndLinks()
-            ' New containers are made rather than clearing the old ones. Enumerators already
-            ' handed out keep the old lists, and the dropped nodes and links keep their Network
-            ' value.
-            myNetworkNodes = New NodeArrayList
-            myNetworkLinks = New LinkArrayList
-            myMapGoObjToNode = New Hashtable
-            myMapGoObjToLink = New Hashtable
-        End Sub
-
         Friend Sub RemoveLink(ByVal link As GoLayoutForceDirectedLink)
             If link Is Nothing Then Return
             Dim i As Integer = myNetworkLinks.IndexOf(link)
@@ -386,104 +288,6 @@ Namespace GoWeb.Layout
             End If
         End Sub
 
-        Friend Sub RemoveNode(ByVal node As GoLayoutForceDirectedNode, ByVal pos As Integer)
-            If node Is Nothing Then Return
-            ' If the node is not listed, IndexOf gives -1 and RemoveAt ignores it. The map entry
-            ' and Network are still cleared.
-            If pos < 0 Then pos = myNetworkNodes.IndexOf(node)
-            myNetworkNodes.RemoveAt(pos)
-            Dim gogobj As GoObject = node.GoObject
-            If gogobj IsNot Nothing Then
-                myMapGoObjToNode.Remove(gogobj)
-            End If
-            node.Network = Nothing
-        End Sub
-
-        Public Sub ReverseLink(ByVal link As GoLayoutForceDirectedLink)
-            If link Is Nothing Then Return
-            Dim fromnode As GoLayoutForceDirectedNode = link.FromNode
-            Dim tonode As GoLayoutForceDirectedNode = link.ToNode
-            If fromnode IsNot Nothing AndAlso tonode IsNot Nothing Then
-                ' The link is detached using its old roles before the ends are swapped, then
-                ' reattached on the opposite sides, so the old from node now lists it as a source.
-                ' A link with a missing end is left unreversed.
-                fromnode.DeleteDestinationLink(link)
-                tonode.DeleteSourceLink(link)
-                link.ReverseLink()
-                fromnode.AddSourceLink(link)
-                tonode.AddDestinationLink(link)
-            End If
-        End Sub
-
-        Public Function SplitIntoSubNetworks() As System.Collections.IEnumerator
-            ' at the moment, must have it in this order for it to work!
-            DeleteArtificialNodes()
-            ' Links missing an end would otherwise keep their node from counting as a singleton.
-            DeleteUselessLinks()
-            ' Without this, a node whose only link is to itself would come back as a one-node
-            ' subnetwork. After this step, such a node is left behind as a singleton.
-            DeleteSelfLinks()
-            Dim list As New ArrayList()
-            Dim found As Boolean = True
-            ' Each pass moves one whole connected component out of this network, which changes
-            ' Nodes. The For Each is therefore left at once and a fresh scan starts. The loop ends
-            ' when only nodes with no links remain; those stay in this network and are in no
-            ' returned subnetwork.
-            While found
-                found = False
-                For Each node As GoLayoutForceDirectedNode In Nodes
-                    If Not IsSingleton(node) Then
-                        Dim net As New GoLayoutForceDirectedNetwork()
-                        list.Add(net)
-                        TraverseSubnet(net, node)
-                        found = True
-                        Exit For
-                    End If
-                Next
-            End While
-            ' Puts the largest NodeCount first. ArrayList.Sort is not stable, so networks of equal
-            ' size come back in no fixed order.
-            list.Sort(New NetworkCountComparer())
-            Return list.GetEnumerator()
-        End Function
-
-        Private Sub TraverseSubnet(ByVal net As GoLayoutForceDirectedNetwork, ByVal n As GoLayoutForceDirectedNode)
-            If n Is Nothing OrElse n.Network Is net Then
-                Return
-            End If
-            RemoveNode(n, -1)
-            net.AddNode(n)
-            For Each link As GoLayoutForceDirectedLink In n.SourceLinks
-                If link.Network IsNot net Then
-                    ' RemoveLink is used rather than DeleteLink so that the nodes' link lists stay
-                    ' intact and the walk can still follow them.
-                    RemoveLink(link)
-                    net.AddLink(link)
-                    TraverseSubnet(net, link.FromNode)
-                End If
-            Next
-            For Each link As GoLayoutForceDirectedLink In n.DestinationLinks
-                If link.Network IsNot net Then
-                    RemoveLink(link)
-                    net.AddLink(link)
-                    TraverseSubnet(net, link.ToNode)
-                End If
-            Next
-        End Sub
-
-        Protected ReadOnly Property GoObjToLinkMap() As Hashtable
-            Get
-                ' This is the live table, not a copy.
-                Return myMapGoObjToLink
-            End Get
-        End Property
-
-        Protected ReadOnly Property GoObjToNodeMap() As Hashtable
-            Get
-                Return myMapGoObjToNode
-            End Get
-        End Property
-
         Public Property Layout() As GoLayoutTree Implements IGoLayoutNetwork.Layout
             Get
                 ' This is held for callers only; nothing in this class reads it.
@@ -494,27 +298,9 @@ Namespace GoWeb.Layout
             End Set
         End Property
 
-        Public ReadOnly Property LinkCount() As Integer
-            Get
-                Return myNetworkLinks.Count
-            End Get
-        End Property
-
         Public ReadOnly Property Links() As LinkEnumerator
             Get
                 Return New LinkEnumerator(myNetworkLinks)
-            End Get
-        End Property
-
-        Friend ReadOnly Property LinksArray() As LinkArrayList
-            Get
-                Return myNetworkLinks
-            End Get
-        End Property
-
-        Public ReadOnly Property NodeCount() As Integer
-            Get
-                Return myNetworkNodes.Count
             End Get
         End Property
 
@@ -687,28 +473,6 @@ Namespace GoWeb.Layout
                 myIndex = -1
             End Sub
         End Structure
-
-        Friend Class NetworkCountComparer
-            Implements IComparer
-
-            Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
-                ' Sorts larger networks first: node counts 7 and 3 give -1, so 7 comes first.
-                ' Anything that is not a GoLayoutForceDirectedNetwork compares as equal.
-                Dim xx As GoLayoutForceDirectedNetwork = TryCast(x, GoLayoutForceDirectedNetwork)
-                Dim yy As GoLayoutForceDirectedNetwork = TryCast(y, GoLayoutForceDirectedNetwork)
-                If xx Is Nothing OrElse yy Is Nothing Then Return 0
-                If xx.NodeCount < yy.NodeCount Then
-                    Return 1
-                ElseIf xx.NodeCount = yy.NodeCount Then
-                    Return 0
-                Else
-                    Return -1
-                End If
-            End Function
-
-            Public Sub New()
-            End Sub
-        End Class
 
         <Serializable()> _
         Friend Class NodeArrayList
