@@ -398,10 +398,6 @@ Namespace GoWeb
             If Not myObservers.Contains(obj) Then myObservers.Add(obj)
         End Sub
 
-        Public Sub RemoveObserver(ByVal obj As GoObject)
-            If myObservers IsNot Nothing Then myObservers.Remove(obj)
-        End Sub
-
         Public Shared Function FindCommonParent(ByVal a As GoObject, ByVal b As GoObject) As GoObject
             If a Is Nothing OrElse b Is Nothing Then Return Nothing
             Dim p As GoObject = a

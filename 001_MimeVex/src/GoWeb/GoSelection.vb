@@ -69,15 +69,6 @@ Namespace GoWeb
             If so IsNot Nothing AndAlso so.CanView() Then so.AddSelectionHandles(Me, obj)
         End Sub
 
-        ''' <summary>Renews the handles of every selected object (after they moved).</summary>
-        Public Sub UpdateHandles()
-            For Each obj As GoObject In CopyArray()
-                Dim so As GoObject = obj.SelectionObject
-                If so IsNot Nothing Then so.RemoveSelectionHandles(Me)
-                AddHandles(obj)
-            Next
-        End Sub
-
         ''' <summary>A small square (or diamond) handle centred on loc.</summary>
         Public Overridable Function CreateResizeHandle(ByVal obj As GoObject, ByVal selectedObj As GoObject, ByVal loc As PointF, ByVal handleId As Integer, ByVal filled As Boolean) As IGoHandle
             If myView Is Nothing Then Return Nothing

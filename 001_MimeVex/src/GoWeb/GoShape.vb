@@ -52,18 +52,6 @@ Namespace GoWeb
             End Set
         End Property
 
-        Public ReadOnly Property PenInfo() As GoPenInfo
-            Get
-                Return myPenInfo
-            End Get
-        End Property
-
-        Public ReadOnly Property BrushInfo() As GoBrushInfo
-            Get
-                Return myBrushInfo
-            End Get
-        End Property
-
         Friend ReadOnly Property InternalPenWidth() As Single
             Get
                 If myPenInfo Is Nothing Then Return 0

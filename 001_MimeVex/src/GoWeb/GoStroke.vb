@@ -50,14 +50,6 @@ Namespace GoWeb
             PointsChanged(old)
         End Sub
 
-        Public Sub SetPoint(ByVal i As Integer, ByVal p As PointF)
-            If i < 0 OrElse i >= myPointsCount Then Throw New ArgumentOutOfRangeException("i")
-            If myPoints(i) = p Then Return
-            Dim old As PointF() = GetPoints()
-            myPoints(i) = p
-            PointsChanged(old)
-        End Sub
-
         Public Function AddPoint(ByVal p As PointF) As Integer
             InsertPoint(myPointsCount, p)
             Return myPointsCount - 1
@@ -85,11 +77,6 @@ Namespace GoWeb
             myPoints = a
             myPointsCount -= 1
             PointsChanged(old)
-        End Sub
-
-        Public Sub ClearPoints()
-            If myPointsCount = 0 Then Return
-            SetPoints(New PointF() {})
         End Sub
 
         Private Sub PointsChanged(ByVal old As PointF())
