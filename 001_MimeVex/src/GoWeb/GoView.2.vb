@@ -179,7 +179,7 @@ Partial Public Class GoView
     ''' This includes being allowed to interact with objects in this view, as well as
     ''' what is permissible in the document.
     ''' </remarks>
-    Public Overridable Function CanCopyObjects() As Boolean
+    Public Overridable Function CanCopyObjects() As Boolean Implements IGoLayerAbilities.CanCopyObjects
         Return AllowCopy AndAlso Document.CanCopyObjects()
     End Function
 
@@ -190,7 +190,7 @@ Partial Public Class GoView
     ''' This includes being allowed to interact with objects in this view, as well as
     ''' what is permissible in the document.
     ''' </remarks>
-    Public Overridable Function CanDeleteObjects() As Boolean
+    Public Overridable Function CanDeleteObjects() As Boolean Implements IGoLayerAbilities.CanDeleteObjects
         Return AllowDelete AndAlso Document.CanDeleteObjects()
     End Function
 
@@ -247,7 +247,7 @@ Partial Public Class GoView
     ''' This includes being allowed to interact with objects in this view, as well as
     ''' what is permissible in the document.
     ''' </remarks>
-    Public Overridable Function CanEditObjects() As Boolean
+    Public Overridable Function CanEditObjects() As Boolean Implements IGoLayerAbilities.CanEditObjects
         Return AllowEdit AndAlso Document.CanEditObjects()
     End Function
 
@@ -272,7 +272,7 @@ Partial Public Class GoView
     ''' This includes being allowed to interact with objects in this view, as well as
     ''' what is permissible in the document.
     ''' </remarks>
-    Public Overridable Function CanInsertObjects() As Boolean
+    Public Overridable Function CanInsertObjects() As Boolean Implements IGoLayerAbilities.CanInsertObjects
         Return AllowInsert AndAlso Document.CanInsertObjects()
     End Function
 
@@ -283,7 +283,7 @@ Partial Public Class GoView
     ''' This includes being allowed to interact with objects in this view, as well as
     ''' what is permissible in the document.
     ''' </remarks>
-    Public Overridable Function CanLinkObjects() As Boolean
+    Public Overridable Function CanLinkObjects() As Boolean Implements IGoLayerAbilities.CanLinkObjects
         Return AllowLink AndAlso Document.CanLinkObjects()
     End Function
 
@@ -294,7 +294,7 @@ Partial Public Class GoView
     ''' This includes being allowed to interact with objects in this view, as well as
     ''' what is permissible in the document.
     ''' </remarks>
-    Public Overridable Function CanMoveObjects() As Boolean
+    Public Overridable Function CanMoveObjects() As Boolean Implements IGoLayerAbilities.CanMoveObjects
         Return AllowMove AndAlso Document.CanMoveObjects()
     End Function
 
@@ -309,7 +309,7 @@ Partial Public Class GoView
     ''' This includes being allowed to interact with objects in this view, as well as
     ''' what is permissible in the document.
     ''' </remarks>
-    Public Overridable Function CanReshapeObjects() As Boolean
+    Public Overridable Function CanReshapeObjects() As Boolean Implements IGoLayerAbilities.CanReshapeObjects
         Return AllowReshape AndAlso Document.CanReshapeObjects()
     End Function
 
@@ -320,7 +320,7 @@ Partial Public Class GoView
     ''' This includes being allowed to interact with objects in this view, as well as
     ''' what is permissible in the document.
     ''' </remarks>
-    Public Overridable Function CanResizeObjects() As Boolean
+    Public Overridable Function CanResizeObjects() As Boolean Implements IGoLayerAbilities.CanResizeObjects
         Return AllowResize AndAlso Document.CanResizeObjects()
     End Function
 
@@ -357,7 +357,7 @@ Partial Public Class GoView
     End Function
 
 
-    Public Overridable Function CanSelectObjects() As Boolean
+    Public Overridable Function CanSelectObjects() As Boolean Implements IGoLayerAbilities.CanSelectObjects
         Return AllowSelect AndAlso Document.CanSelectObjects()
     End Function
 

@@ -41,13 +41,7 @@ Namespace GoWeb
         End Property
 
         <Browsable(False)> _
-        Public ReadOnly Property Layers() As GoLayerCollection
-            Get
-                Return myLayers
-            End Get
-        End Property
-
-        Private ReadOnly Property IGoLayerCollectionContainer_Layers() As GoLayerCollection Implements IGoLayerCollectionContainer.Layers
+        Public ReadOnly Property Layers() As GoLayerCollection Implements IGoLayerCollectionContainer.Layers
             Get
                 Return myLayers
             End Get
@@ -112,42 +106,6 @@ Namespace GoWeb
                 RaisePropertyChangedEvent("SheetStyle")
             End Set
         End Property
-
-        Private Function IGoLayerAbilities_CanSelectObjects() As Boolean Implements IGoLayerAbilities.CanSelectObjects
-            Return CanSelectObjects()
-        End Function
-
-        Private Function IGoLayerAbilities_CanMoveObjects() As Boolean Implements IGoLayerAbilities.CanMoveObjects
-            Return CanMoveObjects()
-        End Function
-
-        Private Function IGoLayerAbilities_CanCopyObjects() As Boolean Implements IGoLayerAbilities.CanCopyObjects
-            Return CanCopyObjects()
-        End Function
-
-        Private Function IGoLayerAbilities_CanResizeObjects() As Boolean Implements IGoLayerAbilities.CanResizeObjects
-            Return CanResizeObjects()
-        End Function
-
-        Private Function IGoLayerAbilities_CanReshapeObjects() As Boolean Implements IGoLayerAbilities.CanReshapeObjects
-            Return CanReshapeObjects()
-        End Function
-
-        Private Function IGoLayerAbilities_CanDeleteObjects() As Boolean Implements IGoLayerAbilities.CanDeleteObjects
-            Return CanDeleteObjects()
-        End Function
-
-        Private Function IGoLayerAbilities_CanInsertObjects() As Boolean Implements IGoLayerAbilities.CanInsertObjects
-            Return CanInsertObjects()
-        End Function
-
-        Private Function IGoLayerAbilities_CanLinkObjects() As Boolean Implements IGoLayerAbilities.CanLinkObjects
-            Return CanLinkObjects()
-        End Function
-
-        Private Function IGoLayerAbilities_CanEditObjects() As Boolean Implements IGoLayerAbilities.CanEditObjects
-            Return CanEditObjects()
-        End Function
 
 #End Region
 
