@@ -175,26 +175,6 @@ Namespace GoWeb
             Next
         End Sub
 
-        ''' <summary>The topmost object at p (the top-level object when selectableOnly).</summary>
-        Public Function PickObject(ByVal p As PointF, ByVal selectableOnly As Boolean) As GoObject
-            If Not CanViewObjects() Then Return Nothing
-            For i As Integer = myObjects.Count - 1 To 0 Step -1
-                Dim obj As GoObject = CType(myObjects(i), GoObject)
-                If Not obj.CanView() OrElse Not obj.ContainsPoint(p) Then Continue For
-                If selectableOnly Then
-                    If obj.CanSelect() Then Return obj
-                Else
-                    Dim g As GoGroup = TryCast(obj, GoGroup)
-                    If g IsNot Nothing Then
-                        Dim inner As GoObject = g.PickObject(p, False)
-                        If inner IsNot Nothing Then Return inner
-                    End If
-                    Return obj
-                End If
-            Next
-            Return Nothing
-        End Function
-
 #End Region
 
         Private myOwner As Object
