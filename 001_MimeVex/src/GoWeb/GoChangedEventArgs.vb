@@ -219,12 +219,6 @@ Namespace GoWeb
             If Not myIsComplete Then myEdits.Add(e)
         End Sub
 
-        Public ReadOnly Property AllEdits() As IList
-            Get
-                Return myEdits
-            End Get
-        End Property
-
         Public Property IsComplete() As Boolean
             Get
                 Return myIsComplete

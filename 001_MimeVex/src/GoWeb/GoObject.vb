@@ -564,24 +564,6 @@ Namespace GoWeb
             End Set
         End Property
 
-        Public Property UserFlags() As Integer
-            Get
-                Return myUserFlags
-            End Get
-            Set(ByVal value As Integer)
-                myUserFlags = value
-            End Set
-        End Property
-
-        Public Property UserObject() As Object
-            Get
-                Return myUserObject
-            End Get
-            Set(ByVal value As Object)
-                myUserObject = value
-            End Set
-        End Property
-
         Private Function Abilities() As IGoLayerAbilities
             Dim l As GoLayer = Layer
             If l Is Nothing Then Return Nothing
@@ -894,8 +876,6 @@ Namespace GoWeb
         Private myParent As GoGroup
         Private myLayer As GoLayer
         Private myObservers As ArrayList
-        Private myUserFlags As Integer
-        Private myUserObject As Object
 #End Region
 
     End Class
