@@ -398,10 +398,6 @@ Namespace GoWeb
             If Not myObservers.Contains(obj) Then myObservers.Add(obj)
         End Sub
 
-        Public Sub RemoveObserver(ByVal obj As GoObject)
-            If myObservers IsNot Nothing Then myObservers.Remove(obj)
-        End Sub
-
         Public Shared Function FindCommonParent(ByVal a As GoObject, ByVal b As GoObject) As GoObject
             If a Is Nothing OrElse b Is Nothing Then Return Nothing
             Dim p As GoObject = a
@@ -565,24 +561,6 @@ Namespace GoWeb
             End Get
             Set(ByVal value As Integer)
                 myInternalFlags = value
-            End Set
-        End Property
-
-        Public Property UserFlags() As Integer
-            Get
-                Return myUserFlags
-            End Get
-            Set(ByVal value As Integer)
-                myUserFlags = value
-            End Set
-        End Property
-
-        Public Property UserObject() As Object
-            Get
-                Return myUserObject
-            End Get
-            Set(ByVal value As Object)
-                myUserObject = value
             End Set
         End Property
 
@@ -898,8 +876,6 @@ Namespace GoWeb
         Private myParent As GoGroup
         Private myLayer As GoLayer
         Private myObservers As ArrayList
-        Private myUserFlags As Integer
-        Private myUserObject As Object
 #End Region
 
     End Class
