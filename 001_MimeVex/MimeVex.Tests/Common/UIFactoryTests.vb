@@ -43,13 +43,9 @@ Public Class UIFactoryTests
 
     <Fact>
     Public Sub PageFormIsFilledReadLockedAndClearedFromARow()
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "mimevex-uifactory-site-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Path.Combine(dir, "bin"))
+        Dim dir As String = SiteHost.NewFolder("uifactory-site", Nothing)
         Dim host As SiteHost = Nothing
         Try
-            For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-                File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)))
-            Next
             File.WriteAllText(Path.Combine(dir, "web.config"), "<?xml version=""1.0""?><configuration><system.web><compilation debug=""false"" /></system.web></configuration>")
             File.WriteAllText(Path.Combine(dir, "Form.aspx"), FormPage)
             host = CType(HostedApp.Create(GetType(SiteHost), dir), SiteHost)

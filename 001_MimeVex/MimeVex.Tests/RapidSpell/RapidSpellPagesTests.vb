@@ -55,9 +55,9 @@ Namespace RapidSpell
             Dim answer As String = SiteHost.PostForm("/Helper.aspx", "textToCheck", "a teh <b>" & vbLf & "is is", "IAW", "")
             Assert.Equal("<script type=""text/javascript"">parent._rsCallBack(""a <span class=rs_err_hl onmouseup=\""rsw_showMenu(['the','eh','t eh','teeth'],this,event)\"">teh</span> &lt;b&gt;\nis<span class=rs_err_hl onmouseup=\""rsw_showMenu(['#Remove duplicate word'],this,event)\""> is</span>"", 2);</script>", answer.Trim())
             Dim xml As String = "<r><textToCheck>it&apos;s teh wrld</textToCheck><resp>xml</resp><IAW>teh</IAW><AllowMixedCase>True</AllowMixedCase></r>"
-            answer = SiteHost.Instance().Request("Helper.aspx", "", xml, "text/xml", "Mozilla/5.0")
+            answer = SiteHost.Request("Helper.aspx", "", xml, "text/xml", "Mozilla/5.0")
             Assert.Equal("<div id='resultContent'>it's teh <span class=rs_err_hl onmouseup=""rsw_showMenu(['weld','world'],this,event)"">wrld</span></div><div id='numberOfErrors'>1</div>", answer.Trim())
-            answer = SiteHost.Instance().Request("Helper.aspx", "", "<r><textToCheck>x</r>", "text/xml", "Mozilla/5.0")
+            answer = SiteHost.Request("Helper.aspx", "", "<r><textToCheck>x</r>", "text/xml", "Mozilla/5.0")
             Assert.Contains("alert('An error occurred in RapidSpell", answer)
         End Sub
 
@@ -95,7 +95,7 @@ Namespace RapidSpell
             Assert.Contains("rsw_config[rsw_config.length] = {keys:[""elementID"",""enabled"",""multiline"",", firefox)
             Assert.Contains("values:[""IB1_IF"",true,false,""'RS_SingleLineTB'"",""'21px'"",""'155px'""", firefox)
             Assert.Contains("<input type=""text"" name=""IB1"" id=""IB1"" style=""height:21px;width:155px;display:none;"" />", firefox)
-            Dim chromium As String = SiteHost.Instance().Request("Main.aspx", "", Nothing, Nothing, "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0.0.0 Safari/537.36")
+            Dim chromium As String = SiteHost.Request("Main.aspx", "", Nothing, Nothing, "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0.0.0 Safari/537.36")
             Assert.DoesNotContain("IB1_IF", chromium)
             Assert.Contains("<input type=""text"" name=""IB1"" id=""IB1"" style=""height:22px;width:155px;"" />", chromium)
         End Sub

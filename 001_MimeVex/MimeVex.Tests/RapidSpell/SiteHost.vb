@@ -1,6 +1,5 @@
 Imports System.Text
 Imports System.Web
-Imports System.Web.Hosting
 
 Namespace RapidSpell
 
@@ -11,9 +10,7 @@ Namespace RapidSpell
     ''' 127.0.0.1 for a browser.
     ''' </summary>
     Public Class SiteHost
-        Inherits HostedApp
-
-        Private Shared _host As SiteHost
+        Private Shared _host As Tests.SiteHost
         Private Shared _folder As String
         Private Shared ReadOnly lock As New Object
 
@@ -24,47 +21,28 @@ Namespace RapidSpell
             End Get
         End Property
 
-        Public Shared Function Instance() As SiteHost
+        Private Shared Function Instance() As Tests.SiteHost
             SyncLock lock
                 If _host Is Nothing Then
                     Dim baseDir As String = AppDomain.CurrentDomain.BaseDirectory
-                    Dim source As String = Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "RapidSpell", "Site"))
-                    _folder = Path.Combine(Path.GetTempPath(), "rssite" & Guid.NewGuid().ToString("N"))
-                    Directory.CreateDirectory(Path.Combine(_folder, "bin"))
+                    _folder = Tests.SiteHost.NewFolder("rapidspell-site", Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "RapidSpell", "Site")))
                     Directory.CreateDirectory(Path.Combine(_folder, "dict"))
-                    For Each f As String In Directory.GetFiles(source)
-                        File.Copy(f, Path.Combine(_folder, Path.GetFileName(f)))
-                    Next
-                    Dim client As String = Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "..", "..", "002_Demos", "src", "MimeVex_RapidSpell_Web_Common"))
-                    Directory.CreateDirectory(Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common"))
-                    For Each f As String In Directory.GetFiles(client)
-                        File.Copy(f, Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common", Path.GetFileName(f)))
-                    Next
-                    For Each f As String In Directory.GetFiles(baseDir, "*.dll")
-                        File.Copy(f, Path.Combine(_folder, "bin", Path.GetFileName(f)))
-                    Next
-                    _host = CType(HostedApp.Create(GetType(SiteHost), _folder), SiteHost)
+                    Tests.SiteHost.CopyFolder(Path.GetFullPath(Path.Combine(baseDir, "..", "..", "..", "..", "..", "002_Demos", "src", "MimeVex_RapidSpell_Web_Common")), Path.Combine(_folder, "MimeVex_RapidSpell_Web_Common"))
+                    _host = CType(HostedApp.Create(GetType(Tests.SiteHost), _folder), Tests.SiteHost)
                 End If
             End SyncLock
             Return _host
         End Function
 
-        Public Overrides Function InitializeLifetimeService() As Object
-            Return Nothing
-        End Function
-
         ''' <summary>
         ''' The page's answer to a GET (body Nothing) or a POST of body with the content type.
         ''' </summary>
-        Public Function Request(ByVal page As String, ByVal query As String, ByVal body As String, ByVal contentType As String, ByVal userAgent As String) As String
-            Dim output As New StringWriter
-            Dim wr As New Worker(page.TrimStart("/"c), query, output, body, contentType, userAgent)
-            HttpRuntime.ProcessRequest(wr)
-            Return output.ToString()
+        Public Shared Function Request(ByVal page As String, ByVal query As String, ByVal body As String, ByVal contentType As String, ByVal userAgent As String) As String
+            Return Encoding.UTF8.GetString(CType(Instance().Answer(page.TrimStart("/"c), query, body, contentType, userAgent)(2), Byte()))
         End Function
 
         Public Shared Function [Get](ByVal page As String, Optional ByVal query As String = "") As String
-            Return Instance().Request(page, query, Nothing, Nothing, "Mozilla/5.0 (X11; Linux x86_64; rv:115.0) Gecko/20100101 Firefox/115.0")
+            Return Request(page, query, Nothing, Nothing, "Mozilla/5.0 (X11; Linux x86_64; rv:115.0) Gecko/20100101 Firefox/115.0")
         End Function
 
         Public Shared Function PostForm(ByVal page As String, ByVal ParamArray fields As String()) As String
@@ -73,7 +51,7 @@ Namespace RapidSpell
                 If b.Length > 0 Then b.Append("&")
                 b.Append(HttpUtility.UrlEncode(fields(i))).Append("=").Append(HttpUtility.UrlEncode(fields(i + 1)))
             Next
-            Return Instance().Request(page, "", b.ToString(), "application/x-www-form-urlencoded", "Mozilla/5.0 (X11; Linux x86_64; rv:115.0) Gecko/20100101 Firefox/115.0")
+            Return Request(page, "", b.ToString(), "application/x-www-form-urlencoded", "Mozilla/5.0 (X11; Linux x86_64; rv:115.0) Gecko/20100101 Firefox/115.0")
         End Function
 
         Private Shared _listener As System.Net.HttpListener
@@ -123,7 +101,7 @@ Namespace RapidSpell
                     If Path.GetExtension(page).ToLower() <> ".aspx" AndAlso IO.File.Exists(file) Then
                         answer = IO.File.ReadAllText(file)
                     Else
-                        answer = _host.Request(page, ctx.Request.Url.Query.TrimStart("?"c), body, ctx.Request.ContentType, ctx.Request.UserAgent)
+                        answer = Request(page, ctx.Request.Url.Query.TrimStart("?"c), body, ctx.Request.ContentType, ctx.Request.UserAgent)
                     End If
                     Select Case Path.GetExtension(page).ToLower()
                         Case ".js"
@@ -142,44 +120,5 @@ Namespace RapidSpell
                 End Try
             End While
         End Sub
-
-        Private Class Worker
-            Inherits SimpleWorkerRequest
-
-            Private body As Byte()
-            Private contentType As String
-            Private userAgent As String
-
-            Public Sub New(ByVal page As String, ByVal query As String, ByVal output As TextWriter, ByVal body As String, ByVal contentType As String, ByVal userAgent As String)
-                MyBase.New(page, query, output)
-                If body IsNot Nothing Then Me.body = Encoding.UTF8.GetBytes(body)
-                Me.contentType = contentType
-                Me.userAgent = userAgent
-            End Sub
-
-            Public Overrides Function GetHttpVerbName() As String
-                Return If(body Is Nothing, "GET", "POST")
-            End Function
-
-            Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
-                Select Case index
-                    Case HttpWorkerRequest.HeaderContentType
-                        Return contentType
-                    Case HttpWorkerRequest.HeaderContentLength
-                        Return If(body Is Nothing, Nothing, body.Length.ToString())
-                    Case HttpWorkerRequest.HeaderUserAgent
-                        Return userAgent
-                End Select
-                Return MyBase.GetKnownRequestHeader(index)
-            End Function
-
-            Public Overrides Function GetPreloadedEntityBody() As Byte()
-                Return body
-            End Function
-
-            Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
-                Return body IsNot Nothing
-            End Function
-        End Class
     End Class
 End Namespace

@@ -7,9 +7,9 @@ Imports System.Web
 ''' </summary>
 Public Class DayPilotMenuTests
     Private Shared Function Fetch(ByVal page As String, ByVal query As String) As String
-        Dim r As Object() = TipSite.Host().Request(page, query, Nothing)
+        Dim r As Object() = TipSite.Host().Answer(page, query, Nothing, Nothing, TipSite.UserAgent)
         Assert.Equal(200, CInt(r(0)))
-        Return CStr(r(1))
+        Return System.Text.Encoding.UTF8.GetString(CType(r(2), Byte()))
     End Function
 
     ''' <summary>

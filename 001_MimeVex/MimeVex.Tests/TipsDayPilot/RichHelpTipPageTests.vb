@@ -5,9 +5,9 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class RichHelpTipPageTests
     Private Shared Function Fetch(ByVal page As String, Optional ByVal body As String = Nothing) As String
-        Dim r As Object() = TipSite.Host().Request(page, "", body)
+        Dim r As Object() = TipSite.Host().Answer(page, "", body, Nothing, TipSite.UserAgent)
         Assert.Equal(200, CInt(r(0)))
-        Return CStr(r(1))
+        Return System.Text.Encoding.UTF8.GetString(CType(r(2), Byte()))
     End Function
 
     <Fact>
