@@ -1,5 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports System.Web
 Imports System.Web.Hosting
@@ -33,6 +34,30 @@ Public Class SiteHost
             CopyFolder(d, Path.Combine(target, Path.GetFileName(d)))
         Next
     End Sub
+
+    ''' <summary>
+    ''' The page's hidden fields (view state...) as name, value, name, value...
+    ''' </summary>
+    Public Shared Function HiddenFields(ByVal html As String) As List(Of String)
+        Dim fields As New List(Of String)
+        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""(__[A-Z]+)"" id=""[^""]*"" value=""([^""]*)""")
+            fields.Add(m.Groups(1).Value)
+            fields.Add(HttpUtility.HtmlDecode(m.Groups(2).Value))
+        Next
+        Return fields
+    End Function
+
+    ''' <summary>
+    ''' A form body of name, value, name, value...
+    ''' </summary>
+    Public Shared Function FormBody(ByVal ParamArray fields As String()) As String
+        Dim b As New StringBuilder
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            If b.Length > 0 Then b.Append("&")
+            b.Append(HttpUtility.UrlEncode(fields(i))).Append("=").Append(HttpUtility.UrlEncode(fields(i + 1)))
+        Next
+        Return b.ToString()
+    End Function
 
     ''' <summary>
     ''' Runs one GET and returns status, content type and body.

@@ -64,11 +64,7 @@ Namespace RapidSpell
         <Fact>
         Public Sub ValidatorChecksTextOnPostBack()
             Dim form As String = SiteHost.Get("/Validate.aspx")
-            Dim fields As New List(Of String)
-            For Each m As Match In Regex.Matches(form, "<input type=""hidden"" name=""(__[A-Z]+)"" id=""[^""]*"" value=""([^""]*)""")
-                fields.Add(m.Groups(1).Value)
-                fields.Add(m.Groups(2).Value)
-            Next
+            Dim fields As List(Of String) = Tests.SiteHost.HiddenFields(form)
             Dim post = Function(text As String, hasRun As String) SiteHost.PostForm("/Validate.aspx", fields.Concat({"TextBox1", text, "L1$HAS_RUN", hasRun}).ToArray())
             Assert.Contains("valid=False", post("a sentense", "false"))
             Assert.Contains("valid=True", post("a sentence", "false"))
@@ -81,11 +77,8 @@ Namespace RapidSpell
             Assert.Contains("function _rsPostBackL1(){__doPostBack('L1','');}", form)
             Dim checker As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "ok", "mode", "popup", "PostBackOnFinish", "True", "RswlClientID", "L1")
             Assert.Contains("if (window.opener._rsPostBackL1) window.opener._rsPostBackL1();", checker)
-            Dim fields As New List(Of String)
-            For Each m As Match In Regex.Matches(form, "<input type=""hidden"" name=""(__[A-Z]+)"" id=""[^""]*"" value=""([^""]*)""")
-                fields.Add(m.Groups(1).Value)
-                fields.Add(If(m.Groups(1).Value = "__EVENTTARGET", "L1", m.Groups(2).Value))
-            Next
+            Dim fields As List(Of String) = Tests.SiteHost.HiddenFields(form)
+            fields(fields.IndexOf("__EVENTTARGET") + 1) = "L1"
             Assert.Contains("finished", SiteHost.PostForm("/Validate.aspx", fields.Concat({"TextBox1", "fine", "L1$HAS_RUN", "true"}).ToArray()))
         End Sub
         <Fact>

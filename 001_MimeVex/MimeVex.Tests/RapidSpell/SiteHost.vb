@@ -46,12 +46,7 @@ Namespace RapidSpell
         End Function
 
         Public Shared Function PostForm(ByVal page As String, ByVal ParamArray fields As String()) As String
-            Dim b As New StringBuilder
-            For i As Integer = 0 To fields.Length - 1 Step 2
-                If b.Length > 0 Then b.Append("&")
-                b.Append(HttpUtility.UrlEncode(fields(i))).Append("=").Append(HttpUtility.UrlEncode(fields(i + 1)))
-            Next
-            Return Request(page, "", b.ToString(), "application/x-www-form-urlencoded", "Mozilla/5.0 (X11; Linux x86_64; rv:115.0) Gecko/20100101 Firefox/115.0")
+            Return Request(page, "", Tests.SiteHost.FormBody(fields), "application/x-www-form-urlencoded", "Mozilla/5.0 (X11; Linux x86_64; rv:115.0) Gecko/20100101 Firefox/115.0")
         End Function
 
         Private Shared _listener As System.Net.HttpListener

@@ -1,4 +1,3 @@
-Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Web
 
@@ -24,14 +23,9 @@ Public Class TipSite
     ''' The page's hidden fields (view state...) plus the given fields, as a form body.
     ''' </summary>
     Public Shared Function PostBody(ByVal html As String, ByVal ParamArray fields As String()) As String
-        Dim sb As New StringBuilder()
-        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""(__[A-Z]+)"" id=""[^""]*"" value=""([^""]*)""")
-            sb.Append(m.Groups(1).Value).Append("=").Append(HttpUtility.UrlEncode(HttpUtility.HtmlDecode(m.Groups(2).Value))).Append("&")
-        Next
-        For i As Integer = 0 To fields.Length - 1 Step 2
-            sb.Append(HttpUtility.UrlEncode(fields(i))).Append("=").Append(HttpUtility.UrlEncode(fields(i + 1))).Append("&")
-        Next
-        Return sb.ToString().TrimEnd("&"c)
+        Dim all As List(Of String) = SiteHost.HiddenFields(html)
+        all.AddRange(fields)
+        Return SiteHost.FormBody(all.ToArray())
     End Function
 
     ''' <summary>
