@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.Text.RegularExpressions
 
 Namespace RapidSpell
@@ -10,23 +9,8 @@ Namespace RapidSpell
     Public Class RapidSpellBrowserTests
 
         Private Shared Function Run(ByVal page As String) As String
-            Dim profile As String = Path.Combine(Path.GetTempPath(), "rsprofile" & Guid.NewGuid().ToString("N"))
-            Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-popup-blocking --user-data-dir=" & _
-                profile & " --virtual-time-budget=15000 --dump-dom " & SiteHost.Serve() & page)
-            info.UseShellExecute = False
-            info.RedirectStandardOutput = True
-            info.RedirectStandardError = True
-            Using p As Process = Process.Start(info)
-                p.BeginErrorReadLine()
-                Dim dom As String = p.StandardOutput.ReadToEnd()
-                p.WaitForExit(60000)
-                Try
-                    Directory.Delete(profile, True)
-                Catch
-                End Try
-                Dim m As Match = Regex.Match(dom, "<pre id=""result"">([^<]*)</pre>")
-                Return m.Groups(1).Value
-            End Using
+            Dim dom As String = HeadlessChromium.DumpDom(SiteHost.Serve() & page, 15000)
+            Return Regex.Match(dom, "<pre id=""result"">([^<]*)</pre>").Groups(1).Value
         End Function
 
         <Fact>

@@ -35,16 +35,7 @@ Public Class TipSite
     Public Shared Function RunInChromium(ByVal html As String) As String
         Dim file As String = Path.Combine(Path.GetTempPath(), "mimevex-tips-" & Guid.NewGuid().ToString("N") & ".html")
         System.IO.File.WriteAllText(file, html)
-        Dim psi As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --virtual-time-budget=2000 --dump-dom file://" & file)
-        psi.UseShellExecute = False
-        psi.RedirectStandardOutput = True
-        psi.RedirectStandardError = True
-        Using p As Process = Process.Start(psi)
-            p.BeginErrorReadLine()
-            Dim dom As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit(60000)
-            Return dom
-        End Using
+        Return HeadlessChromium.DumpDom("file://" & file, 2000)
     End Function
 
     ''' <summary>
