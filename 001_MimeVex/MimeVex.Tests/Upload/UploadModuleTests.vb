@@ -78,7 +78,7 @@ Namespace Upload
         End Function
 
         Private Shared Function Store(provider As FileUploadLocationProvider, clientName As String) As String
-            Dim location = CType(provider.GetLocation(New UploadedFile("f", clientName, "text/plain", 1)), FileUploadLocation)
+            Dim location = CType(provider.GetLocation(New UploadedFile("f", clientName)), FileUploadLocation)
             location.GetOutputStream().WriteByte(65)
             location.ReleaseOutputStream()
             Return location.Path
@@ -102,16 +102,16 @@ Namespace Upload
             Assert.Equal(Path.Combine(_dir, "a[2].tar.gz"), Store(rename, "a.tar.gz"))
             Assert.Equal(Path.Combine(_dir, "readme[1]"), Store(rename, "readme"))
 
-            Provider("existingAction=""Overwrite""").GetLocation(New UploadedFile("f", "readme", "text/plain", 1))
+            Provider("existingAction=""Overwrite""").GetLocation(New UploadedFile("f", "readme"))
             Assert.False(File.Exists(Path.Combine(_dir, "readme")))
 
-            Dim ex = Assert.Throws(Of IOException)(Function() Provider("").GetLocation(New UploadedFile("f", "a.tar.gz", "text/plain", 1)))
+            Dim ex = Assert.Throws(Of IOException)(Function() Provider("").GetLocation(New UploadedFile("f", "a.tar.gz")))
             Assert.Equal("File already exists.", ex.Message)
         End Sub
 
         <Fact>
         Public Sub LocationKeepsItsCallOrderAndCancelRemovesTheFile()
-            Dim location As IUploadLocation = Provider("").GetLocation(New UploadedFile("f", "b.txt", "text/plain", 1))
+            Dim location As IUploadLocation = Provider("").GetLocation(New UploadedFile("f", "b.txt"))
             Assert.Throws(Of InvalidOperationException)(Sub() location.ReleaseOutputStream())
             location.GetOutputStream().WriteByte(66)
             Assert.Throws(Of InvalidOperationException)(Function() location.GetOutputStream())

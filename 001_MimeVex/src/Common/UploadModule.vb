@@ -60,7 +60,7 @@ Namespace Common
                 posted = request.Files
             Catch ex As HttpException
                 ' The body is larger than httpRuntime's maxRequestLength.
-                Dim tooLarge As New UploadedFile(Nothing, Nothing, request.ContentType, request.ContentLength)
+                Dim tooLarge As New UploadedFile(Nothing, Nothing)
                 tooLarge.State = UploadState.ErrorMaxRequestLengthExceeded
                 tooLarge.Exception = ex
                 files.Add(tooLarge)
@@ -75,7 +75,7 @@ Namespace Common
                     Continue For
                 End If
 
-                Dim file As New UploadedFile(posted.AllKeys(i), postedFile.FileName, postedFile.ContentType, postedFile.ContentLength)
+                Dim file As New UploadedFile(posted.AllKeys(i), postedFile.FileName)
                 files.Add(file)
                 Try
                     file.Location = provider.GetLocation(file)

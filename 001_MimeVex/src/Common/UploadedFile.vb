@@ -8,36 +8,20 @@ Namespace Common
     Public Class UploadedFile
 
         Private _clientName As String
-        Private _contentType As String
-        Private _contentLength As Long
         Private _fieldName As String
         Private _state As UploadState = UploadState.ReceivingData
         Private _location As IUploadLocation
         Private _exception As Exception
 
-        Public Sub New(ByVal fieldName As String, ByVal clientName As String, ByVal contentType As String, ByVal contentLength As Long)
+        Public Sub New(ByVal fieldName As String, ByVal clientName As String)
             _fieldName = fieldName
             _clientName = clientName
-            _contentType = contentType
-            _contentLength = contentLength
         End Sub
 
         ''' <summary>The file name the browser sent.</summary>
         Public ReadOnly Property ClientName() As String
             Get
                 Return _clientName
-            End Get
-        End Property
-
-        Public ReadOnly Property ContentType() As String
-            Get
-                Return _contentType
-            End Get
-        End Property
-
-        Public ReadOnly Property ContentLength() As Long
-            Get
-                Return _contentLength
             End Get
         End Property
 
