@@ -1,4 +1,3 @@
-Imports System.Linq
 Imports Xunit.Abstractions
 
 ' The tests share process-wide state (environment variables, fixed loopback ports): run them
