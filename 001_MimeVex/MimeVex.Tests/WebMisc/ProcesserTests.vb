@@ -11,7 +11,7 @@ Namespace WebMisc
         End Sub
 
         <Fact> Public Sub BarsAndLabelStreamTheirScriptsWhileTheRequestRuns()
-            Dim r As WebResult = _site.Modern.Get("Progress.aspx", "", WebHost.Chrome)
+            Dim r As HostResponse = _site.Modern.Get("Progress.aspx", "", WebHost.Chrome)
             Dim html As String = r.Text
             ' The bar markup goes out before the first call, each call in its own flush.
             Assert.True(r.Chunks.Count >= 8, String.Join("|", r.Chunks))

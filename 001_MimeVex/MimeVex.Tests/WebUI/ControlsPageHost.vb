@@ -5,13 +5,15 @@ Imports System.Web
 Imports System.Web.Hosting
 
 ''' <summary>
-''' One response of the in-process host: status, headers and the body's bytes.
+''' One response of the in-process host: status, headers, the body's bytes and the body text
+''' sent before each flush, in order.
 ''' </summary>
 <Serializable>
 Public Class HostResponse
     Public Status As Integer = 200
     Public Headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Public Body As Byte() = New Byte() {}
+    Public Chunks As New List(Of String)
 
     Public ReadOnly Property Text() As String
         Get
@@ -21,29 +23,70 @@ Public Class HostResponse
 End Class
 
 ''' <summary>
-''' A SimpleWorkerRequest that also carries a POST body, a User-Agent and a cookie, and keeps the
-''' response's status, headers and bytes.
+''' A SimpleWorkerRequest that also carries a verb, a body and its content type, a User-Agent and
+''' a cookie, and keeps the response's status, headers, bytes and flushes.
 ''' </summary>
 Public Class TestWorkerRequest
     Inherits SimpleWorkerRequest
 
+    Private ReadOnly _verb As String
+    Private ReadOnly _page As String
     Private ReadOnly _body As Byte()
+    Private ReadOnly _contentType As String
     Private ReadOnly _userAgent As String
     Private ReadOnly _cookie As String
     Private ReadOnly _port As Integer
     Private ReadOnly _out As New MemoryStream
+    Private _flushed As Integer
     Public ReadOnly Response As New HostResponse
+    Public ReadOnly Done As New Threading.ManualResetEvent(False)
 
-    Public Sub New(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer)
+    Public Sub New(ByVal verb As String, ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer)
         MyBase.New(page, query, TextWriter.Null)
-        _port = port
-        If body IsNot Nothing Then _body = System.Text.Encoding.UTF8.GetBytes(body)
+        _verb = verb
+        _page = page
+        _body = body
+        _contentType = contentType
         _userAgent = userAgent
         _cookie = cookie
+        _port = port
     End Sub
 
+    ''' <summary>
+    ''' Runs one request in the calling (hosted) domain; a body makes it a POST, a urlencoded form
+    ''' unless contentType says otherwise.
+    ''' </summary>
+    Public Shared Function Run(ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal userAgent As String, ByVal cookie As String, Optional ByVal port As Integer = 80, Optional ByVal verb As String = Nothing) As HostResponse
+        If verb Is Nothing Then verb = If(body Is Nothing, "GET", "POST")
+        If body IsNot Nothing AndAlso contentType Is Nothing Then contentType = "application/x-www-form-urlencoded"
+        Dim wr As New TestWorkerRequest(verb, page, If(query, ""), body, contentType, userAgent, cookie, port)
+        HttpRuntime.ProcessRequest(wr)
+        wr.Done.WaitOne(60000)
+        Return wr.Response
+    End Function
+
+    ''' <summary>
+    ''' The whole page path is the file (SimpleWorkerRequest alone takes what follows its first
+    ''' slash as path info).
+    ''' </summary>
+    Public Overrides Function GetUriPath() As String
+        Return "/" & _page
+    End Function
+
+    Public Overrides Function GetFilePath() As String
+        Return "/" & _page
+    End Function
+
+    Public Overrides Function GetPathInfo() As String
+        Return ""
+    End Function
+
+    Public Overrides Function GetFilePathTranslated() As String
+        Return Path.Combine(GetAppPathTranslated(), _page)
+    End Function
+
     Public Overrides Function GetHttpVerbName() As String
-        Return If(_body Is Nothing, "GET", "POST")
+        Return _verb
     End Function
 
     Public Overrides Function GetPreloadedEntityBody() As Byte()
@@ -58,16 +101,22 @@ Public Class TestWorkerRequest
         Return True
     End Function
 
+    Public Overrides Function GetTotalEntityBodyLength() As Integer
+        Return If(_body Is Nothing, 0, _body.Length)
+    End Function
+
     Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
         Select Case index
             Case HeaderContentType
-                If _body IsNot Nothing Then Return "application/x-www-form-urlencoded"
+                Return _contentType
             Case HeaderContentLength
                 If _body IsNot Nothing Then Return CStr(_body.Length)
             Case HeaderUserAgent
                 Return _userAgent
             Case HeaderCookie
                 Return _cookie
+            Case HeaderAcceptEncoding
+                Return "gzip"
         End Select
         Return MyBase.GetKnownRequestHeader(index)
     End Function
@@ -93,9 +142,17 @@ Public Class TestWorkerRequest
         _out.Write(bytes, CInt(offset), CInt(If(length < 0, bytes.Length - offset, length)))
     End Sub
 
+    Public Overrides Sub FlushResponse(ByVal finalFlush As Boolean)
+        Dim all As Byte() = _out.ToArray()
+        If all.Length > _flushed Then
+            Response.Chunks.Add(System.Text.Encoding.UTF8.GetString(all, _flushed, all.Length - _flushed))
+            _flushed = all.Length
+        End If
+    End Sub
+
     Public Overrides Sub EndOfRequest()
         Response.Body = _out.ToArray()
-        MyBase.EndOfRequest()
+        Done.Set()
     End Sub
 End Class
 
@@ -105,16 +162,8 @@ End Class
 Public Class ControlsPageHost
     Inherits HostedApp
 
-    Public Function Run(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer) As HostResponse
-        Dim wr As New TestWorkerRequest(page, query, body, userAgent, cookie, port)
-        HttpRuntime.ProcessRequest(wr)
-        ' ProcessRequest may return before EndOfRequest on some paths.
-        If wr.Response.Body.Length = 0 Then wr.EndOfRequest()
-        Return wr.Response
-    End Function
-
-    Public Overrides Function InitializeLifetimeService() As Object
-        Return Nothing
+    Public Function Run(ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer, Optional ByVal verb As String = Nothing) As HostResponse
+        Return TestWorkerRequest.Run(page, query, body, contentType, userAgent, cookie, port, verb)
     End Function
 End Class
 
@@ -151,7 +200,7 @@ Public Class ControlsSiteFixture
         _host = CType(HostedApp.Create(GetType(ControlsPageHost), Folder), ControlsPageHost)
     End Sub
 
-    Private Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
+    Public Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
         Directory.CreateDirectory([to])
         For Each f As String In Directory.GetFiles(from)
             File.Copy(f, Path.Combine([to], Path.GetFileName(f)))
@@ -162,7 +211,7 @@ Public Class ControlsSiteFixture
     End Sub
 
     Public Function Request(ByVal page As String, Optional ByVal query As String = "", Optional ByVal body As String = Nothing, Optional ByVal userAgent As String = Chrome, Optional ByVal port As Integer = 80) As HostResponse
-        Return _host.Run(page, query, body, userAgent, Cookie, port)
+        Return _host.Run(page, query, If(body Is Nothing, Nothing, System.Text.Encoding.UTF8.GetBytes(body)), Nothing, userAgent, Cookie, port)
     End Function
 
     Public Function [Get](ByVal page As String, Optional ByVal query As String = "", Optional ByVal userAgent As String = Chrome) As String
@@ -179,7 +228,7 @@ Public Class ControlsSiteFixture
     ''' <summary>
     ''' The urlencoded form a browser posts back: the page's hidden fields, then the given fields.
     ''' </summary>
-    Public Function FormOf(ByVal html As String, ByVal fields As NameValueCollection) As String
+    Public Shared Function FormOf(ByVal html As String, ByVal fields As NameValueCollection) As String
         Dim form As New NameValueCollection
         For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
             form(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
