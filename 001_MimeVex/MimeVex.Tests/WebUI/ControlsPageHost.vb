@@ -168,6 +168,55 @@ Public Class ControlsPageHost
 End Class
 
 ''' <summary>
+''' Serves a hosted site over HTTP on 127.0.0.1:port until Dispose, for a browser: run takes the
+''' verb, page, query, body and content type of each request.
+''' </summary>
+Public Class SiteListener
+    Implements IDisposable
+
+    Private ReadOnly _listener As New System.Net.HttpListener
+    Private ReadOnly _serving As Threading.Thread
+
+    Public Sub New(ByVal port As Integer, ByVal run As Func(Of String, String, String, Byte(), String, HostResponse))
+        _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        _listener.Start()
+        _serving = New Threading.Thread(Sub()
+                                          While True
+                                              Dim c As System.Net.HttpListenerContext
+                                              Try
+                                                  c = _listener.GetContext()
+                                              Catch ex As Exception
+                                                  Exit While ' closed by Dispose (Mono's Close leaves IsListening True)
+                                              End Try
+                                              Try
+                                                  Dim body As Byte() = Nothing
+                                                  If c.Request.HasEntityBody Then
+                                                      Using ms As New MemoryStream
+                                                          c.Request.InputStream.CopyTo(ms)
+                                                          body = ms.ToArray()
+                                                      End Using
+                                                  End If
+                                                  Dim r As HostResponse = run(c.Request.HttpMethod, c.Request.Url.AbsolutePath.TrimStart("/"c), c.Request.Url.Query.TrimStart("?"c), body, c.Request.ContentType)
+                                                  c.Response.StatusCode = r.Status
+                                                  If r.Headers.ContainsKey("Content-Type") Then c.Response.ContentType = r.Headers("Content-Type")
+                                                  c.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
+                                              Catch ex As Exception
+                                                  c.Response.StatusCode = 500
+                                              End Try
+                                              c.Response.Close()
+                                          End While
+                                      End Sub)
+        _serving.IsBackground = True
+        _serving.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _listener.Close()
+        _serving.Join(10000)
+    End Sub
+End Class
+
+''' <summary>
 ''' Lays out a site for the test pages (ControlsSite, plus the app-side files the 002_Demos site
 ''' ships and bin/ with this build's DLLs) in a temporary folder and hosts it at "/".
 ''' </summary>
@@ -180,25 +229,35 @@ Public Class ControlsSiteFixture
     Public Cookie As String
 
     Public Sub New()
+        Folder = LayOut("ControlsSite", "highlight", "images", "JS", "MBThemes.xml", "DisplayImage.aspx")
+        _host = CType(HostedApp.Create(GetType(ControlsPageHost), Folder), ControlsPageHost)
+    End Sub
+
+    ''' <summary>
+    ''' A new temporary folder holding the test site WebUI/&lt;site&gt;, the named files and folders
+    ''' of the 002_Demos site, and bin/ with this build's DLLs.
+    ''' </summary>
+    Public Shared Function LayOut(ByVal site As String, ByVal ParamArray demos As String()) As String
         Dim root As String = AppDomain.CurrentDomain.BaseDirectory
         While Not Directory.Exists(Path.Combine(root, "002_Demos"))
             root = Path.GetDirectoryName(root.TrimEnd("/"c))
         End While
-        Folder = Path.Combine(Path.GetTempPath(), "mv-controls-" & Guid.NewGuid().ToString("N"))
-        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests/WebUI/ControlsSite"), Folder)
-        Dim site As String = Path.Combine(root, "002_Demos/src")
-        For Each d As String In New String() {"highlight", "images", "JS"}
-            CopyTree(Path.Combine(site, d), Path.Combine(Folder, d))
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "mv-site-" & Guid.NewGuid().ToString("N"))
+        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests/WebUI", site), folder)
+        For Each name As String In demos
+            Dim source As String = Path.Combine(root, "002_Demos/src", name)
+            If Directory.Exists(source) Then
+                CopyTree(source, Path.Combine(folder, name))
+            Else
+                File.Copy(source, Path.Combine(folder, name))
+            End If
         Next
-        For Each f As String In New String() {"MBThemes.xml", "DisplayImage.aspx"}
-            File.Copy(Path.Combine(site, f), Path.Combine(Folder, f))
-        Next
-        Directory.CreateDirectory(Path.Combine(Folder, "bin"))
+        Directory.CreateDirectory(Path.Combine(folder, "bin"))
         For Each dll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-            File.Copy(dll, Path.Combine(Folder, "bin", Path.GetFileName(dll)))
+            File.Copy(dll, Path.Combine(folder, "bin", Path.GetFileName(dll)))
         Next
-        _host = CType(HostedApp.Create(GetType(ControlsPageHost), Folder), ControlsPageHost)
-    End Sub
+        Return folder
+    End Function
 
     Public Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
         Directory.CreateDirectory([to])
@@ -271,43 +330,17 @@ Public Class ControlsSiteFixture
     End Function
 
     ''' <summary>
-    ''' Serves GET requests for the hosted pages over HTTP on 127.0.0.1:port until Dispose, for
-    ''' client scripts that call back to their page.
+    ''' Serves the hosted pages over HTTP on 127.0.0.1:port until Dispose, for client scripts
+    ''' that call back to their page.
     ''' </summary>
     Public Sub Serve(ByVal port As Integer)
-        _listener = New System.Net.HttpListener()
-        _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        _listener.Start()
-        _serving = New Threading.Thread(Sub()
-                                          While True
-                                              Dim c As System.Net.HttpListenerContext
-                                              Try
-                                                  c = _listener.GetContext()
-                                              Catch ex As Exception
-                                                  Exit While ' closed by Dispose (Mono's Close leaves IsListening True)
-                                              End Try
-                                              Try
-                                                  Dim r As HostResponse = Request(c.Request.Url.AbsolutePath.TrimStart("/"c), c.Request.Url.Query.TrimStart("?"c), Nothing, Chrome, port)
-                                                  c.Response.StatusCode = r.Status
-                                                  If r.Headers.ContainsKey("Content-Type") Then c.Response.ContentType = r.Headers("Content-Type")
-                                                  c.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
-                                                  c.Response.Close()
-                                              Catch ex As Exception
-                                              End Try
-                                          End While
-                                      End Sub)
-        _serving.IsBackground = True
-        _serving.Start()
+        _listener = New SiteListener(port, Function(verb, page, query, body, contentType) _host.Run(page, query, body, contentType, Chrome, Cookie, port, verb))
     End Sub
 
-    Private _listener As System.Net.HttpListener
-    Private _serving As Threading.Thread
+    Private _listener As SiteListener
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _listener IsNot Nothing Then
-            _listener.Close()
-            _serving.Join(10000)
-        End If
+        If _listener IsNot Nothing Then _listener.Dispose()
         HostedApp.Unload(_host)
         Try
             Directory.Delete(Folder, True)

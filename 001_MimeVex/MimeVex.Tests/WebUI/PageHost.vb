@@ -7,36 +7,17 @@ Imports System.Linq
 ''' <summary>
 ''' Runs the pages of a site folder in-process (ApplicationHost) and, for a browser, serves them
 ''' over HTTP on 127.0.0.1. The folder is a copy of WebUI/Site plus the 002_Demos site's client
-''' files, with bin/ holding MimeVex.dll and this assembly.
+''' files, with bin/ holding this build's DLLs.
 ''' </summary>
 Public Class PageHost
     Implements IDisposable
 
     Public ReadOnly SiteDir As String
     Private ReadOnly _host As ControlsPageHost
-    Private _listener As HttpListener
+    Private _listener As SiteListener
 
     Public Sub New()
-        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not File.Exists(Path.Combine(root, ".ci/start"))
-            root = Path.GetDirectoryName(root.TrimEnd("/"c))
-        End While
-        SiteDir = Path.Combine(Path.GetTempPath(), "mimevex-site-" & Guid.NewGuid().ToString("N"))
-        ControlsSiteFixture.CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests/WebUI/Site"), SiteDir)
-        Dim demos As String = Path.Combine(root, "002_Demos/src")
-        For Each client As String In New String() {"mimevex.grid.js", "styles", "toolbar"}
-            Dim source As String = Path.Combine(demos, client)
-            If Directory.Exists(source) Then
-                ControlsSiteFixture.CopyTree(source, Path.Combine(SiteDir, client))
-            ElseIf File.Exists(source) Then
-                File.Copy(source, Path.Combine(SiteDir, client))
-            End If
-        Next
-        Dim bin As String = Path.Combine(SiteDir, "bin")
-        Directory.CreateDirectory(bin)
-        For Each dll As String In New String() {GetType(PageHost).Assembly.Location, GetType(MimeVex.Web.UI.WebControl).Assembly.Location}
-            File.Copy(dll, Path.Combine(bin, Path.GetFileName(dll)))
-        Next
+        SiteDir = ControlsSiteFixture.LayOut("Site", "mimevex.grid.js", "styles", "toolbar")
         _host = CType(HostedApp.Create(GetType(ControlsPageHost), SiteDir), ControlsPageHost)
     End Sub
 
@@ -67,50 +48,11 @@ Public Class PageHost
     ''' Serves the site over HTTP on 127.0.0.1:port, for a browser.
     ''' </summary>
     Public Sub Listen(ByVal port As Integer)
-        If _listener IsNot Nothing Then Return
-        _listener = New HttpListener
-        _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        _listener.Start()
-        _serving = New Threading.Thread(AddressOf Serve)
-        _serving.IsBackground = True
-        _serving.Start()
-    End Sub
-
-    Private _serving As Threading.Thread
-
-    Private Sub Serve()
-        While _listener IsNot Nothing AndAlso _listener.IsListening
-            Dim ctx As HttpListenerContext
-            Try
-                ctx = _listener.GetContext()
-            Catch
-                Return
-            End Try
-            Try
-                Dim body As Byte() = Nothing
-                If ctx.Request.HasEntityBody Then
-                    Using ms As New MemoryStream
-                        ctx.Request.InputStream.CopyTo(ms)
-                        body = ms.ToArray()
-                    End Using
-                End If
-                Dim r As HostResponse = Run(ctx.Request.HttpMethod, ctx.Request.Url.AbsolutePath.TrimStart("/"c), ctx.Request.Url.Query.TrimStart("?"c), body, ctx.Request.ContentType)
-                ctx.Response.StatusCode = r.Status
-                If r.Headers.ContainsKey("Content-Type") Then ctx.Response.ContentType = r.Headers("Content-Type")
-                ctx.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
-            Catch ex As Exception
-                ctx.Response.StatusCode = 500
-            End Try
-            ctx.Response.Close()
-        End While
+        If _listener Is Nothing Then _listener = New SiteListener(port, AddressOf Run)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _listener IsNot Nothing Then
-            _listener.Close()
-            _serving.Join(10000)
-            _listener = Nothing
-        End If
+        If _listener IsNot Nothing Then _listener.Dispose()
         HostedApp.Unload(_host)
         Try
             Directory.Delete(SiteDir, True)
