@@ -9,16 +9,9 @@ Namespace WebMisc
         Public Const Chrome As String = "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0.0.0 Safari/537.36"
         Public Const Firefox As String = "Mozilla/5.0 (X11; Linux x86_64; rv:120.0) Gecko/20100101 Firefox/120.0"
 
-        ''' <summary>Copies the test site and the test output's assemblies into a new folder and hosts it.</summary>
+        ''' <summary>Hosts a copy of the test site, with the 002_Demos site's App_Browsers/modern.browser or without it.</summary>
         Public Shared Function Start(ByVal withBrowserFile As Boolean) As WebHost
-            Dim outDir As String = Path.GetDirectoryName(New Uri(GetType(WebHost).Assembly.CodeBase).LocalPath)
-            Dim site As String = Path.Combine(Path.GetTempPath(), "mvsite-" & Guid.NewGuid().ToString("N"))
-            ControlsSiteFixture.CopyTree(Path.Combine(outDir, "WebMisc", "Site"), site)
-            If Not withBrowserFile Then Directory.Delete(Path.Combine(site, "App_Browsers"), True)
-            Directory.CreateDirectory(Path.Combine(site, "bin"))
-            For Each f As String In Directory.GetFiles(outDir, "*.dll")
-                File.Copy(f, Path.Combine(site, "bin", Path.GetFileName(f)))
-            Next
+            Dim site As String = ControlsSiteFixture.LayOut("WebMisc/Site", If(withBrowserFile, New String() {"App_Browsers"}, New String() {}))
             Return CType(HostedApp.Create(GetType(WebHost), site), WebHost)
         End Function
 

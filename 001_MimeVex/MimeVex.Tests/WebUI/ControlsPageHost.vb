@@ -229,12 +229,12 @@ Public Class ControlsSiteFixture
     Public Cookie As String
 
     Public Sub New()
-        Folder = LayOut("ControlsSite", "highlight", "images", "JS", "MBThemes.xml", "DisplayImage.aspx")
+        Folder = LayOut("WebUI/ControlsSite", "highlight", "images", "JS", "MBThemes.xml", "DisplayImage.aspx")
         _host = CType(HostedApp.Create(GetType(ControlsPageHost), Folder), ControlsPageHost)
     End Sub
 
     ''' <summary>
-    ''' A new temporary folder holding the test site WebUI/&lt;site&gt;, the named files and folders
+    ''' A new temporary folder holding the test site MimeVex.Tests/&lt;site&gt;, the named files and folders
     ''' of the 002_Demos site, and bin/ with this build's DLLs.
     ''' </summary>
     Public Shared Function LayOut(ByVal site As String, ByVal ParamArray demos As String()) As String
@@ -243,7 +243,7 @@ Public Class ControlsSiteFixture
             root = Path.GetDirectoryName(root.TrimEnd("/"c))
         End While
         Dim folder As String = Path.Combine(Path.GetTempPath(), "mv-site-" & Guid.NewGuid().ToString("N"))
-        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests/WebUI", site), folder)
+        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests", site), folder)
         For Each name As String In demos
             Dim source As String = Path.Combine(root, "002_Demos/src", name)
             If Directory.Exists(source) Then
@@ -259,7 +259,7 @@ Public Class ControlsSiteFixture
         Return folder
     End Function
 
-    Public Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
+    Private Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
         Directory.CreateDirectory([to])
         For Each f As String In Directory.GetFiles(from)
             File.Copy(f, Path.Combine([to], Path.GetFileName(f)))

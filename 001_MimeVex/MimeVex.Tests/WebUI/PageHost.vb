@@ -17,7 +17,7 @@ Public Class PageHost
     Private _listener As SiteListener
 
     Public Sub New()
-        SiteDir = ControlsSiteFixture.LayOut("Site", "mimevex.grid.js", "styles", "toolbar")
+        SiteDir = ControlsSiteFixture.LayOut("WebUI/Site", "mimevex.grid.js", "styles", "toolbar")
         _host = CType(HostedApp.Create(GetType(ControlsPageHost), SiteDir), ControlsPageHost)
     End Sub
 
