@@ -124,13 +124,7 @@ Namespace Upload
         Public Cookie As String
 
         Public Sub New()
-            Dim here As String = AppDomain.CurrentDomain.BaseDirectory
-            Root = Path.Combine(Path.GetTempPath(), "mvupload-" & Guid.NewGuid().ToString("n"))
-            Directory.CreateDirectory(Path.Combine(Root, "bin"))
-            File.Copy(Path.Combine(here, "Upload", "Site", "web.config"), Path.Combine(Root, "web.config"))
-            For Each dll As String In Directory.GetFiles(here, "*.dll")
-                File.Copy(dll, Path.Combine(Root, "bin", Path.GetFileName(dll)))
-            Next
+            Root = ControlsSiteFixture.LayOut("Upload/Site")
             Files = Path.Combine(Root, "files")
             Directory.CreateDirectory(Files)
             _host = CType(HostedApp.Create(GetType(SiteHost), Root), SiteHost)
