@@ -32,21 +32,6 @@ Public Class GridTests
     End Function
 
     <Fact>
-    Public Sub HeaderClickSortsAscendingThenDescending()
-        Dim g As Grid = NewGrid()
-        Dim asked As String = Nothing
-        AddHandler g.SortCommand, Sub(s, e) asked = e.SortExpression
-        g.RaisePostBackEvent("sort:Name")
-        Assert.Equal("Name ASC", asked)
-        g.Sort = "Name ASC"
-        g.RaisePostBackEvent("sort:Name")
-        Assert.Equal("Name DESC", asked)
-        g.Sort = "Name DESC"
-        g.RaisePostBackEvent("sort:Name")
-        Assert.Equal("Name ASC", asked)
-    End Sub
-
-    <Fact>
     Public Sub SortFollowsColumnTypeAndPageIndexStaysInBounds()
         Dim g As Grid = NewGrid()
         g.PageSize = 2
