@@ -100,13 +100,7 @@ Namespace WebMisc
                 "d.getElementById('out').textContent=o.join('|');},0);});</script></body>"
             Dim file As String = Path.Combine(Path.GetTempPath(), "mv-slider-" & Guid.NewGuid().ToString("N") & ".html")
             System.IO.File.WriteAllText(file, html.Replace("</body>", driver))
-            Dim psi As New Diagnostics.ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --virtual-time-budget=2000 --dump-dom file://" & file) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-            Dim dom As String
-            Using p As Diagnostics.Process = Diagnostics.Process.Start(psi)
-                p.BeginErrorReadLine()
-                dom = p.StandardOutput.ReadToEnd()
-                p.WaitForExit(60000)
-            End Using
+            Dim dom As String = ControlsSiteFixture.Chromium("file://" & file)
             Assert.Equal("visible|post:slider|7.5|7.5", Regex.Match(dom, "<div id=""out"">([^<]*)</div>").Groups(1).Value)
         End Sub
     End Class

@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.Text.RegularExpressions
 
 ''' <summary>
@@ -17,19 +16,10 @@ Public Class BrowserTests
     End Sub
 
     ''' <summary>
-    ''' The browser reaches nothing but the test site (no name lookups, no background traffic).
     ''' The page's DOM once its scripts, callbacks and postbacks are done.
     ''' </summary>
     Private Shared Function Dom(ByVal page As String) As String
-        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --disable-component-update --disable-sync --no-first-run --disable-default-apps --disable-extensions ""--host-resolver-rules=MAP * ~NOTFOUND , EXCLUDE 127.0.0.1"" --virtual-time-budget=10000 --dump-dom http://127.0.0.1:" & Port & "/" & page)
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        info.RedirectStandardError = True
-        Using p As Process = Process.Start(info)
-            Dim html As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit(60000)
-            Return html
-        End Using
+        Return ControlsSiteFixture.Chromium("http://127.0.0.1:" & Port & "/" & page, 10000)
     End Function
 
     Private Shared Function Cells(ByVal html As String, ByVal column As Integer) As String

@@ -314,17 +314,18 @@ Public Class ControlsSiteFixture
     End Function
 
     ''' <summary>
-    ''' The DOM of the URL after its scripts ran (in virtual time).
+    ''' The DOM of the URL after its scripts ran (in virtual time). The browser reaches nothing but
+    ''' 127.0.0.1 and files (no name lookups, no background traffic).
     ''' </summary>
-    Public Function Chromium(ByVal url As String) As String
-        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --allow-file-access-from-files --virtual-time-budget=3000 --dump-dom " & url)
+    Public Shared Function Chromium(ByVal url As String, Optional ByVal budget As Integer = 3000) As String
+        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --disable-component-update --disable-sync --no-first-run --disable-default-apps --disable-extensions ""--host-resolver-rules=MAP * ~NOTFOUND , EXCLUDE 127.0.0.1"" --allow-file-access-from-files --virtual-time-budget=" & budget & " --dump-dom " & url)
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
         info.RedirectStandardError = True
         Using p As Process = Process.Start(info)
             p.StandardError.ReadToEndAsync()
             Dim dom As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
+            p.WaitForExit(60000)
             Return dom
         End Using
     End Function
