@@ -49,14 +49,13 @@ Public Class DemoSiteFixture
     ''' Posts the page back as the grid's links do.
     ''' </summary>
     Public Function PostBack(ByVal html As String, ByVal argument As String, Optional ByVal target As String = "Grid1") As String
-        Dim form As New NameValueCollection
-        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
-            form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
-        Next
-        form("__EVENTTARGET") = target
-        form("__EVENTARGUMENT") = argument
+        Dim fields As New NameValueCollection
+        fields("__EVENTTARGET") = target
+        fields("__EVENTARGUMENT") = argument
         Using client As New WebClient
-            Return System.Text.Encoding.UTF8.GetString(client.UploadValues(BaseUrl & "NPOI/_Default.aspx", form))
+            client.Encoding = System.Text.Encoding.UTF8
+            client.Headers(HttpRequestHeader.ContentType) = "application/x-www-form-urlencoded"
+            Return client.UploadString(BaseUrl & "NPOI/_Default.aspx", ControlsSiteFixture.FormOf(html, fields))
         End Using
     End Function
 
