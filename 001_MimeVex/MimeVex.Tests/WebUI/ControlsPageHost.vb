@@ -5,13 +5,15 @@ Imports System.Web
 Imports System.Web.Hosting
 
 ''' <summary>
-''' One response of the in-process host: status, headers and the body's bytes.
+''' One response of the in-process host: status, headers, the body's bytes and the body text
+''' sent before each flush, in order.
 ''' </summary>
 <Serializable>
 Public Class HostResponse
     Public Status As Integer = 200
     Public Headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Public Body As Byte() = New Byte() {}
+    Public Chunks As New List(Of String)
 
     Public ReadOnly Property Text() As String
         Get
@@ -21,29 +23,70 @@ Public Class HostResponse
 End Class
 
 ''' <summary>
-''' A SimpleWorkerRequest that also carries a POST body, a User-Agent and a cookie, and keeps the
-''' response's status, headers and bytes.
+''' A SimpleWorkerRequest that also carries a verb, a body and its content type, a User-Agent and
+''' a cookie, and keeps the response's status, headers, bytes and flushes.
 ''' </summary>
 Public Class TestWorkerRequest
     Inherits SimpleWorkerRequest
 
+    Private ReadOnly _verb As String
+    Private ReadOnly _page As String
     Private ReadOnly _body As Byte()
+    Private ReadOnly _contentType As String
     Private ReadOnly _userAgent As String
     Private ReadOnly _cookie As String
     Private ReadOnly _port As Integer
     Private ReadOnly _out As New MemoryStream
+    Private _flushed As Integer
     Public ReadOnly Response As New HostResponse
+    Public ReadOnly Done As New Threading.ManualResetEvent(False)
 
-    Public Sub New(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer)
+    Public Sub New(ByVal verb As String, ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer)
         MyBase.New(page, query, TextWriter.Null)
-        _port = port
-        If body IsNot Nothing Then _body = System.Text.Encoding.UTF8.GetBytes(body)
+        _verb = verb
+        _page = page
+        _body = body
+        _contentType = contentType
         _userAgent = userAgent
         _cookie = cookie
+        _port = port
     End Sub
 
+    ''' <summary>
+    ''' Runs one request in the calling (hosted) domain; a body makes it a POST, a urlencoded form
+    ''' unless contentType says otherwise.
+    ''' </summary>
+    Public Shared Function Run(ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal userAgent As String, ByVal cookie As String, Optional ByVal port As Integer = 80, Optional ByVal verb As String = Nothing) As HostResponse
+        If verb Is Nothing Then verb = If(body Is Nothing, "GET", "POST")
+        If body IsNot Nothing AndAlso contentType Is Nothing Then contentType = "application/x-www-form-urlencoded"
+        Dim wr As New TestWorkerRequest(verb, page, If(query, ""), body, contentType, userAgent, cookie, port)
+        HttpRuntime.ProcessRequest(wr)
+        wr.Done.WaitOne(60000)
+        Return wr.Response
+    End Function
+
+    ''' <summary>
+    ''' The whole page path is the file (SimpleWorkerRequest alone takes what follows its first
+    ''' slash as path info).
+    ''' </summary>
+    Public Overrides Function GetUriPath() As String
+        Return "/" & _page
+    End Function
+
+    Public Overrides Function GetFilePath() As String
+        Return "/" & _page
+    End Function
+
+    Public Overrides Function GetPathInfo() As String
+        Return ""
+    End Function
+
+    Public Overrides Function GetFilePathTranslated() As String
+        Return Path.Combine(GetAppPathTranslated(), _page)
+    End Function
+
     Public Overrides Function GetHttpVerbName() As String
-        Return If(_body Is Nothing, "GET", "POST")
+        Return _verb
     End Function
 
     Public Overrides Function GetPreloadedEntityBody() As Byte()
@@ -58,16 +101,22 @@ Public Class TestWorkerRequest
         Return True
     End Function
 
+    Public Overrides Function GetTotalEntityBodyLength() As Integer
+        Return If(_body Is Nothing, 0, _body.Length)
+    End Function
+
     Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
         Select Case index
             Case HeaderContentType
-                If _body IsNot Nothing Then Return "application/x-www-form-urlencoded"
+                Return _contentType
             Case HeaderContentLength
                 If _body IsNot Nothing Then Return CStr(_body.Length)
             Case HeaderUserAgent
                 Return _userAgent
             Case HeaderCookie
                 Return _cookie
+            Case HeaderAcceptEncoding
+                Return "gzip"
         End Select
         Return MyBase.GetKnownRequestHeader(index)
     End Function
@@ -93,9 +142,17 @@ Public Class TestWorkerRequest
         _out.Write(bytes, CInt(offset), CInt(If(length < 0, bytes.Length - offset, length)))
     End Sub
 
+    Public Overrides Sub FlushResponse(ByVal finalFlush As Boolean)
+        Dim all As Byte() = _out.ToArray()
+        If all.Length > _flushed Then
+            Response.Chunks.Add(System.Text.Encoding.UTF8.GetString(all, _flushed, all.Length - _flushed))
+            _flushed = all.Length
+        End If
+    End Sub
+
     Public Overrides Sub EndOfRequest()
         Response.Body = _out.ToArray()
-        MyBase.EndOfRequest()
+        Done.Set()
     End Sub
 End Class
 
@@ -105,17 +162,58 @@ End Class
 Public Class ControlsPageHost
     Inherits HostedApp
 
-    Public Function Run(ByVal page As String, ByVal query As String, ByVal body As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer) As HostResponse
-        Dim wr As New TestWorkerRequest(page, query, body, userAgent, cookie, port)
-        HttpRuntime.ProcessRequest(wr)
-        ' ProcessRequest may return before EndOfRequest on some paths.
-        If wr.Response.Body.Length = 0 Then wr.EndOfRequest()
-        Return wr.Response
+    Public Function Run(ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer, Optional ByVal verb As String = Nothing) As HostResponse
+        Return TestWorkerRequest.Run(page, query, body, contentType, userAgent, cookie, port, verb)
     End Function
+End Class
 
-    Public Overrides Function InitializeLifetimeService() As Object
-        Return Nothing
-    End Function
+''' <summary>
+''' Serves a hosted site over HTTP on 127.0.0.1:port until Dispose, for a browser: run takes the
+''' verb, page, query, body and content type of each request.
+''' </summary>
+Public Class SiteListener
+    Implements IDisposable
+
+    Private ReadOnly _listener As New System.Net.HttpListener
+    Private ReadOnly _serving As Threading.Thread
+
+    Public Sub New(ByVal port As Integer, ByVal run As Func(Of String, String, String, Byte(), String, HostResponse))
+        _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        _listener.Start()
+        _serving = New Threading.Thread(Sub()
+                                          While True
+                                              Dim c As System.Net.HttpListenerContext
+                                              Try
+                                                  c = _listener.GetContext()
+                                              Catch ex As Exception
+                                                  Exit While ' closed by Dispose (Mono's Close leaves IsListening True)
+                                              End Try
+                                              Try
+                                                  Dim body As Byte() = Nothing
+                                                  If c.Request.HasEntityBody Then
+                                                      Using ms As New MemoryStream
+                                                          c.Request.InputStream.CopyTo(ms)
+                                                          body = ms.ToArray()
+                                                      End Using
+                                                  End If
+                                                  Dim r As HostResponse = run(c.Request.HttpMethod, c.Request.Url.AbsolutePath.TrimStart("/"c), c.Request.Url.Query.TrimStart("?"c), body, c.Request.ContentType)
+                                                  c.Response.StatusCode = r.Status
+                                                  If r.Headers.ContainsKey("Content-Type") Then c.Response.ContentType = r.Headers("Content-Type")
+                                                  c.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
+                                              Catch ex As Exception
+                                                  c.Response.StatusCode = 500
+                                              End Try
+                                              c.Response.Close()
+                                          End While
+                                      End Sub)
+        _serving.IsBackground = True
+        _serving.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _listener.Close()
+        _serving.Join(10000)
+    End Sub
 End Class
 
 ''' <summary>
@@ -131,25 +229,35 @@ Public Class ControlsSiteFixture
     Public Cookie As String
 
     Public Sub New()
+        Folder = LayOut("WebUI/ControlsSite", "highlight", "images", "JS", "MBThemes.xml", "DisplayImage.aspx")
+        _host = CType(HostedApp.Create(GetType(ControlsPageHost), Folder), ControlsPageHost)
+    End Sub
+
+    ''' <summary>
+    ''' A new temporary folder holding the test site MimeVex.Tests/&lt;site&gt;, the named files and folders
+    ''' of the 002_Demos site, and bin/ with this build's DLLs.
+    ''' </summary>
+    Public Shared Function LayOut(ByVal site As String, ByVal ParamArray demos As String()) As String
         Dim root As String = AppDomain.CurrentDomain.BaseDirectory
         While Not Directory.Exists(Path.Combine(root, "002_Demos"))
             root = Path.GetDirectoryName(root.TrimEnd("/"c))
         End While
-        Folder = Path.Combine(Path.GetTempPath(), "mv-controls-" & Guid.NewGuid().ToString("N"))
-        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests/WebUI/ControlsSite"), Folder)
-        Dim site As String = Path.Combine(root, "002_Demos/src")
-        For Each d As String In New String() {"highlight", "images", "JS"}
-            CopyTree(Path.Combine(site, d), Path.Combine(Folder, d))
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "mv-site-" & Guid.NewGuid().ToString("N"))
+        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests", site), folder)
+        For Each name As String In demos
+            Dim source As String = Path.Combine(root, "002_Demos/src", name)
+            If Directory.Exists(source) Then
+                CopyTree(source, Path.Combine(folder, name))
+            Else
+                File.Copy(source, Path.Combine(folder, name))
+            End If
         Next
-        For Each f As String In New String() {"MBThemes.xml", "DisplayImage.aspx"}
-            File.Copy(Path.Combine(site, f), Path.Combine(Folder, f))
-        Next
-        Directory.CreateDirectory(Path.Combine(Folder, "bin"))
+        Directory.CreateDirectory(Path.Combine(folder, "bin"))
         For Each dll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-            File.Copy(dll, Path.Combine(Folder, "bin", Path.GetFileName(dll)))
+            File.Copy(dll, Path.Combine(folder, "bin", Path.GetFileName(dll)))
         Next
-        _host = CType(HostedApp.Create(GetType(ControlsPageHost), Folder), ControlsPageHost)
-    End Sub
+        Return folder
+    End Function
 
     Private Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
         Directory.CreateDirectory([to])
@@ -162,7 +270,7 @@ Public Class ControlsSiteFixture
     End Sub
 
     Public Function Request(ByVal page As String, Optional ByVal query As String = "", Optional ByVal body As String = Nothing, Optional ByVal userAgent As String = Chrome, Optional ByVal port As Integer = 80) As HostResponse
-        Return _host.Run(page, query, body, userAgent, Cookie, port)
+        Return _host.Run(page, query, If(body Is Nothing, Nothing, System.Text.Encoding.UTF8.GetBytes(body)), Nothing, userAgent, Cookie, port)
     End Function
 
     Public Function [Get](ByVal page As String, Optional ByVal query As String = "", Optional ByVal userAgent As String = Chrome) As String
@@ -179,7 +287,7 @@ Public Class ControlsSiteFixture
     ''' <summary>
     ''' The urlencoded form a browser posts back: the page's hidden fields, then the given fields.
     ''' </summary>
-    Public Function FormOf(ByVal html As String, ByVal fields As NameValueCollection) As String
+    Public Shared Function FormOf(ByVal html As String, ByVal fields As NameValueCollection) As String
         Dim form As New NameValueCollection
         For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
             form(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
@@ -206,59 +314,34 @@ Public Class ControlsSiteFixture
     End Function
 
     ''' <summary>
-    ''' The DOM of the URL after its scripts ran (in virtual time).
+    ''' The DOM of the URL after its scripts ran (in virtual time). The browser reaches nothing but
+    ''' 127.0.0.1 and files (no name lookups, no background traffic).
     ''' </summary>
-    Public Function Chromium(ByVal url As String) As String
-        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --allow-file-access-from-files --virtual-time-budget=3000 --dump-dom " & url)
+    Public Shared Function Chromium(ByVal url As String, Optional ByVal budget As Integer = 3000) As String
+        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --disable-component-update --disable-sync --no-first-run --disable-default-apps --disable-extensions ""--host-resolver-rules=MAP * ~NOTFOUND , EXCLUDE 127.0.0.1"" --allow-file-access-from-files --virtual-time-budget=" & budget & " --dump-dom " & url)
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
         info.RedirectStandardError = True
         Using p As Process = Process.Start(info)
             p.StandardError.ReadToEndAsync()
             Dim dom As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
+            p.WaitForExit(60000)
             Return dom
         End Using
     End Function
 
     ''' <summary>
-    ''' Serves GET requests for the hosted pages over HTTP on 127.0.0.1:port until Dispose, for
-    ''' client scripts that call back to their page.
+    ''' Serves the hosted pages over HTTP on 127.0.0.1:port until Dispose, for client scripts
+    ''' that call back to their page.
     ''' </summary>
     Public Sub Serve(ByVal port As Integer)
-        _listener = New System.Net.HttpListener()
-        _listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        _listener.Start()
-        _serving = New Threading.Thread(Sub()
-                                          While True
-                                              Dim c As System.Net.HttpListenerContext
-                                              Try
-                                                  c = _listener.GetContext()
-                                              Catch ex As Exception
-                                                  Exit While ' closed by Dispose (Mono's Close leaves IsListening True)
-                                              End Try
-                                              Try
-                                                  Dim r As HostResponse = Request(c.Request.Url.AbsolutePath.TrimStart("/"c), c.Request.Url.Query.TrimStart("?"c), Nothing, Chrome, port)
-                                                  c.Response.StatusCode = r.Status
-                                                  If r.Headers.ContainsKey("Content-Type") Then c.Response.ContentType = r.Headers("Content-Type")
-                                                  c.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
-                                                  c.Response.Close()
-                                              Catch ex As Exception
-                                              End Try
-                                          End While
-                                      End Sub)
-        _serving.IsBackground = True
-        _serving.Start()
+        _listener = New SiteListener(port, Function(verb, page, query, body, contentType) _host.Run(page, query, body, contentType, Chrome, Cookie, port, verb))
     End Sub
 
-    Private _listener As System.Net.HttpListener
-    Private _serving As Threading.Thread
+    Private _listener As SiteListener
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _listener IsNot Nothing Then
-            _listener.Close()
-            _serving.Join(10000)
-        End If
+        If _listener IsNot Nothing Then _listener.Dispose()
         HostedApp.Unload(_host)
         Try
             Directory.Delete(Folder, True)
