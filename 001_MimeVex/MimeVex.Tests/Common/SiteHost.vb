@@ -1,9 +1,6 @@
-Imports System.Runtime.InteropServices
 Imports System.Text
 Imports System.Text.RegularExpressions
-Imports System.Threading
 Imports System.Web
-Imports System.Web.Hosting
 
 ''' <summary>
 ''' Test helper: a site run in-process through ApplicationHost, from a temporary folder that
@@ -71,84 +68,11 @@ Public Class SiteHost
     ''' otherwise) and returns status, content type and body.
     ''' </summary>
     Public Function Answer(ByVal page As String, ByVal query As String, ByVal body As String, ByVal contentType As String, ByVal userAgent As String) As Object()
-        Dim wr As New CapturingRequest(page, query, body, contentType, userAgent)
-        HttpRuntime.ProcessRequest(wr)
-        wr.Finished.WaitOne(120000)
-        Return New Object() {wr.Status, wr.ContentType, wr.Body.ToArray()}
+        Dim r As HostResponse = TestWorkerRequest.Run(page, query, If(body Is Nothing, Nothing, Encoding.UTF8.GetBytes(body)), contentType, userAgent, Nothing)
+        Return New Object() {r.Status, r.Headers("Content-Type"), r.Body}
     End Function
 
     Public Overrides Function InitializeLifetimeService() As Object
         Return Nothing
     End Function
-End Class
-
-Public Class CapturingRequest
-    Inherits SimpleWorkerRequest
-
-    Public Status As Integer
-    Public ContentType As String
-    Public Body As New MemoryStream()
-    Public Finished As New ManualResetEvent(False)
-    Private _body As Byte()
-    Private _contentType As String
-    Private _userAgent As String
-
-    Public Sub New(ByVal page As String, ByVal query As String, ByVal body As String, ByVal contentType As String, ByVal userAgent As String)
-        MyBase.New(page, query, New StringWriter())
-        If body IsNot Nothing Then
-            _body = Encoding.UTF8.GetBytes(body)
-            _contentType = If(contentType, "application/x-www-form-urlencoded")
-        End If
-        _userAgent = userAgent
-    End Sub
-
-    Public Overrides Function GetHttpVerbName() As String
-        Return If(_body Is Nothing, "GET", "POST")
-    End Function
-
-    Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
-        Select Case index
-            Case HeaderUserAgent
-                Return _userAgent
-            Case HeaderContentType
-                Return _contentType
-            Case HeaderContentLength
-                If _body IsNot Nothing Then Return _body.Length.ToString()
-        End Select
-        Return MyBase.GetKnownRequestHeader(index)
-    End Function
-
-    Public Overrides Function GetPreloadedEntityBody() As Byte()
-        Return _body
-    End Function
-
-    Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
-        Return True
-    End Function
-
-    Public Overrides Function GetTotalEntityBodyLength() As Integer
-        Return If(_body Is Nothing, 0, _body.Length)
-    End Function
-
-    Public Overrides Sub SendStatus(ByVal statusCode As Integer, ByVal statusDescription As String)
-        Status = statusCode
-    End Sub
-
-    Public Overrides Sub SendKnownResponseHeader(ByVal index As Integer, ByVal value As String)
-        If index = HeaderContentType Then ContentType = value
-    End Sub
-
-    Public Overrides Sub SendResponseFromMemory(ByVal data As Byte(), ByVal length As Integer)
-        Body.Write(data, 0, length)
-    End Sub
-
-    Public Overrides Sub SendResponseFromMemory(ByVal data As IntPtr, ByVal length As Integer)
-        Dim buf As Byte() = New Byte(length - 1) {}
-        Marshal.Copy(data, buf, 0, length)
-        Body.Write(buf, 0, length)
-    End Sub
-
-    Public Overrides Sub EndOfRequest()
-        Finished.Set()
-    End Sub
 End Class

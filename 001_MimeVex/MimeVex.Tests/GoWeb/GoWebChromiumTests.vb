@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text.RegularExpressions
@@ -92,7 +91,7 @@ Public Class GoWebChromiumTests
                     End If
                     Dim page As String = c.Request.Url.AbsolutePath.TrimStart("/"c)
                     Dim query As String = c.Request.Url.Query.TrimStart("?"c)
-                    Dim r As SiteResponse = _site.Host().Run(page, query, c.Request.HttpMethod, c.Request.ContentType, body, c.Request.Headers("Cookie"))
+                    Dim r As HostResponse = _site.Host().Run(page, query, body, c.Request.ContentType, Nothing, c.Request.Headers("Cookie"), 80, c.Request.HttpMethod)
                     c.Response.StatusCode = If(r.Status = 0, 200, r.Status)
                     For Each h As String In r.Headers
                         Dim i As Integer = h.IndexOf(": ")
@@ -122,25 +121,6 @@ Public Class GoWebChromiumTests
         End Sub
     End Class
 
-    ''' <summary>Chromium's DOM of url after the page's scripts ran.</summary>
-    Private Shared Function DumpDom(ByVal url As String) As String
-        Dim profile As String = Path.Combine(Path.GetTempPath(), "mv-chromium-" & Guid.NewGuid().ToString("N"))
-        Dim psi As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --disable-component-update --disable-sync --no-first-run --user-data-dir=" & profile & " --virtual-time-budget=20000 --dump-dom " & url)
-        psi.UseShellExecute = False
-        psi.RedirectStandardOutput = True
-        psi.RedirectStandardError = True
-        Using p As Process = Process.Start(psi)
-            Dim err As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
-            Dim out As String = p.StandardOutput.ReadToEnd()
-            If Not p.WaitForExit(90000) Then p.Kill()
-            Try
-                Directory.Delete(profile, True)
-            Catch ex As IOException
-            End Try
-            Return out
-        End Using
-    End Function
-
     Private Shared Function Pre(ByVal dom As String, ByVal id As String) As String
         Dim m As Match = Regex.Match(dom, "<pre id=""" & id & """>([^<]*)</pre>")
         Assert.True(m.Success, dom)
@@ -151,7 +131,7 @@ Public Class GoWebChromiumTests
     Public Sub TheBrowserScriptSendsGesturesAndShowsTheViewData()
         Dim b As New Bridge()
         Try
-            Dim res As String() = Pre(DumpDom("http://127.0.0.1:" & b.Port & "/GoPage.aspx?nopost=1&drive=nopost"), "result").Split(ControlChars.Lf)
+            Dim res As String() = Pre(HeadlessChromium.DumpDom("http://127.0.0.1:" & b.Port & "/GoPage.aspx?nopost=1&drive=nopost", 20000), "result").Split(ControlChars.Lf)
             Assert.Equal("hover tip A pointer", res(0))
             ' The drag moved B in the session's view (objects A and B: A at 20,20, B at 300,170).
             Assert.Contains("|20,20|300,170 #", res(1))
@@ -161,7 +141,7 @@ Public Class GoWebChromiumTests
             ' The overview click scrolled the observed view.
             Assert.Contains("__GoPage_aspx_view|GoView|2|1|930,580|", res(5))
 
-            Dim dom As String = DumpDom("http://127.0.0.1:" & b.Port & "/GoPage.aspx?drive=post")
+            Dim dom As String = HeadlessChromium.DumpDom("http://127.0.0.1:" & b.Port & "/GoPage.aspx?drive=post", 20000)
             Assert.Equal("started;double HandRectangle;moved;", Pre(dom, "log"))
         Finally
             b.Stop()

@@ -15,7 +15,7 @@ Imports MimeVex.Tests.Upload
 ''' page class at ImagePage.aspx, and GoState.aspx, which lists the session's views.
 ''' </summary>
 Public Class GoWebSite
-    Private Shared _host As Upload.SiteHost
+    Private Shared _host As ControlsPageHost
 
     Public Const WebConfig As String =
         "<?xml version=""1.0""?>" & vbLf &
@@ -26,14 +26,14 @@ Public Class GoWebSite
 
     Public Cookie As String
 
-    Friend Shared Function Host() As Upload.SiteHost
+    Friend Shared Function Host() As ControlsPageHost
         SyncLock GetType(GoWebSite)
             If _host Is Nothing Then _host = StartHost()
         End SyncLock
         Return _host
     End Function
 
-    Private Shared Function StartHost() As Upload.SiteHost
+    Private Shared Function StartHost() As ControlsPageHost
         Dim dir As String = Path.Combine(Path.GetTempPath(), "mimevex-goweb-site-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(dir, "bin"))
         For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
@@ -42,11 +42,11 @@ Public Class GoWebSite
         File.WriteAllText(Path.Combine(dir, "web.config"), WebConfig)
         File.WriteAllText(Path.Combine(dir, "GoPage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.Tests.GoWebTestPage"" %>")
         File.WriteAllText(Path.Combine(dir, "ImagePage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.GoWeb.GoWebImage"" %>")
-        Return CType(HostedApp.Create(GetType(Upload.SiteHost), dir), Upload.SiteHost)
+        Return CType(HostedApp.Create(GetType(ControlsPageHost), dir), ControlsPageHost)
     End Function
 
     ''' <summary>A GET, or a form POST of name/value pairs; keeps the session cookie.</summary>
-    Public Function Request(ByVal page As String, ByVal query As String, Optional ByVal fields As String() = Nothing) As SiteResponse
+    Public Function Request(ByVal page As String, ByVal query As String, Optional ByVal fields As String() = Nothing) As HostResponse
         Dim body As Byte() = Nothing
         If fields IsNot Nothing Then
             Dim sb As New StringBuilder()
@@ -56,7 +56,7 @@ Public Class GoWebSite
             Next
             body = Encoding.ASCII.GetBytes(sb.ToString())
         End If
-        Dim r As SiteResponse = Host().Run(page, query, If(body Is Nothing, "GET", "POST"), If(body Is Nothing, Nothing, "application/x-www-form-urlencoded"), body, Cookie)
+        Dim r As HostResponse = Host().Run(page, query, body, Nothing, Nothing, Cookie, 80)
         For Each h As String In r.Headers
             If h.StartsWith("Set-Cookie: ASP.NET_SessionId=", StringComparison.OrdinalIgnoreCase) Then Cookie = h.Substring(12).Split(";"c)(0)
         Next
@@ -64,7 +64,7 @@ Public Class GoWebSite
     End Function
 
     ''' <summary>Posts a GoView event back from the page last shown (html).</summary>
-    Public Function PostBack(ByVal html As String, ByVal target As String, ByVal args As String) As SiteResponse
+    Public Function PostBack(ByVal html As String, ByVal target As String, ByVal args As String) As HostResponse
         Dim vs As Match = Regex.Match(html, "id=""__VIEWSTATE"" value=""([^""]*)""")
         Return Request("GoPage.aspx", "", New String() {"__EVENTTARGET", target, "__EVENTARGUMENT", args, "__VIEWSTATE", If(vs.Success, HttpUtility.HtmlDecode(vs.Groups(1).Value), "")})
     End Function
@@ -81,7 +81,7 @@ Public Class GoWebSite
         Return d
     End Function
 
-    Public Shared Function ToBitmap(ByVal r As SiteResponse) As Bitmap
+    Public Shared Function ToBitmap(ByVal r As HostResponse) As Bitmap
         Return New Bitmap(New MemoryStream(r.Body))
     End Function
 End Class

@@ -18,7 +18,7 @@ Public Class GoWebSiteTests
         Return System.Web.HttpUtility.HtmlDecode(m.Groups(1).Value)
     End Function
 
-    Private Shared Function Fetch(ByVal site As GoWebSite, ByVal url As String) As SiteResponse
+    Private Shared Function Fetch(ByVal site As GoWebSite, ByVal url As String) As HostResponse
         Dim q As Integer = url.IndexOf("?"c)
         Return site.Request(url.Substring(0, q), url.Substring(q + 1))
     End Function
@@ -35,7 +35,7 @@ Public Class GoWebSiteTests
         Dim src As String = ImageSrc(html, "view")
         Assert.Equal("GoWebImage.aspx?GoView=" & ViewId & "&r=0", src)
 
-        Dim img As SiteResponse = Fetch(site, src)
+        Dim img As HostResponse = Fetch(site, src)
         Assert.Equal("image/x-png", Header(img, "Content-Type"))
         Using bmp As Bitmap = GoWebSite.ToBitmap(img)
             Assert.Equal(New Size(400, 300), bmp.Size)
@@ -67,13 +67,13 @@ Public Class GoWebSiteTests
         Dim html As String = site.Request("GoPage.aspx", "nopost=1").Text
         Assert.Contains("goInit('view','view','" & ViewId & "',true,", html)
         ' A NoPost drag of B: the handler replays it and answers with the new image.
-        Dim r As SiteResponse = site.Request("GoWebImage.aspx", "GoView=" & ViewId & "&go=1&e=click&sx=230&sy=175&x=330&y=195&r=7")
+        Dim r As HostResponse = site.Request("GoWebImage.aspx", "GoView=" & ViewId & "&go=1&e=click&sx=230&sy=175&x=330&y=195&r=7")
         Using bmp As Bitmap = GoWebSite.ToBitmap(r)
             Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(340, 195).ToArgb())
         End Using
         Assert.Equal("300,170", site.State()(ViewId)(6))
         ' The data it stored comes back as script, for the view's arrays and goAfterLoad.
-        Dim data As SiteResponse = site.Request("GoWebImage.aspx", "GoViewData=" & ViewId)
+        Dim data As HostResponse = site.Request("GoWebImage.aspx", "GoViewData=" & ViewId)
         Assert.Equal("text/javascript", Header(data, "Content-Type"))
         Assert.StartsWith("goview_view.Cursors = new Array(", data.Text.TrimStart(ChrW(&HFEFF)))
         Assert.EndsWith("goAfterLoad('view',true);" & vbLf, data.Text)
@@ -171,7 +171,7 @@ Public Class GoWebSiteTests
         Return c.R > 200 AndAlso c.G < 60 AndAlso c.B < 60
     End Function
 
-    Private Shared Function Header(ByVal r As SiteResponse, ByVal name As String) As String
+    Private Shared Function Header(ByVal r As HostResponse, ByVal name As String) As String
         For Each h As String In r.Headers
             If h.StartsWith(name & ": ", StringComparison.OrdinalIgnoreCase) Then Return h.Substring(name.Length + 2)
         Next

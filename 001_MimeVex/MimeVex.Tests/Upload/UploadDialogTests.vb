@@ -36,7 +36,7 @@ Namespace Upload
         ''' <summary>Renders the page with the button (settings as query string), which starts a session.</summary>
         Private Sub Open(Optional settings As String = "AllowUpload=True")
             _site.Cookie = Nothing
-            Dim page As SiteResponse = _site.Request("Button.aspx", settings)
+            Dim page As HostResponse = _site.Request("Button.aspx", settings)
             Assert.Contains("window.open('UploadDialog.aspx?Id=Picked", page.Text)
         End Sub
 
@@ -86,7 +86,7 @@ Namespace Upload
             Dim list As String = Dialog("mode=browse&view=List&dir=" & Folder)
             Assert.Contains("red.png", list)
             Assert.Contains("parent.selectFolder('" & Folder & "inner/')", list)
-            Dim icons As SiteResponse = _site.Request("UploadDialog.aspx", "Id=Picked&mode=browse&view=Icons&dir=" & Folder)
+            Dim icons As HostResponse = _site.Request("UploadDialog.aspx", "Id=Picked&mode=browse&view=Icons&dir=" & Folder)
             Assert.Contains("'red.png'", icons.Text)
             Assert.Contains("'directorybig'", icons.Text)
             Assert.Contains(icons.Headers, Function(h) h.Contains("UplDlgView=Icons"))

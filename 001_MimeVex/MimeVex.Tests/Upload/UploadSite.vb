@@ -12,107 +12,6 @@ Imports MimeVex.Web.UI
 
 Namespace Upload
 
-    <Serializable()> Public Class SiteResponse
-        Public Status As Integer
-        Public Headers As New List(Of String)()
-        Public Body As Byte()
-        Public ReadOnly Property Text() As String
-            Get
-                Return Encoding.UTF8.GetString(Body)
-            End Get
-        End Property
-    End Class
-
-    ''' <summary>A request with a body, a cookie and its response captured as bytes.</summary>
-    Public Class BodyWorkerRequest
-        Inherits SimpleWorkerRequest
-
-        Private ReadOnly _verb As String
-        Private ReadOnly _contentType As String
-        Private ReadOnly _body As Byte()
-        Private _read As Integer
-        Private ReadOnly _cookie As String
-        Public ReadOnly Response As New SiteResponse()
-        Private ReadOnly _out As New MemoryStream()
-        Public ReadOnly Done As New ManualResetEvent(False)
-
-        Public Sub New(page As String, query As String, verb As String, contentType As String, body As Byte(), cookie As String)
-            MyBase.New(page, query, New StringWriter())
-            _verb = verb : _contentType = contentType : _body = If(body, New Byte() {}) : _cookie = cookie
-        End Sub
-
-        Public Overrides Function GetHttpVerbName() As String
-            Return _verb
-        End Function
-
-        Public Overrides Function GetKnownRequestHeader(index As Integer) As String
-            Select Case index
-                Case HeaderContentType : Return _contentType
-                Case HeaderContentLength : Return If(_verb = "POST", _body.Length.ToString(), Nothing)
-                Case HeaderCookie : Return _cookie
-                Case HeaderHost : Return "127.0.0.1"
-            End Select
-            Return MyBase.GetKnownRequestHeader(index)
-        End Function
-
-        Public Overrides Function GetPreloadedEntityBody() As Byte()
-            Return Nothing
-        End Function
-
-        Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
-            Return False
-        End Function
-
-        Public Overrides Function ReadEntityBody(buffer As Byte(), size As Integer) As Integer
-            Dim n As Integer = Math.Min(size, _body.Length - _read)
-            Array.Copy(_body, _read, buffer, 0, n)
-            _read += n
-            Return n
-        End Function
-
-        Public Overrides Sub SendStatus(statusCode As Integer, statusDescription As String)
-            Response.Status = statusCode
-        End Sub
-
-        Public Overrides Sub SendKnownResponseHeader(index As Integer, value As String)
-            Response.Headers.Add(GetKnownResponseHeaderName(index) & ": " & value)
-        End Sub
-
-        Public Overrides Sub SendUnknownResponseHeader(name As String, value As String)
-            Response.Headers.Add(name & ": " & value)
-        End Sub
-
-        Public Overrides Sub SendResponseFromMemory(data As Byte(), length As Integer)
-            _out.Write(data, 0, length)
-        End Sub
-
-        Public Overrides Sub SendResponseFromFile(filename As String, offset As Long, length As Long)
-            Dim all As Byte() = File.ReadAllBytes(filename)
-            _out.Write(all, CInt(offset), CInt(If(length < 0, all.Length - offset, length)))
-        End Sub
-
-        Public Overrides Sub EndOfRequest()
-            Response.Body = _out.ToArray()
-            Done.Set()
-        End Sub
-    End Class
-
-    ''' <summary>Lives in the test site's application domain and runs its requests.</summary>
-    Public Class SiteHost
-        Inherits HostedApp
-
-        Public Function Run(page As String, query As String, verb As String, contentType As String, body As Byte(), cookie As String) As SiteResponse
-            Dim wr As New BodyWorkerRequest(page, query, verb, contentType, body, cookie)
-            HttpRuntime.ProcessRequest(wr)
-            wr.Done.WaitOne(30000)
-            Return wr.Response
-        End Function
-
-        Public Overrides Function InitializeLifetimeService() As Object
-            Return Nothing
-        End Function
-    End Class
-
     ''' <summary>
     ''' The test site (Upload/Site/web.config) in a fresh folder, with bin/ and an upload folder
     ''' "files" holding red.png (40x30), and one session.
@@ -120,14 +19,14 @@ Namespace Upload
     Public Class UploadSite
         Public ReadOnly Root As String
         Public ReadOnly Files As String
-        Private ReadOnly _host As SiteHost
+        Private ReadOnly _host As ControlsPageHost
         Public Cookie As String
 
         Public Sub New()
             Root = ControlsSiteFixture.LayOut("Upload/Site")
             Files = Path.Combine(Root, "files")
             Directory.CreateDirectory(Files)
-            _host = CType(HostedApp.Create(GetType(SiteHost), Root), SiteHost)
+            _host = CType(HostedApp.Create(GetType(ControlsPageHost), Root), ControlsPageHost)
         End Sub
 
         Public Sub Unload()
@@ -147,7 +46,7 @@ Namespace Upload
         End Function
 
         ''' <summary>A GET (body Nothing) or a multipart POST; keeps the session cookie.</summary>
-        Public Function Request(page As String, query As String, Optional fields As String() = Nothing, Optional fileField As String = Nothing, Optional fileName As String = Nothing, Optional fileType As String = Nothing, Optional fileData As Byte() = Nothing) As SiteResponse
+        Public Function Request(page As String, query As String, Optional fields As String() = Nothing, Optional fileField As String = Nothing, Optional fileName As String = Nothing, Optional fileType As String = Nothing, Optional fileData As Byte() = Nothing) As HostResponse
             Dim verb As String = "GET"
             Dim contentType As String = Nothing
             Dim body As Byte() = Nothing
@@ -173,7 +72,7 @@ Namespace Upload
                 w("--" & boundary & "--" & vbCrLf)
                 body = ms.ToArray()
             End If
-            Dim r As SiteResponse = _host.Run(page, query, verb, contentType, body, Cookie)
+            Dim r As HostResponse = _host.Run(page, query, body, contentType, Nothing, Cookie, 80, verb)
             For Each h As String In r.Headers
                 If h.StartsWith("Set-Cookie: ASP.NET_SessionId=", StringComparison.OrdinalIgnoreCase) Then
                     Cookie = h.Substring(12).Split(";"c)(0)

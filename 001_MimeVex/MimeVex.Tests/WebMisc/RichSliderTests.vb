@@ -100,7 +100,7 @@ Namespace WebMisc
                 "d.getElementById('out').textContent=o.join('|');},0);});</script></body>"
             Dim file As String = Path.Combine(Path.GetTempPath(), "mv-slider-" & Guid.NewGuid().ToString("N") & ".html")
             System.IO.File.WriteAllText(file, html.Replace("</body>", driver))
-            Dim dom As String = ControlsSiteFixture.Chromium("file://" & file)
+            Dim dom As String = HeadlessChromium.DumpDom("file://" & file)
             Assert.Equal("visible|post:slider|7.5|7.5", Regex.Match(dom, "<div id=""out"">([^<]*)</div>").Groups(1).Value)
         End Sub
     End Class

@@ -19,7 +19,7 @@ Public Class BrowserTests
     ''' The page's DOM once its scripts, callbacks and postbacks are done.
     ''' </summary>
     Private Shared Function Dom(ByVal page As String) As String
-        Return ControlsSiteFixture.Chromium("http://127.0.0.1:" & Port & "/" & page, 10000)
+        Return HeadlessChromium.DumpDom("http://127.0.0.1:" & Port & "/" & page, 10000)
     End Function
 
     Private Shared Function Cells(ByVal html As String, ByVal column As Integer) As String

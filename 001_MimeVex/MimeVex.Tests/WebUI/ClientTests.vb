@@ -88,7 +88,7 @@ Public Class AlbumClientTests
     <Fact>
     Public Sub PlayerLoadsTheSlidesAndShowsTheFirst()
         _site.Serve(18471)
-        Dim dom As String = ControlsSiteFixture.Chromium("http://127.0.0.1:18471/Album.aspx?A1Iframe=true")
+        Dim dom As String = HeadlessChromium.DumpDom("http://127.0.0.1:18471/Album.aspx?A1Iframe=true")
         Assert.Contains("<div id=""spaSplash"" style=""display: none;"">", dom)
         Assert.Contains("<div id=""spaPlayer"" style="""">", dom)
         Assert.Contains("<img id=""spaBig"" alt="""" src=""http://127.0.0.1:18471/Album.aspx?A1Iframe=true&amp;A1data=true&amp;A1ShowPhoto=true&amp;A1PhotoID=1"">", dom)

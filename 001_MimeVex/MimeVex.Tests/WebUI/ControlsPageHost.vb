@@ -1,5 +1,4 @@
 Imports System.Collections.Specialized
-Imports System.Diagnostics
 Imports System.Text.RegularExpressions
 Imports System.Web
 Imports System.Web.Hosting
@@ -11,7 +10,7 @@ Imports System.Web.Hosting
 <Serializable>
 Public Class HostResponse
     Public Status As Integer = 200
-    Public Headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Public Headers As New HeaderList
     Public Body As Byte() = New Byte() {}
     Public Chunks As New List(Of String)
 
@@ -20,6 +19,29 @@ Public Class HostResponse
             Return System.Text.Encoding.UTF8.GetString(Body)
         End Get
     End Property
+End Class
+
+''' <summary>
+''' The response headers as sent, one "Name: value" line each (a name may repeat, as Set-Cookie
+''' does); by name, the last value sent.
+''' </summary>
+<Serializable>
+Public Class HeaderList
+    Inherits List(Of String)
+
+    Default Public Overloads ReadOnly Property Item(ByVal name As String) As String
+        Get
+            Dim value As String = Nothing
+            For Each h As String In Me
+                If h.StartsWith(name & ": ", StringComparison.OrdinalIgnoreCase) Then value = h.Substring(name.Length + 2)
+            Next
+            Return value
+        End Get
+    End Property
+
+    Public Function ContainsKey(ByVal name As String) As Boolean
+        Return Item(name) IsNot Nothing
+    End Function
 End Class
 
 ''' <summary>
@@ -42,9 +64,9 @@ Public Class TestWorkerRequest
     Public ReadOnly Done As New Threading.ManualResetEvent(False)
 
     Public Sub New(ByVal verb As String, ByVal page As String, ByVal query As String, ByVal body As Byte(), ByVal contentType As String, ByVal userAgent As String, ByVal cookie As String, ByVal port As Integer)
-        MyBase.New(page, query, TextWriter.Null)
+        MyBase.New(page.TrimStart("/"c), query, TextWriter.Null)
         _verb = verb
-        _page = page
+        _page = page.TrimStart("/"c)
         _body = body
         _contentType = contentType
         _userAgent = userAgent
@@ -61,7 +83,7 @@ Public Class TestWorkerRequest
         If body IsNot Nothing AndAlso contentType Is Nothing Then contentType = "application/x-www-form-urlencoded"
         Dim wr As New TestWorkerRequest(verb, page, If(query, ""), body, contentType, userAgent, cookie, port)
         HttpRuntime.ProcessRequest(wr)
-        wr.Done.WaitOne(60000)
+        wr.Done.WaitOne(120000)
         Return wr.Response
     End Function
 
@@ -126,11 +148,11 @@ Public Class TestWorkerRequest
     End Sub
 
     Public Overrides Sub SendKnownResponseHeader(ByVal index As Integer, ByVal value As String)
-        Response.Headers(GetKnownResponseHeaderName(index)) = value
+        Response.Headers.Add(GetKnownResponseHeaderName(index) & ": " & value)
     End Sub
 
     Public Overrides Sub SendUnknownResponseHeader(ByVal name As String, ByVal value As String)
-        Response.Headers(name) = value
+        Response.Headers.Add(name & ": " & value)
     End Sub
 
     Public Overrides Sub SendResponseFromMemory(ByVal data As Byte(), ByVal length As Integer)
@@ -310,24 +332,7 @@ Public Class ControlsSiteFixture
         html = If(html, [Get](page)).Replace("'/highlight/", "'highlight/")
         Dim file As String = Path.Combine(Folder, Path.GetFileNameWithoutExtension(page) & "-client.html")
         IO.File.WriteAllText(file, html & "<pre id=""out""></pre><script>window.addEventListener('load', function () { setTimeout(function () { var out = document.getElementById('out'); " & script & " }, 0); });</script>")
-        Return HttpUtility.HtmlDecode(Regex.Match(Chromium("file://" & file), "<pre id=""out"">([\s\S]*?)</pre>").Groups(1).Value)
-    End Function
-
-    ''' <summary>
-    ''' The DOM of the URL after its scripts ran (in virtual time). The browser reaches nothing but
-    ''' 127.0.0.1 and files (no name lookups, no background traffic).
-    ''' </summary>
-    Public Shared Function Chromium(ByVal url As String, Optional ByVal budget As Integer = 3000) As String
-        Dim info As New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --disable-component-update --disable-sync --no-first-run --disable-default-apps --disable-extensions ""--host-resolver-rules=MAP * ~NOTFOUND , EXCLUDE 127.0.0.1"" --allow-file-access-from-files --virtual-time-budget=" & budget & " --dump-dom " & url)
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        info.RedirectStandardError = True
-        Using p As Process = Process.Start(info)
-            p.StandardError.ReadToEndAsync()
-            Dim dom As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit(60000)
-            Return dom
-        End Using
+        Return HttpUtility.HtmlDecode(Regex.Match(HeadlessChromium.DumpDom("file://" & file), "<pre id=""out"">([\s\S]*?)</pre>").Groups(1).Value)
     End Function
 
     ''' <summary>
