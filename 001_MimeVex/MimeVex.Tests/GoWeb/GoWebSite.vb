@@ -34,11 +34,7 @@ Public Class GoWebSite
     End Function
 
     Private Shared Function StartHost() As ControlsPageHost
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "mimevex-goweb-site-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Path.Combine(dir, "bin"))
-        For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-            File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)))
-        Next
+        Dim dir As String = SiteHost.NewFolder("goweb-site", Nothing)
         File.WriteAllText(Path.Combine(dir, "web.config"), WebConfig)
         File.WriteAllText(Path.Combine(dir, "GoPage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.Tests.GoWebTestPage"" %>")
         File.WriteAllText(Path.Combine(dir, "ImagePage.aspx"), "<%@ Page Language=""C#"" Inherits=""MimeVex.GoWeb.GoWebImage"" %>")

@@ -36,7 +36,7 @@ Public Class GoWebSiteTests
         Assert.Equal("GoWebImage.aspx?GoView=" & ViewId & "&r=0", src)
 
         Dim img As HostResponse = Fetch(site, src)
-        Assert.Equal("image/x-png", Header(img, "Content-Type"))
+        Assert.Equal("image/x-png", img.Headers("Content-Type"))
         Using bmp As Bitmap = GoWebSite.ToBitmap(img)
             Assert.Equal(New Size(400, 300), bmp.Size)
             Assert.Equal(Color.Blue.ToArgb(), bmp.GetPixel(50, 40).ToArgb())
@@ -74,7 +74,7 @@ Public Class GoWebSiteTests
         Assert.Equal("300,170", site.State()(ViewId)(6))
         ' The data it stored comes back as script, for the view's arrays and goAfterLoad.
         Dim data As HostResponse = site.Request("GoWebImage.aspx", "GoViewData=" & ViewId)
-        Assert.Equal("text/javascript", Header(data, "Content-Type"))
+        Assert.Equal("text/javascript", data.Headers("Content-Type"))
         Assert.StartsWith("goview_view.Cursors = new Array(", data.Text.TrimStart(ChrW(&HFEFF)))
         Assert.EndsWith("goAfterLoad('view',true);" & vbLf, data.Text)
         ' A double click as separate down/up requests, with Shift and Control.
@@ -169,13 +169,6 @@ Public Class GoWebSiteTests
 
     Private Shared Function IsRed(ByVal c As Color) As Boolean
         Return c.R > 200 AndAlso c.G < 60 AndAlso c.B < 60
-    End Function
-
-    Private Shared Function Header(ByVal r As HostResponse, ByVal name As String) As String
-        For Each h As String In r.Headers
-            If h.StartsWith(name & ": ", StringComparison.OrdinalIgnoreCase) Then Return h.Substring(name.Length + 2)
-        Next
-        Return Nothing
     End Function
 
 End Class

@@ -47,11 +47,9 @@ Namespace Upload
 
         ''' <summary>A GET (body Nothing) or a multipart POST; keeps the session cookie.</summary>
         Public Function Request(page As String, query As String, Optional fields As String() = Nothing, Optional fileField As String = Nothing, Optional fileName As String = Nothing, Optional fileType As String = Nothing, Optional fileData As Byte() = Nothing) As HostResponse
-            Dim verb As String = "GET"
             Dim contentType As String = Nothing
             Dim body As Byte() = Nothing
             If fields IsNot Nothing OrElse fileField IsNot Nothing Then
-                verb = "POST"
                 Dim boundary As String = "----mv" & Guid.NewGuid().ToString("n")
                 contentType = "multipart/form-data; boundary=" & boundary
                 Dim ms As New MemoryStream()
@@ -72,7 +70,7 @@ Namespace Upload
                 w("--" & boundary & "--" & vbCrLf)
                 body = ms.ToArray()
             End If
-            Dim r As HostResponse = _host.Run(page, query, body, contentType, Nothing, Cookie, 80, verb)
+            Dim r As HostResponse = _host.Run(page, query, body, contentType, Nothing, Cookie, 80)
             For Each h As String In r.Headers
                 If h.StartsWith("Set-Cookie: ASP.NET_SessionId=", StringComparison.OrdinalIgnoreCase) Then
                     Cookie = h.Substring(12).Split(";"c)(0)

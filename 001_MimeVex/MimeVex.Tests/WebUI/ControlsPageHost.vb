@@ -264,32 +264,17 @@ Public Class ControlsSiteFixture
         While Not Directory.Exists(Path.Combine(root, "002_Demos"))
             root = Path.GetDirectoryName(root.TrimEnd("/"c))
         End While
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "mv-site-" & Guid.NewGuid().ToString("N"))
-        CopyTree(Path.Combine(root, "001_MimeVex/MimeVex.Tests", site), folder)
+        Dim folder As String = SiteHost.NewFolder("site", Path.Combine(root, "001_MimeVex/MimeVex.Tests", site))
         For Each name As String In demos
             Dim source As String = Path.Combine(root, "002_Demos/src", name)
             If Directory.Exists(source) Then
-                CopyTree(source, Path.Combine(folder, name))
+                SiteHost.CopyFolder(source, Path.Combine(folder, name))
             Else
                 File.Copy(source, Path.Combine(folder, name))
             End If
         Next
-        Directory.CreateDirectory(Path.Combine(folder, "bin"))
-        For Each dll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-            File.Copy(dll, Path.Combine(folder, "bin", Path.GetFileName(dll)))
-        Next
         Return folder
     End Function
-
-    Private Shared Sub CopyTree(ByVal from As String, ByVal [to] As String)
-        Directory.CreateDirectory([to])
-        For Each f As String In Directory.GetFiles(from)
-            File.Copy(f, Path.Combine([to], Path.GetFileName(f)))
-        Next
-        For Each d As String In Directory.GetDirectories(from)
-            CopyTree(d, Path.Combine([to], Path.GetFileName(d)))
-        Next
-    End Sub
 
     Public Function Request(ByVal page As String, Optional ByVal query As String = "", Optional ByVal body As String = Nothing, Optional ByVal userAgent As String = Chrome, Optional ByVal port As Integer = 80) As HostResponse
         Return _host.Run(page, query, If(body Is Nothing, Nothing, System.Text.Encoding.UTF8.GetBytes(body)), Nothing, userAgent, Cookie, port)
