@@ -96,6 +96,19 @@ Public Class LinearBarcodeTests
     End Sub
 
     <Fact>
+    Public Sub PixelWidthIsRoundedDownToWholeModules()
+        Dim bc As New LinearBarcode(BarcodeType.CODE128B)
+        bc.Data = "ABC-123"
+        Dim ms As New MemoryStream()
+        bc.MakeImage(ImageFormat.Png, 400, 100, False, False, Nothing, ms)
+        ms.Position = 0
+        Using bmp As New Bitmap(ms)
+            Assert.Equal((400 \ bc.ModuleCount) * bc.ModuleCount, bmp.Width)
+        End Using
+        Assert.Equal("ABC-123", DecodeStream(ms, Fmt.CODE_128).Text)
+    End Sub
+
+    <Fact>
     Public Sub TransparentPngKeepsOnlyTheBars()
         Dim bc As New LinearBarcode(BarcodeType.CODE39)
         Dim ms As New MemoryStream()

@@ -1409,7 +1409,7 @@ Namespace Web.UI.Barcodes
                 ElseIf barcodeWidth > modNum Then
                     ' Wider requests are rounded down to a whole multiple of the module count.
                     ' Example: 300 with 95 modules gives 285.
-                    barcodeWidth = barcodeWidth \ modNum * modNum
+                    barcodeWidth = (barcodeWidth \ modNum) * modNum
                 End If
                 If Me._retainAspectRatio Then
                     ' The height is scaled by the same ratio using integer division. Example: 285
