@@ -89,19 +89,27 @@ Namespace WebMisc
         <Fact> Public Sub ThumbDragsInChromium()
             ' The rendered page in headless Chromium: the thumb shows, a drag to three quarters of
             ' the track gives 7.5 in the input and the label, and the postback call runs.
-            Dim html As String = _site.Modern.Get("Slider.aspx", "", WebHost.Chrome).Text
+            Assert.Equal("visible|post:slider|7.5|7.5", DragInChromium("Slider.aspx", "t.style.visibility", "tr.left+0.75*tr.width", "tr.top"))
+            ' A vertical track runs up to its end label: the thumb of 125 (100 to 200) starts in the
+            ' lower half, and a drag to the top gives the end value.
+            Assert.Equal("true|post:slider|200|200", DragInChromium("VerticalSlider.aspx", "th.top+th.height/2>tr.top+tr.height/2", "tr.left", "tr.top"))
+        End Sub
+
+        Private Function DragInChromium(ByVal page As String, ByVal first As String, ByVal x As String, ByVal y As String) As String
+            Dim html As String = _site.Modern.Get(page, "", WebHost.Chrome).Text
             Dim driver As String = "<div id=""out""></div><script>window.addEventListener('load',function(){setTimeout(function(){" & _
-                "var d=document,t=d.getElementById('slider_slider'),tr=d.getElementById('slider_div').getBoundingClientRect(),o=[t.style.visibility];" & _
+                "var d=document,t=d.getElementById('slider_slider'),tr=d.getElementById('slider_div').getBoundingClientRect(),th=t.getBoundingClientRect();" & _
+                "var o=[" & first & "];" & _
                 "window.__doPostBack=function(a){o.push('post:'+a);};" & _
-                "t.dispatchEvent(new MouseEvent('mousedown',{bubbles:true,clientX:t.getBoundingClientRect().left+2,clientY:tr.top}));" & _
-                "d.dispatchEvent(new MouseEvent('mousemove',{bubbles:true,clientX:tr.left+0.75*tr.width,clientY:tr.top}));" & _
+                "t.dispatchEvent(new MouseEvent('mousedown',{bubbles:true,clientX:th.left+2,clientY:th.top+2}));" & _
+                "d.dispatchEvent(new MouseEvent('mousemove',{bubbles:true,clientX:" & x & ",clientY:" & y & "}));" & _
                 "d.dispatchEvent(new MouseEvent('mouseup',{bubbles:true}));" & _
                 "o.push(d.getElementById('slider').value,d.getElementById('slider_label').innerHTML);" & _
                 "d.getElementById('out').textContent=o.join('|');},0);});</script></body>"
             Dim file As String = Path.Combine(Path.GetTempPath(), "mv-slider-" & Guid.NewGuid().ToString("N") & ".html")
             System.IO.File.WriteAllText(file, html.Replace("</body>", driver))
             Dim dom As String = HeadlessChromium.DumpDom("file://" & file)
-            Assert.Equal("visible|post:slider|7.5|7.5", Regex.Match(dom, "<div id=""out"">([^<]*)</div>").Groups(1).Value)
-        End Sub
+            Return Regex.Match(dom, "<div id=""out"">([^<]*)</div>").Groups(1).Value
+        End Function
     End Class
 End Namespace

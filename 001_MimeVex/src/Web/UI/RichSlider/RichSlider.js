@@ -60,7 +60,8 @@ var RichSliderClient = (function () {
         if (this.startImg) { this.startImg.style.left = '0px'; this.startImg.style.top = '0px'; }
     };
 
-    // a0..a1 is the part of the track the value runs along.
+    // a0..a1 is the part of the track the value runs along: left to right, or bottom to top as
+    // the vertical renderers label it (end label above the track).
     Slider.prototype.span = function () {
         var L = this.hor ? this.track.clientWidth : this.track.clientHeight;
         var a0 = len(this.startImg, this.hor), a1 = L - len(this.endImg, this.hor);
@@ -69,7 +70,7 @@ var RichSliderClient = (function () {
     };
 
     Slider.prototype.place = function () {
-        var s = this.span(), f = (this.value - this.start) / (this.end - this.start);
+        var s = this.span(), f = (this.hor ? this.value - this.start : this.end - this.value) / (this.end - this.start);
         var p = Math.round(s.from + f * s.size + s.off) + 'px';
         var cross = this.hor ? this.track.clientHeight - this.thumb.offsetHeight : this.track.clientWidth - this.thumb.offsetWidth;
         if (this.hor) { this.thumb.style.left = p; this.thumb.style.top = Math.round(cross / 2) + 'px'; }
@@ -80,7 +81,7 @@ var RichSliderClient = (function () {
         var r = this.track.getBoundingClientRect(), s = this.span();
         var p = this.hor ? clientX - r.left : clientY - r.top;
         var f = this.center ? (p - s.from) / s.size : (p - s.T / 2 - s.from) / s.size;
-        f = Math.max(0, Math.min(1, f));
+        f = Math.max(0, Math.min(1, this.hor ? f : 1 - f));
         return this.snap(this.start + f * (this.end - this.start));
     };
 
