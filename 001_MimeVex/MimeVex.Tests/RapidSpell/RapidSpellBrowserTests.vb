@@ -20,6 +20,13 @@ Namespace RapidSpell
         End Sub
 
         <Fact>
+        Public Sub MultipleChecksEachBoxThenFinishes()
+            ' Default settings: the second box is checked in update mode, which Chromium (a Safari
+            ' user agent) starts through RapidSpellSafariHelper.html.
+            Assert.Equal("finish Th first box is wrong.|The send box too.", Run("BrowserMultiple.aspx"))
+        End Sub
+
+        <Fact>
         Public Sub InlineMenuCorrectsMarkedWords()
             Assert.Equal("errors 3" & vbLf & "state edit" & vbLf & "text Hello there, the end the", Run("BrowserInline.aspx"))
         End Sub
