@@ -251,6 +251,28 @@ Public Class GoWebRulesTests
     End Sub
 
     <Fact>
+    Public Sub RemovingALinkedNodeTakesItsLinksAlong()
+        Dim doc As New GoDocument()
+        Dim plan As GoNode = GoWebJobsTests.MakeNode(doc, "Plan", 0, 0)
+        Dim build As GoNode = GoWebJobsTests.MakeNode(doc, "Build", 100, 0)
+        Dim test As GoNode = GoWebJobsTests.MakeNode(doc, "Test", 200, 0)
+        GoWebJobsTests.Connect(doc, plan, build)
+        Dim l As GoLink = GoWebJobsTests.Connect(doc, build, test)
+        StartUndo(doc)
+        Edit(doc, Sub() doc.Remove(test))
+        Assert.Equal(3, doc.Count)
+        Assert.Null(l.Document)
+        Assert.Equal(1, PortLinks(GoWebJobsTests.PortOf(build)))
+        doc.UndoManager.Undo()
+        Assert.Equal(5, doc.Count)
+        Assert.Same(test, l.ToNode)
+        Assert.Equal(2, PortLinks(GoWebJobsTests.PortOf(build)))
+        doc.UndoManager.Redo()
+        Assert.Equal(3, doc.Count)
+        Assert.Equal(1, PortLinks(GoWebJobsTests.PortOf(build)))
+    End Sub
+
+    <Fact>
     Public Sub SvgGeneratorsChainToTheBaseTypes()
         Dim doc As New GoDocument()
         Dim r As New TippedRectangle()

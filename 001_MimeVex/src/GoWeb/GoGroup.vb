@@ -29,7 +29,7 @@ Namespace GoWeb
         Public Overridable Sub InsertAt(ByVal index As Integer, ByVal obj As GoObject)
             If obj Is Nothing OrElse obj Is Me OrElse myObjects.Contains(obj) Then Return
             If Me.IsChildOf(obj) Then Throw New ArgumentException("A group cannot hold one of its own parents")
-            obj.Remove()
+            obj.Detach()
             index = Math.Max(0, Math.Min(index, myObjects.Count))
             myObjects.Insert(index, obj)
             obj.SetParent(Me)

@@ -76,7 +76,7 @@ Namespace GoWeb
 
         Friend Sub InsertAt(ByVal index As Integer, ByVal obj As GoObject)
             If obj Is Nothing OrElse myObjects.Contains(obj) Then Return
-            obj.Remove()
+            obj.Detach()
             index = Math.Max(0, Math.Min(index, myObjects.Count))
             myObjects.Insert(index, obj)
             obj.SetLayer(Me)

@@ -317,6 +317,9 @@ Namespace GoWeb
         Public Sub ClearLinks() Implements IGoPort.ClearLinks
             For Each l As IGoLink In myLinks.ToArray()
                 l.Unlink()
+                Dim obj As GoObject = l.GoObject
+                If TypeOf obj.Parent Is GoLabeledLink Then obj = obj.Parent
+                obj.Remove()
             Next
             myLinks.Clear()
         End Sub

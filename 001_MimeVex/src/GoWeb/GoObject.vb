@@ -368,8 +368,26 @@ Namespace GoWeb
             Return False
         End Function
 
-        ''' <summary>Removes the object from its parent group, else from its layer.</summary>
+        ''' <summary>
+        ''' Removes the object from its parent group, else from its layer. The ports it takes out of
+        ''' its document clear their links, which leave the document with it.
+        ''' </summary>
         Public Sub Remove()
+            If Document IsNot Nothing Then ClearPortLinks(Me)
+            Detach()
+        End Sub
+
+        Private Shared Sub ClearPortLinks(ByVal obj As GoObject)
+            If TypeOf obj Is IGoPort Then CType(obj, IGoPort).ClearLinks()
+            If TypeOf obj Is GoGroup Then
+                For Each child As GoObject In CType(obj, GoGroup).CopyArray()
+                    ClearPortLinks(child)
+                Next
+            End If
+        End Sub
+
+        ''' <summary>Takes the object from its owner and leaves its links, as a move does.</summary>
+        Friend Sub Detach()
             If myParent IsNot Nothing Then
                 myParent.Remove(Me)
             ElseIf myLayer IsNot Nothing Then
