@@ -37,6 +37,37 @@ Public Class EzCryptoTests
     End Sub
 
     <Theory>
+    <InlineData(AlgorithmTypes.Rijndael)>
+    <InlineData(AlgorithmTypes.RC2)>
+    <InlineData(AlgorithmTypes.TripleDES)>
+    <InlineData(AlgorithmTypes.BlowFish)>
+    Public Sub AWrongKeyRaisesErrorMessageAndGivesEmptyText(ByVal algorithm As AlgorithmTypes)
+        Dim crypto As New ezCrypto(algorithm)
+        Dim errors As New List(Of String)
+        AddHandler crypto.ErrorMessage, Sub(sender, e) errors.Add(e.Message)
+        Dim cipher As String = crypto.Encrypt(Text, "right key")
+        Assert.Equal("", crypto.Decrypt(cipher, "wrong key"))
+        Assert.Single(errors)
+    End Sub
+
+    <Theory>
+    <InlineData(AlgorithmTypes.Rijndael)>
+    <InlineData(AlgorithmTypes.RC2)>
+    <InlineData(AlgorithmTypes.TripleDES)>
+    <InlineData(AlgorithmTypes.BlowFish)>
+    Public Sub AKeptOpenStreamGetsItsFinalBlock(ByVal algorithm As AlgorithmTypes)
+        Dim crypto As New ezCrypto(algorithm)
+        crypto.PersistentStream = True
+        Dim plain As Byte() = Encoding.ASCII.GetBytes(Text)
+        Dim encrypted As New MemoryStream
+        Assert.True(crypto.Encrypt(New MemoryStream(plain), encrypted))
+        Assert.True(encrypted.CanWrite)
+        Dim decrypted As New MemoryStream
+        Assert.True(crypto.Decrypt(New MemoryStream(encrypted.ToArray()), decrypted))
+        Assert.Equal(plain, decrypted.ToArray())
+    End Sub
+
+    <Theory>
     <InlineData(CharSet.ASCII)>
     <InlineData(CharSet.UniCode)>
     Public Sub PasswordCheckPassesAndStripsTheCrc(ByVal characterSet As CharSet)

@@ -276,9 +276,13 @@ Namespace Crypto
             Finally
 
                 'Close the crypto stream
-                If cryptoStreamObject IsNot Nothing Then
-                    cryptoStreamObject.Close()
-                End If
+                Try
+                    If cryptoStreamObject IsNot Nothing Then
+                        cryptoStreamObject.Close()
+                    End If
+                Catch
+
+                End Try
 
             End Try
 
@@ -954,6 +958,9 @@ Namespace Crypto
                     End If
 
                 Loop
+
+                'A kept-open stream still gets its final block
+                If PersistentStream Then cryptoStreamObject.FlushFinalBlock()
 
             Catch ex As Exception
 
