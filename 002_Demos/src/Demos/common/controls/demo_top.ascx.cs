@@ -14,8 +14,8 @@ namespace Demos.common.controls
 
 		private void Page_Load(object sender, System.EventArgs e)
 		{
-			// ApplicationPath is "/" at a site root, which makes the built URLs start with "//".
-			Root = Request.ApplicationPath;
+			// ApplicationPath is "/" at a site root, so the trailing slash is trimmed before building URLs.
+			Root = Request.ApplicationPath.TrimEnd('/');
 
 			// Breadcrumbs are set before the header, but the three steps do not depend on each
 			// other.
@@ -32,15 +32,15 @@ namespace Demos.common.controls
 
 		private void InitializeHeader()
 		{
-			// Lowercase root is the image folder, while Root stays the application path used for
-			// the home links.
+			// Lowercase root is the image folder, while Root stays the application path, without
+			// its trailing slash, used for the home links.
 			string root = Root + "/common/images/demos/";
 			
 			// Home
 			home.Attributes.Add("onmouseover","this.src='"+root+"header-home-hover.png';");
 			home.Attributes.Add("onmouseout","this.src='"+root+"header-home.png';");
 			// Home and the logo both open the application root in the same window.
-			home.Attributes.Add("onclick","window.open('"+Root+"','_self');");
+			home.Attributes.Add("onclick","window.open('"+Root+"/','_self');");
 			home.Attributes.Add("title","Live Demos - Home");
 
 			// Website
@@ -52,7 +52,7 @@ namespace Demos.common.controls
 			// Logo
 			ca_logo.Attributes.Add("onmouseover","this.src='"+root+"header-logo-hover.png';");
 			ca_logo.Attributes.Add("onmouseout","this.src='"+root+"header-logo.png';");
-			ca_logo.Attributes.Add("onclick","window.open('"+Root+"','_self');");
+			ca_logo.Attributes.Add("onclick","window.open('"+Root+"/','_self');");
 			ca_logo.Attributes.Add("title","Live Demos - Home");
 		}
 
