@@ -12,9 +12,22 @@ Public Class DemoSiteFixture
 
     Public Const Port As Integer = 18413
     Public ReadOnly BaseUrl As String = "http://127.0.0.1:" & Port & "/Demos/"
-    Private ReadOnly _site As Process
+    Private _site As Process
 
     Public Sub New()
+        Start("NPOI/_Default.aspx")
+    End Sub
+
+    ''' <summary>
+    ''' Stops the site and starts it again, waiting on the start page so that the grid page is
+    ''' not loaded in between.
+    ''' </summary>
+    Public Sub Restart()
+        Dispose()
+        Start("")
+    End Sub
+
+    Private Sub Start(ByVal firstPage As String)
         Dim root As String = AppDomain.CurrentDomain.BaseDirectory
         While Not File.Exists(Path.Combine(root, ".ci/start"))
             root = Path.GetDirectoryName(root.TrimEnd("/"c))
@@ -30,7 +43,7 @@ Public Class DemoSiteFixture
         Dim deadline As Date = Date.Now.AddMinutes(4)
         Do
             Try
-                Get_("NPOI/_Default.aspx")
+                Get_(firstPage)
                 Exit Do
             Catch ex As WebException
                 If Date.Now > deadline Then Throw
@@ -116,6 +129,14 @@ Public Class DemoSiteTests
         ' A postback from elsewhere on the page binds the grid again, as it was.
         html = _site.PostBack(html, "", "")
         Assert.Equal("004000,002000", GridIds(html))
+    End Sub
+
+    <Fact>
+    Public Sub GridPagesOnAPostBackAfterTheSiteRestarts()
+        Dim html As String = _site.Get_("NPOI/_Default.aspx")
+        _site.Restart()
+        html = _site.PostBack(html, "page:1")
+        Assert.Equal("003000,004000", GridIds(html))
     End Sub
 
     <Fact>

@@ -16,8 +16,8 @@ namespace NPOI
     public partial class _Default : System.Web.UI.Page
     {
         /// <summary>
-        /// Static, so every request and every user shares one list; it is only filled on a first
-        /// (non-postback) load, and postbacks read whatever the last first load left here.
+        /// Static, so every request and every user shares one list; it is filled on a first
+        /// (non-postback) load or on any load that finds it empty, and postbacks read whatever was last left here.
         /// </summary>
         public static List<Model> ListTable = null;
 
@@ -34,7 +34,7 @@ namespace NPOI
 
         protected void Page_Load(object sender, EventArgs e)
         {
-            if (!this.Page.IsPostBack)
+            if (!this.Page.IsPostBack || ListTable == null)
             {
                 // A row whose ParentId equals its ChildId is a top-level person; any other row is
                 // staff of the row whose ChildId matches its ParentId. For example, 002003 sits
@@ -65,9 +65,12 @@ namespace NPOI
                 // as another IList type, this would give null.
                 ListTable = listDate as List<Model>;
 
-                // Server-side called events
-                buildTopLevel();
-                Grid1.DataBind();
+                if (!this.Page.IsPostBack)
+                {
+                    // Server-side called events
+                    buildTopLevel();
+                    Grid1.DataBind();
+                }
             }
         }
 
