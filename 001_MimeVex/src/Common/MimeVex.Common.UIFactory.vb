@@ -336,7 +336,7 @@ Namespace Common
                             If CType(newHashtable(key), System.Web.UI.WebControls.DropDownList).Items.Count <> 0 Then
                                 value = CType(newHashtable(key), System.Web.UI.WebControls.DropDownList).SelectedValue
                             Else
-                                value = CInt(0)
+                                value = 0
                             End If
                             mainHashtable.Add(columnName, value)
                         End If
@@ -384,7 +384,7 @@ Namespace Common
                             If CType(newHashtable(key), System.Web.UI.HtmlControls.HtmlSelect).Items.Count <> 0 Then
                                 value = CType(newHashtable(key), System.Web.UI.HtmlControls.HtmlSelect).Value
                             Else
-                                value = CInt(0)
+                                value = 0
                             End If
                             mainHashtable.Add(columnName, value)
                         End If

@@ -10,7 +10,7 @@ Public Class SQLPKFill
         sqlcmd.Connection = sqlcon
         ' Takes the xhws characters after the prefix, so prefix "AB" with width 4 reads "0041"
         ' from "AB0041".
-        sqlcmd.CommandText = "select max(substring(" & fieldname & "," & CType((zdybm.Length + 1).ToString, String) & "," & CType(xhws, String) & ")) from " & tablename & " where " & fieldname & " like @zdybm"
+        sqlcmd.CommandText = "select max(substring(" & fieldname & "," & (zdybm.Length + 1).ToString & "," & CType(xhws, String) & ")) from " & tablename & " where " & fieldname & " like @zdybm"
         sqlcmd.Parameters.AddWithValue("@zdybm", zdybm & "%")
         sqlcon.Open()
         sqldr = sqlcmd.ExecuteReader

@@ -78,9 +78,7 @@ Namespace Web.UI.pinToolbar
                 Return Me.m_enDisplayValue
             End Get
             Set(ByVal Value As enDisplayValue)
-                ' The value goes through Integer and String and back, so the same numeric value is
-                ' stored. A number that matches no member is not rejected.
-                Me.m_enDisplayValue = CInt(Trim(CStr(CInt(Value))))
+                Me.m_enDisplayValue = Value
             End Set
         End Property
 

@@ -193,7 +193,7 @@ Namespace Web.UI.pinToolbar
                 Return m_bUseBackground
             End Get
             Set(ByVal Value As Boolean)
-                m_bUseBackground = CBool(Trim(CStr(Value)))
+                m_bUseBackground = Value
             End Set
         End Property
 
