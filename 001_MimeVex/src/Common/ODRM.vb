@@ -19,19 +19,19 @@ Public Class ODRM
         If (TypeOf Source Is DataTable) Then
             convertedTable = DirectCast(Source, DataTable)
         ElseIf (TypeOf Source Is DataSet) Then
-            Dim set1 As DataSet = DirectCast(Source, DataSet)
-            If (set1.Tables.Count > 1) Then
+            Dim sourceSet As DataSet = DirectCast(Source, DataSet)
+            If (sourceSet.Tables.Count > 1) Then
                 If ((DataMember Is Nothing) OrElse (DataMember = String.Empty)) Then
                     Throw New Exception("If there is more than one table in your dataset, you must define the DataMember property to specify which table to use.")
                 End If
             End If
-            If (set1.Tables.Count < 1) Then
+            If (sourceSet.Tables.Count < 1) Then
                 Throw New Exception("There are no tables in the datasource.")
             End If
             If ((DataMember IsNot Nothing) AndAlso (DataMember <> String.Empty)) Then
-                convertedTable = set1.Tables(DataMember)
+                convertedTable = sourceSet.Tables(DataMember)
             Else
-                convertedTable = set1.Tables(0)
+                convertedTable = sourceSet.Tables(0)
             End If
         End If
         Return convertedTable
@@ -54,10 +54,10 @@ Public Class ODRM
             ' also show in Source.
             convertedTable = DirectCast(Source, DataTable)
         ElseIf (TypeOf Source Is DataSet) Then
-            Dim set1 As DataSet = DirectCast(Source, DataSet)
+            Dim sourceSet As DataSet = DirectCast(Source, DataSet)
             '' If the data source is a Dataset with more than one table,
             '' the Datamember must be set.
-            If (set1.Tables.Count > 1) Then
+            If (sourceSet.Tables.Count > 1) Then
                 ' Nothing and the empty string both count as no DataMember. A DataSet with a
                 ' single table may leave it out.
                 If ((DataMember Is Nothing) OrElse (DataMember = String.Empty)) Then
@@ -66,15 +66,15 @@ Public Class ODRM
             End If
             '' If no Datatable is specified, the first table of the
             '' dataset is returned
-            If (set1.Tables.Count < 1) Then
+            If (sourceSet.Tables.Count < 1) Then
                 Throw New Exception("There are no tables in the datasource.")
             End If
             If ((DataMember IsNot Nothing) AndAlso (DataMember <> String.Empty)) Then
                 ' The DataTableCollection indexer returns Nothing for a name that is not in the
                 ' set, so an unknown DataMember yields Nothing rather than an exception.
-                convertedTable = set1.Tables(DataMember)
+                convertedTable = sourceSet.Tables(DataMember)
             Else
-                convertedTable = set1.Tables(0)
+                convertedTable = sourceSet.Tables(0)
             End If
         End If
         '' No data or the Datasource is in an invalid format.

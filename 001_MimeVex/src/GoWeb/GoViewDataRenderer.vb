@@ -754,11 +754,11 @@ Namespace GoWeb
             Dim scrollable2 As Boolean = Me.View.CanScroll(False, True) AndAlso Me.View.ShowsVerticalScrollButtons
             Dim scrollable3 As Boolean = Me.View.CanScroll(True, False) AndAlso Me.View.ShowsHorizontalScrollButtons
             Dim scrollable4 As Boolean = Me.View.CanScroll(False, False) AndAlso Me.View.ShowsHorizontalScrollButtons
-            Dim num As Integer = CInt(Math.Truncate(Me.View.Width.Value))
-            Dim num2 As Integer = CInt(Math.Truncate(Me.View.Height.Value))
+            Dim viewWidth As Integer = CInt(Math.Truncate(Me.View.Width.Value))
+            Dim viewHeight As Integer = CInt(Math.Truncate(Me.View.Height.Value))
             Dim marginSize As Size = Me.View.ScrollMarginSize
-            Dim num3 As Integer = marginSize.Width
-            Dim num4 As Integer = Me.View.ScrollMarginSize.Height
+            Dim marginWidth As Integer = marginSize.Width
+            Dim marginHeight As Integer = Me.View.ScrollMarginSize.Height
             ' A disabled view gets no margin tooltips at all.
             If Not Me.View.Enabled Then
                 Return
@@ -771,28 +771,28 @@ Namespace GoWeb
             If scrollable4 AndAlso scrollable2 Then
                 ' ScrollMarginToolTip is a format string, with {0} replaced by the direction code.
                 ' It is formatted with the current culture.
-                Me.AddSearchArrayEntry(New Rectangle(0, 0, num3, num4), String.Format(culture, scrollMarginToolTip, New Object(0) {"NW"}))
+                Me.AddSearchArrayEntry(New Rectangle(0, 0, marginWidth, marginHeight), String.Format(culture, scrollMarginToolTip, New Object(0) {"NW"}))
             End If
             If scrollable2 Then
-                Me.AddSearchArrayEntry(New Rectangle(num3, 0, num - num3 - num3, num4), String.Format(culture, scrollMarginToolTip, New Object(0) {"N"}))
+                Me.AddSearchArrayEntry(New Rectangle(marginWidth, 0, viewWidth - marginWidth - marginWidth, marginHeight), String.Format(culture, scrollMarginToolTip, New Object(0) {"N"}))
             End If
             If scrollable3 AndAlso scrollable2 Then
-                Me.AddSearchArrayEntry(New Rectangle(num - num3, 0, num3, num4), String.Format(culture, scrollMarginToolTip, New Object(0) {"NE"}))
+                Me.AddSearchArrayEntry(New Rectangle(viewWidth - marginWidth, 0, marginWidth, marginHeight), String.Format(culture, scrollMarginToolTip, New Object(0) {"NE"}))
             End If
             If scrollable4 Then
-                Me.AddSearchArrayEntry(New Rectangle(0, num4, num3, num2 - num4 - num4), String.Format(culture, scrollMarginToolTip, New Object(0) {"W"}))
+                Me.AddSearchArrayEntry(New Rectangle(0, marginHeight, marginWidth, viewHeight - marginHeight - marginHeight), String.Format(culture, scrollMarginToolTip, New Object(0) {"W"}))
             End If
             If scrollable3 Then
-                Me.AddSearchArrayEntry(New Rectangle(num - num3, num4, num3, num2 - num4 - num4), String.Format(culture, scrollMarginToolTip, New Object(0) {"E"}))
+                Me.AddSearchArrayEntry(New Rectangle(viewWidth - marginWidth, marginHeight, marginWidth, viewHeight - marginHeight - marginHeight), String.Format(culture, scrollMarginToolTip, New Object(0) {"E"}))
             End If
             If scrollable4 AndAlso scrollable Then
-                Me.AddSearchArrayEntry(New Rectangle(0, num2 - num4, num3, num4), String.Format(culture, scrollMarginToolTip, New Object(0) {"SW"}))
+                Me.AddSearchArrayEntry(New Rectangle(0, viewHeight - marginHeight, marginWidth, marginHeight), String.Format(culture, scrollMarginToolTip, New Object(0) {"SW"}))
             End If
             If scrollable Then
-                Me.AddSearchArrayEntry(New Rectangle(num3, num2 - num4, num - num3 - num3, num4), String.Format(culture, scrollMarginToolTip, New Object(0) {"S"}))
+                Me.AddSearchArrayEntry(New Rectangle(marginWidth, viewHeight - marginHeight, viewWidth - marginWidth - marginWidth, marginHeight), String.Format(culture, scrollMarginToolTip, New Object(0) {"S"}))
             End If
             If scrollable3 AndAlso scrollable Then
-                Me.AddSearchArrayEntry(New Rectangle(num - num3, num2 - num4, num3, num4), String.Format(culture, scrollMarginToolTip, New Object(0) {"SE"}))
+                Me.AddSearchArrayEntry(New Rectangle(viewWidth - marginWidth, viewHeight - marginHeight, marginWidth, marginHeight), String.Format(culture, scrollMarginToolTip, New Object(0) {"SE"}))
             End If
         End Sub
         '

@@ -419,14 +419,14 @@ Namespace RapidSpell
                 output.Write("    var text = """ & Me.lineEnd(Me.escText(Me.text)) & """;")
                 output.Write("    var badWords = [")
                 CheckerEngine.Check(Me.text)
-                Dim num1 As Integer = 0
+                Dim count As Integer = 0
                 Try
                     'I decided to get rid of collections - they may be easy to use but they are 
                     'way too heavy weight.  Ditched em for lean and mean arraylists!
                     Dim nextWord As BadWord = CheckerEngine.NextBadWord()
                     While Not nextWord Is Nothing
-                        If (num1 > 0) Then output.Write(",")
-                        num1 = (num1 + 1)
+                        If (count > 0) Then output.Write(",")
+                        count = (count + 1)
                         output.Write("{text:""" & nextWord.GetWord() & """,e:""" + Me.Page.Server.UrlEncode(nextWord.GetWord()) + """,start:" & nextWord.GetStartPosition() & ",end:" & nextWord.GetEndPosition() & ",suggestions:[")
                         Dim suggestions As System.Collections.ArrayList
                         If nextWord.Reason = BadWord.REASON_DUPLICATE Then
@@ -434,11 +434,11 @@ Namespace RapidSpell
                         Else
                             suggestions = CheckerEngine.FindSuggestions()
                         End If
-                        Dim num2 As Integer
-                        For num2 = 0 To suggestions.Count - 1
-                            output.Write("""" & CStr(suggestions.Item(num2)) & """")
-                            If (num2 < (suggestions.Count() - 1)) Then output.Write(",")
-                        Next num2
+                        Dim i As Integer
+                        For i = 0 To suggestions.Count - 1
+                            output.Write("""" & CStr(suggestions.Item(i)) & """")
+                            If (i < (suggestions.Count() - 1)) Then output.Write(",")
+                        Next i
                         output.Write("]}")
                         nextWord = CheckerEngine.NextBadWord()
                     End While

@@ -43,17 +43,17 @@ Namespace GoWeb.Layout
         ''' </summary>
         Public Overridable Sub CommitPosition() Implements IGoGraphPart.CommitPosition
             Dim obj As GoObject
-            Dim point2 As System.Drawing.PointF
+            Dim objPosition As System.Drawing.PointF
             Dim sel As System.Drawing.PointF
             obj = Me.GoObject
             If (Not obj Is Nothing) Then
                 If Not obj.SelectionObject Is Nothing AndAlso Not obj.SelectionObject Is obj Then
                     sel = obj.SelectionObject.Center
-                    point2 = obj.Position
+                    objPosition = obj.Position
                     ' Moves obj so that its selection object's center lands on this node's Center.
                     ' Example: Center (100,50), selection center (30,20), obj position (10,5). The
                     ' offset is (20,15), so the new position is (80,35).
-                    obj.Position = New System.Drawing.PointF((Me.Center.X - (sel.X - point2.X)), (Me.Center.Y - (sel.Y - point2.Y)))
+                    obj.Position = New System.Drawing.PointF((Me.Center.X - (sel.X - objPosition.X)), (Me.Center.Y - (sel.Y - objPosition.Y)))
                 Else
                     obj.Center = Me.Center
                 End If

@@ -333,12 +333,12 @@ Namespace Mail.Imap
         End Function
 
         ''' <summary>
-        ''' Sends APPEND. The mailbox name goes as a literal when it needs quoting. s3, when not
+        ''' Sends APPEND. The mailbox name goes as a literal when it needs quoting. dateTimeText, when not
         ''' empty, is sent quoted after the flags. The message always goes as a literal whose size
         ''' comes from input.Length, so input must support Length, and a non-seekable stream throws.
         ''' operating_ blocks other commands until the reply is read.
         ''' </summary>
-        Private Sub appendMessage(ByVal mailboxName As String, ByVal flags As String, ByVal s3 As String, ByVal input As Stream)
+        Private Sub appendMessage(ByVal mailboxName As String, ByVal flags As String, ByVal dateTimeText As String, ByVal input As Stream)
             mailboxName = MailboxEncoder.Encode(mailboxName)
             If operating_ Then
                 Throw New OperationInProgressException("Operation in progress.")
@@ -378,12 +378,12 @@ Namespace Mail.Imap
                         End If
                         command += flags
                     End If
-                    If s3.Length > 0 Then
+                    If dateTimeText.Length > 0 Then
                         If command.Length > 0 Then
                             command += " "
                         End If
 
-                        command += ControlChars.Quote + s3 + ControlChars.Quote
+                        command += ControlChars.Quote + dateTimeText + ControlChars.Quote
                     End If
                     If command.Length > 0 Then
                         command += " "

@@ -19,8 +19,7 @@ Namespace Web.UI.ListTransfer
       ' Returns:
       '     The HTML that is used as the control's design-time representation.
       Public Overloads Overrides Function GetDesignTimeHtml() As String
-         Dim text1 As String = "Switch to HTML view to edit the control's content."
-         Return MyBase.CreatePlaceHolderDesignTimeHtml(text1)
+         Return MyBase.CreatePlaceHolderDesignTimeHtml("Switch to HTML view to edit the control's content.")
       End Function
 
       ' Summary:

@@ -79,21 +79,21 @@ Namespace Web.UI.DayPilot.Serialization
             Dim list As ArrayList = New ArrayList()
 
             For Each r As Resource In c
-                Dim list2 As ArrayList = New ArrayList()
-                list2.Add(r.Name)
-                list2.Add(r.ToolTip)
-                list2.Add(r.Value)
+                Dim fields As ArrayList = New ArrayList()
+                fields.Add(r.Name)
+                fields.Add(r.ToolTip)
+                fields.Add(r.Value)
                 ' handle subnodes here
                 If (r.Children IsNot Nothing) Then
                     ' Design mode is passed down before recursing, so nested collections serialize
                     ' the same way.
                     r.Children.designMode = c.designMode
                     Dim subData As String = CType(ConvertTo(context, culture, r.Children, destinationType), String)
-                    list2.Add(subData)
+                    fields.Add(subData)
                 Else
-                    list2.Add("")
+                    fields.Add("")
                 End If
-                list.Add(Utils.Encoder.UrlEncode(list2))
+                list.Add(Utils.Encoder.UrlEncode(fields))
             Next
 
             Return Utils.Encoder.UrlEncode(list)
