@@ -138,4 +138,21 @@ Public Class EaseBarcodeTests
             Assert.Equal(ctl.TextToEncode, r.Decode(bmp).Text)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub TabBeforeADigitComesBackAsTheText()
+        Dim ctl As New EaseWebControl()
+        ctl.SymbologyID = Symbology.DataMatrix
+        ctl.TextToEncode = "a" & vbTab & "5"
+        ctl.ImageType = ImageType.Png
+        ctl.TopComment = ""
+        Dim sw As New StringWriter()
+        ctl.RenderControl(New HtmlTextWriter(sw))
+        Dim query As String = Regex.Match(sw.ToString(), "ImageService.axd\?([^""]*)").Groups(1).Value
+        Using bmp As New Bitmap(New MemoryStream(CType(TestSite.Host().Get("ImageService.axd", query)(2), Byte())))
+            Dim r As New ZXing.BarcodeReader()
+            r.Options.PureBarcode = True
+            Assert.Equal(ctl.TextToEncode, r.Decode(bmp).Text)
+        End Using
+    End Sub
 End Class

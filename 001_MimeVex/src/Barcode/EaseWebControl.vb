@@ -550,7 +550,7 @@ Public Class EaseWebControl
         Dim m_strBarcodeText As String = ""
         Dim letter As Integer
         ' Escapes every character outside 0-9, A-Z and a-z, except '~' and codes from 255 up.
-        ' Codes below 'z' become "~0" plus the decimal code, so a space (32) becomes "~032" and
+        ' Codes below 'z' become "~0" plus the code in two digits, so a space (32) becomes "~032" and
         ' '&' (38) becomes "~038". Codes above 'z' become "~" plus the code, so '{' (123) becomes
         ' "~123". '~' (126) itself passes through unchanged. A Nothing TextToEncode throws here;
         ' an empty one gives an empty text parameter.
@@ -558,7 +558,7 @@ Public Class EaseWebControl
 
             If TextToEncode(letter) >= ChrW(0) AndAlso TextToEncode(letter) < "0"c Then '48 then
                 textinascii = AscW(TextToEncode(letter))
-                m_strBarcodeText = m_strBarcodeText & "~0" & textinascii.ToString
+                m_strBarcodeText = m_strBarcodeText & "~" & textinascii.ToString("000")
             ElseIf TextToEncode(letter) > "9"c AndAlso TextToEncode(letter) < "A"c Then '65
                 textinascii = AscW(TextToEncode(letter))
                 m_strBarcodeText = m_strBarcodeText & "~0" & textinascii.ToString
@@ -576,7 +576,8 @@ Public Class EaseWebControl
 
         ' Every setting travels as a query parameter to whatever serves ImageService.axd, so these
         ' parameter names and value formats must match what that handler reads. Only the text is
-        ' escaped by the loop above; the other strings are appended as they stand.
+        ' escaped by the loop above; the top comment and font name are URL-encoded, and the other
+        ' strings are appended as they stand.
         Dim strInsert As String = "<img src=""ImageService.axd?"
 
         ' Enums are sent as their integer values. Renumbering or reordering Symbology, Rotation,
@@ -590,7 +591,7 @@ Public Class EaseWebControl
         strInsert &= "&backcolor=" & Me._backcolor.Name
         ' Only the font name and size are sent, so bold, italic and other styles never reach the
         ' image. A Nothing Font throws here.
-        strInsert &= "&fontname=" & Me.txtFont.Name.ToString
+        strInsert &= "&fontname=" & HttpUtility.UrlEncode(Me.txtFont.Name.ToString)
         strInsert &= "&fontsize=" & Me.txtFont.Size.ToString
         ' Height and Width are sent as bare numbers with the unit dropped, so "150px" gives 150.
         ' They are not converted from mils.
@@ -601,7 +602,7 @@ Public Class EaseWebControl
         textinascii = CInt(Me._rotation)
         strInsert &= "&rotation=" & textinascii.ToString
         ' A Nothing TopComment throws here.
-        strInsert &= "&topcomment=" & Me._topcomment.ToString
+        strInsert &= "&topcomment=" & HttpUtility.UrlEncode(Me._topcomment.ToString)
         strInsert &= "&topcommenttopmargin=" & m_TopCommentTopMargin.ToString
         strInsert &= "&topcommentleftmargin=" & m_TopCommentLeftMargin.ToString
         ' Unlike the other enums, the image format is sent by its member name, not its number.

@@ -21,7 +21,7 @@ Namespace Barcode
         End Property
 
         ''' <summary>
-        ''' Undoes EaseWebControl's escapes: "~0" and one or two digits for codes up to 96, "~"
+        ''' Undoes EaseWebControl's escapes: "~0" and two digits for codes up to 96, "~"
         ''' and three digits for codes 123 to 254. Any other "~" is itself.
         ''' </summary>
         Friend Shared Function Unescape(ByVal text As String) As String
@@ -31,7 +31,7 @@ Namespace Barcode
                 Dim c As Char = text(i)
                 If c = "~"c AndAlso i + 1 < text.Length AndAlso Char.IsDigit(text(i + 1)) Then
                     If text(i + 1) = "0"c Then
-                        ' Two digits when they give an escaped code of 10 or more, else one.
+                        ' Two digits when they give an escaped code, else one.
                         If i + 3 < text.Length AndAlso Char.IsDigit(text(i + 2)) AndAlso Char.IsDigit(text(i + 3)) AndAlso IsEscaped(Integer.Parse(text.Substring(i + 2, 2))) Then
                             sb.Append(ChrW(Integer.Parse(text.Substring(i + 2, 2))))
                             i += 4
@@ -57,7 +57,7 @@ Namespace Barcode
         End Function
 
         Private Shared Function IsEscaped(ByVal code As Integer) As Boolean
-            Return (code >= 10 AndAlso code < 48) OrElse (code >= 58 AndAlso code <= 64) OrElse (code >= 91 AndAlso code <= 96)
+            Return code < 48 OrElse (code >= 58 AndAlso code <= 64) OrElse (code >= 91 AndAlso code <= 96)
         End Function
 
         Private Shared Function ParseColor(ByVal name As String, ByVal fallback As Color) As Color
