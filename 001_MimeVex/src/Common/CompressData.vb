@@ -66,7 +66,7 @@ Public Class CompressData
             Dim comByte As Byte() = New CompressionHelper(CompressionLevel.BestSpeed).CompressToBytes(info)
             Return comByte
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
 
