@@ -141,11 +141,11 @@ Public Class DESSecurity
     Public Sub FileDesEncrypt()
         Dim Key() As Byte = Nothing
         Dim IV() As Byte = System.Text.Encoding.ASCII.GetBytes("CHANGEME")
+        Dim fin As FileStream = Nothing
+        Dim fout As FileStream = Nothing
         Try
             Key = System.Text.Encoding.UTF8.GetBytes(_encryptKey.Substring(0, 8))
-            Dim fin As FileStream
             fin = New FileStream(Me._inputFilePath, FileMode.Open, FileAccess.Read)
-            Dim fout As FileStream
             fout = New FileStream(Me._outFilePath, FileMode.OpenOrCreate, FileAccess.Write)
             fout.SetLength(0)
             'Create variables to help with read and write.
@@ -169,6 +169,9 @@ Public Class DESSecurity
             fin.Close()
         Catch ex As Exception
             _noteMessage = ex.Message.ToString
+        Finally
+            If fout IsNot Nothing Then fout.Close()
+            If fin IsNot Nothing Then fin.Close()
         End Try
     End Sub
     ''' <summary>
@@ -178,11 +181,11 @@ Public Class DESSecurity
     Public Sub FileDesDecrypt()
         Dim Key() As Byte = Nothing
         Dim IV() As Byte = System.Text.Encoding.ASCII.GetBytes("CHANGEME")
+        Dim fin As FileStream = Nothing
+        Dim fout As FileStream = Nothing
         Try
             Key = System.Text.Encoding.UTF8.GetBytes(_decryptKey.Substring(0, 8))
-            Dim fin As FileStream
             fin = New FileStream(Me._inputFilePath, FileMode.Open, FileAccess.Read)
-            Dim fout As FileStream
             fout = New FileStream(_outFilePath, FileMode.OpenOrCreate, FileAccess.Write)
             fout.SetLength(0)
             'Create variables to help with read and write.
@@ -206,6 +209,9 @@ Public Class DESSecurity
             fin.Close()
         Catch ex As Exception
             _noteMessage = ex.Message.ToString
+        Finally
+            If fout IsNot Nothing Then fout.Close()
+            If fin IsNot Nothing Then fin.Close()
         End Try
     End Sub
 
