@@ -584,6 +584,9 @@ Namespace Common.Dns
 
                 ' Each request gets a new socket, which picks up the current ReceiveTimeout. The
                 ' option is set before Connect, so the first Receive already honors it.
+                If Not m_socket Is Nothing Then
+                    m_socket.Close()
+                End If
                 m_socket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
                 m_socket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, m_receiveTimeout)
                 ' Connecting a UDP socket fixes its default destination and makes it accept
