@@ -276,7 +276,7 @@ Public Class DnsMessage
         If Me.flags(responseSection) = 1 Then
             builder.AppendFormat(", aa={0}, tc={1}, ra={2}, rcode={3}", New Object() {Me.flags(authoritativeAnswerSection), Me.flags(truncationSection), Me.flags(recursionAvailableSection), DnsMessage.GetResponseCodeString(Me.flags(responseCodeSection))})
         Else
-            builder.AppendFormat("rd={0}", Me.flags(recursionDesiredSection))
+            builder.AppendFormat(", rd={0}", Me.flags(recursionDesiredSection))
         End If
         builder.Append(Environment.NewLine)
         If Me.pDnsQuestions.Count > 0 Then
