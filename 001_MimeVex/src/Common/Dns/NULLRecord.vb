@@ -15,10 +15,11 @@ Namespace Common.Dns
 
             Using br As New BinaryReader(New MemoryStream(bytes, index, count))
                 ' Reads DataLength bytes starting at index; ReadBytes returns fewer if the buffer
-                ' ends early. This constructor leaves index and count as the base constructor set
-                ' them.
+                ' ends early. This constructor then moves index and count past the bytes read.
                 _data = br.ReadBytes(CInt(DataLength))
             End Using
+            index += _data.Length
+            count -= _data.Length
         End Sub
 
         Public Overrides Function ToByteArray() As Byte()
@@ -36,8 +37,8 @@ Namespace Common.Dns
 
         Public Overrides Function ToString() As String
             Dim sb As New StringBuilder()
-            ' Calling ToString on a byte array prints its type name, not its contents.
-            sb.AppendFormat("NULL: {0}, data={1}", MyBase.ToString(), _data.ToString())
+            ' The data is shown as hexadecimal bytes.
+            sb.AppendFormat("NULL: {0}, data={1}", MyBase.ToString(), BitConverter.ToString(_data))
             Return sb.ToString()
         End Function
 
