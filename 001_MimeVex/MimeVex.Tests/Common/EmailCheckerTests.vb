@@ -84,4 +84,10 @@ Public Class MailboxTests
     Public Sub StripCommentsRemovesCommentsAndSpace()
         Assert.Equal("john@example.test", Mailbox.StripComments("  john@example.test (John) "))
     End Sub
+
+    <Fact>
+    Public Sub StripCommentsKeepsTheAddressBetweenComments()
+        Assert.Equal("john@example.test", Mailbox.StripComments("(work) john@example.test (home)"))
+        Assert.Equal("john@example.test", Mailbox.StripComments("john@example.test (home (main))"))
+    End Sub
 End Class

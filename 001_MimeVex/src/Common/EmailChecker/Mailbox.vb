@@ -27,13 +27,12 @@ Namespace Common.EmailChecker
         End Sub
 
         Private Function IsAText(ByVal text As String) As Boolean
-            ' The "+-/" in this class is a range, so ',', '-', '.' and '/' also count as allowed.
-            Dim expression As New Regex("[^0-9a-zA-Z!#$%&'*+-/=?^_`{|}~]")
+            Dim expression As New Regex("[^0-9a-zA-Z!#$%&'*+\-/=?^_`{|}~]")
             Return Not expression.Match(text).Success
         End Function
 
         Private Function IsDotAtomText(ByVal text As String) As Boolean
-            Dim expression As New Regex("[^0-9a-zA-Z!#$%&'*+-/=?^_`{|}~.]")
+            Dim expression As New Regex("[^0-9a-zA-Z!#$%&'*+\-/=?^_`{|}~.]")
             Return Not expression.Match(text).Success
         End Function
 
@@ -93,7 +92,7 @@ Namespace Common.EmailChecker
         End Sub
 
         Private Sub ParseDomainLiteral(ByVal text As String)
-            Dim expression As New Regex(".*[.*].*")
+            Dim expression As New Regex(".*\[.*\].*")
             Dim matches As Match = expression.Match(text)
 
             If Not matches.Success Then
@@ -156,7 +155,7 @@ Namespace Common.EmailChecker
         Public Shared Function StripComments(ByVal text As String) As String
             Dim expression As Regex
 
-            expression = New Regex("[ \t\r\n]*\(.*\)[ \t\r\n]*")
+            expression = New Regex("[ \t\r\n]*\((?>[^()]+|\((?<n>)|\)(?<-n>))*(?(n)(?!))\)[ \t\r\n]*")
             text = expression.Replace(text, String.Empty)
 
             expression = New Regex("^[ \t\r\n]*")
