@@ -14,7 +14,7 @@ Friend Class DnsCache
 
             ' The first equal entry is replaced in place and keeps its position. Only when nothing
             ' matches is the resource appended.
-            If resource.Equals(CType(cache(i), Resource)) = True Then
+            If TypeOf cache(i) Is Resource AndAlso resource.Equals(CType(cache(i), Resource)) = True Then
                 cache(i) = resource
                 Return
             End If
@@ -43,6 +43,8 @@ Friend Class DnsCache
     Public Function lookup(ByVal name As String, ByVal type As DnsTypes) As ArrayList
 
         For i As Integer = 0 To cache.Count - 1
+
+            If Not TypeOf cache(i) Is CacheRecord Then Continue For
 
             Dim cachedRecord As CacheRecord = CType(cache(i), CacheRecord)
 
