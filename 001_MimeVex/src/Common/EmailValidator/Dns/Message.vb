@@ -253,6 +253,7 @@ Friend Class Message
 
         ' <recursion desired>
         Me.data(2) = CType((Me.data(2) Or If((Me.recursionDesired), 1, 0)), Byte)
+        Me.data(2) = CType((Me.data(2) Or If((Me.authoritative), 4, 0) Or If((Me.truncated), 2, 0)), Byte)
 
         ' <recursion available>
         Me.data(3) = If((Me.recursionAvailable), CType(&H80, Byte), CType(0, Byte))
@@ -340,7 +341,7 @@ Friend Class Message
         Dim type As Integer = question.GetType()
         Dim cls As Integer = question.GetDnsClass()
 
-        For Each label As String In dnsName.Split(New Char() {"."c})
+        For Each label As String In dnsName.Split(New Char() {"."c}, StringSplitOptions.RemoveEmptyEntries)
             Me.packByte(label.Length)
             Me.packString(label)
         Next label
@@ -457,7 +458,7 @@ Friend Class Message
         ' (compressed name) until we are into the question part, but being
         ' paranoid doesn't hurt when code is subjected to the real world.>
 
-        If (pos > Me.length) Then
+        If (pos >= Me.length) Then
             ' <give up>
             Return -1
         End If
@@ -487,7 +488,9 @@ Friend Class Message
                 ' Requiring ptr < start makes every jump go strictly backwards, so recursion
                 ' through pointers always ends. A pointer ends the name, and reading resumes after
                 ' its two bytes, not after the name it points to.
-                Me.uncompress(ptr, name)
+                If (Me.uncompress(ptr, name) = -1) Then
+                    Return -1
+                End If
                 Return pos
             End If
 
@@ -499,7 +502,7 @@ Friend Class Message
             name.Append(System.Text.Encoding.ASCII.GetString(Me.data, pos, len))
             pos += len
 
-            If (pos > Me.length) Then
+            If (pos >= Me.length) Then
                 ' <off the end>
                 Return -1
             End If
@@ -645,6 +648,9 @@ Friend Class Message
     Private Function unpackResource() As Resource
         Dim r As Resource
         Dim name As New StringBuilder()
+        If (Me.pos = -1) Then
+            Return Nothing
+        End If
         Me.pos = Me.uncompress(Me.pos, name)
         If (Me.pos = -1) Then
             Return Nothing
