@@ -27,6 +27,7 @@ Namespace Common.ExcelLite
 
         Public Overrides Sub DelayInitialize(ByVal data As Object())
             Me._value = DirectCast(data(0), String)
+            Me._isCompressed = True
         End Sub
 
         Public Overrides Sub Read(ByVal rpnBytes As Byte(), ByVal startIndex As Integer)
