@@ -263,14 +263,14 @@ Public Class ODRM
                     ' as decimal separator, and 125 under en-US.
                     Dim targetType As Object = Convert.ChangeType(dic(prop.Name), p.PropertyType)
                     '设置modelobj中当前列属性的值
-                    p.SetValue(objModel, targetType, Nothing)
+                    If TypeOf objModel Is ValueType Then p.SetValue(CType(objModel, ValueType), targetType, Nothing) Else p.SetValue(objModel, targetType, Nothing)
                 End If
             Catch
                 ' Any failed conversion or SetValue ends up here and resets the property to
                 ' Nothing. A read-only property also fails this second SetValue, so it keeps its
                 ' value and the loop moves on.
                 Try
-                    p.SetValue(objModel, Nothing, Nothing)
+                    If TypeOf objModel Is ValueType Then p.SetValue(CType(objModel, ValueType), Nothing, Nothing) Else p.SetValue(objModel, Nothing, Nothing)
                 Catch
                     Continue For
                 End Try
@@ -294,6 +294,7 @@ Public Class ODRM
         dic = DataRowConvertHashtable(row)
         '获取modelobj类型,用于反射
         Dim objType As Type = Type.GetType(model.GetType().AssemblyQualifiedName)
+        Dim boxedModel As Object = model
         '遍历所有属性
         For Each prop As PropertyDescriptor In propCollection
             Dim p As PropertyInfo = Nothing
@@ -308,19 +309,19 @@ Public Class ODRM
                 If dic.ContainsKey(prop.Name) Then
                     Dim targetType As Object = Convert.ChangeType(dic(prop.Name), p.PropertyType)
                     '设置modelobj中当前列属性的值
-                    p.SetValue(model, targetType, Nothing)
+                    If TypeOf boxedModel Is ValueType Then p.SetValue(CType(boxedModel, ValueType), targetType, Nothing) Else p.SetValue(boxedModel, targetType, Nothing)
                 End If
             Catch
                 Try
-                    p.SetValue(model, Nothing, Nothing)
+                    If TypeOf boxedModel Is ValueType Then p.SetValue(CType(boxedModel, ValueType), Nothing, Nothing) Else p.SetValue(boxedModel, Nothing, Nothing)
                 Catch
                     Continue For
                 End Try
             End Try
         Next
-        ' When T is a Structure, each SetValue above acted on a boxed copy of model. The value
-        ' returned here still has its original field values.
-        Return model
+        ' When T is a Structure, each SetValue above acted on one boxed copy of model, and that
+        ' copy is returned here.
+        Return boxedModel
     End Function
 
     ''' <summary>
@@ -452,17 +453,16 @@ Public Class ODRM
                     toProp = toType.GetProperty(prop1.Name)
                     If fromProp.Name = toProp.Name Then
                         Dim fromValue As Object = fromProp.GetValue(objFrom, Nothing)
-                        ' The value is converted to the source property's own type, so a target
-                        ' property of another type is set only if SetValue accepts that value. A
-                        ' value that is not IConvertible and whose runtime type differs from the
-                        ' declared type, such as a List(Of T) in an IList property, makes
+                        ' A value that already fits the target property is copied as it is; any
+                        ' other value is converted to the target property's type. A value that is
+                        ' not IConvertible, such as a List(Of T) for a String property, makes
                         ' ChangeType throw, and that property is skipped.
-                        Dim targetValue As Object = Convert.ChangeType(fromValue, fromProp.PropertyType)
+                        Dim targetValue As Object = If(fromValue Is Nothing OrElse toProp.PropertyType.IsInstanceOfType(fromValue), fromValue, Convert.ChangeType(fromValue, toProp.PropertyType))
                         Try
                             toProp.SetValue(objTo, targetValue, Nothing)
                         Catch
                             Try
-                                fromProp.SetValue(objTo, Nothing, Nothing)
+                                toProp.SetValue(objTo, Nothing, Nothing)
                             Catch
                                 Continue For
                             End Try
@@ -519,8 +519,8 @@ Public Class ODRM
                 Continue For
             End Try
             ' Each column takes the property's declared type. DataSet columns cannot be typed
-            ' Nullable(Of T), so a Nullable property makes this line throw, outside any Try.
-            dt.Columns.Add(New DataColumn(prop.Name, p.PropertyType))
+            ' Nullable(Of T), so a Nullable property gets a column of its underlying type.
+            dt.Columns.Add(New DataColumn(prop.Name, If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)))
         Next
         '新建Table的一行数据
         Dim dr As DataRow = dt.NewRow
@@ -589,7 +589,7 @@ Public Class ODRM
             Catch
                 Continue For
             End Try
-            dt.Columns.Add(New DataColumn(prop.Name, p.PropertyType))
+            dt.Columns.Add(New DataColumn(prop.Name, If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)))
         Next
         '遍历所有行
         For row1 As Integer = 0 To objModel.Length - 1
@@ -1028,8 +1028,7 @@ Public Class ODRM
     ''' <remarks>data compare</remarks>
     Public Shared Function HashtableDataEqual(ByVal Fristobj As Hashtable, ByVal Equalobj As Hashtable, ByRef errMethod As String) As Boolean
         ' Only the keys of Fristobj are walked, so entries found only in Equalobj are not
-        ' reported: {a=1} compared with {a=1, b=2} returns True. Values in Fristobj must be
-        ' non-Nothing, since Equals is called on them.
+        ' reported: {a=1} compared with {a=1, b=2} returns True.
         For Each Key As Object In Fristobj.Keys
             If Not Fristobj Is Nothing OrElse Not Equalobj Is Nothing Then
                 If Fristobj Is Nothing AndAlso Not Equalobj Is Nothing Then
@@ -1038,7 +1037,7 @@ Public Class ODRM
                 ElseIf Not Fristobj Is Nothing AndAlso Equalobj Is Nothing Then
                     errMethod = Key.ToString
                     Return False
-                ElseIf Not Fristobj(Key).Equals(Equalobj(Key)) Then
+                ElseIf Not Object.Equals(Fristobj(Key), Equalobj(Key)) Then
                     errMethod = Key.ToString
                     Return False
                 End If
@@ -1293,7 +1292,7 @@ Public Class ODRM
                 ElseIf Not Fristobj Is Nothing AndAlso Equalobj Is Nothing Then
                     errMethod = Key.ToString
                     Return False
-                ElseIf Not Fristobj(Key).Equals(Equalobj(Key)) Then
+                ElseIf Not Object.Equals(Fristobj(Key), Equalobj(Key)) Then
                     errMethod = Key.ToString
                     Return False
                 End If
@@ -1378,10 +1377,9 @@ Public Class ODRM
             '如果hash中存在具有相同名称的列
             Try
                 ' Unlike the Hashtable and SortedList versions, the Dictionary indexer throws
-                ' KeyNotFoundException for a missing key. The Catch then sets that property to
-                ' Nothing, so properties absent from the dictionary are cleared, and value types
-                ' go to their default.
-                If hTable(prop.Name) IsNot Nothing Then
+                ' KeyNotFoundException for a missing key, so the key is tested first and
+                ' properties absent from the dictionary keep their current value.
+                If hTable.ContainsKey(prop.Name) AndAlso hTable(prop.Name) IsNot Nothing Then
                     Dim targetType As Object = Convert.ChangeType(hTable(prop.Name), p.PropertyType)
                     '设置modelobj中当前列属性的值
                     p.SetValue(objModel, targetType, Nothing)
@@ -1468,9 +1466,9 @@ Public Class ODRM
             End Try
             '如果hash中存在具有相同名称的列
             Try
-                ' A missing key throws here as well, so constructor values of properties with no
-                ' key are replaced by Nothing.
-                If hTable(prop.Name) IsNot Nothing Then
+                ' A missing key is skipped, so properties with no key keep their constructor
+                ' values.
+                If hTable.ContainsKey(prop.Name) AndAlso hTable(prop.Name) IsNot Nothing Then
                     Dim targetType As Object = Convert.ChangeType(hTable(prop.Name), p.PropertyType)
                     '设置modelobj中当前列属性的值
                     p.SetValue(objModel, targetType, Nothing)
@@ -1540,8 +1538,8 @@ Public Class ODRM
     ''' <returns>bool:result</returns>
     ''' <remarks>data compare</remarks>
     Public Shared Function DictionaryDataEqual(ByVal Fristobj As Dictionary(Of Object, Object), ByVal Equalobj As Dictionary(Of Object, Object), ByRef errMethod As String) As Boolean
-        ' Only the keys of Fristobj are checked. A key missing from Equalobj makes the Dictionary
-        ' indexer throw KeyNotFoundException instead of returning False.
+        ' Only the keys of Fristobj are checked. A key missing from Equalobj counts as a
+        ' difference.
         For Each Key As Object In Fristobj.Keys
             If Not Fristobj Is Nothing OrElse Not Equalobj Is Nothing Then
                 If Fristobj Is Nothing AndAlso Not Equalobj Is Nothing Then
@@ -1550,7 +1548,7 @@ Public Class ODRM
                 ElseIf Not Fristobj Is Nothing AndAlso Equalobj Is Nothing Then
                     errMethod = Key.ToString
                     Return False
-                ElseIf Not Fristobj(Key).Equals(Equalobj(Key)) Then
+                ElseIf Not Equalobj.ContainsKey(Key) OrElse Not Object.Equals(Fristobj(Key), Equalobj(Key)) Then
                     errMethod = Key.ToString
                     Return False
                 End If
