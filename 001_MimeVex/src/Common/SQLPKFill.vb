@@ -4,7 +4,7 @@ Public Class SQLPKFill
     Public Shared Function GetBm(ByVal fieldname As String, ByVal tablename As String, ByVal zdybm As String, ByVal xhws As Integer, ByVal conString As String) As String
         Dim sqlcon As New SqlConnection(conString)
         Dim sqlcmd As New SqlCommand
-        Dim sqldr As SqlDataReader
+        Dim sqldr As SqlDataReader = Nothing
         Dim returnstr, subreturnstr As String
         Dim kjzws, index, returnindex As Integer
         sqlcmd.Connection = sqlcon
@@ -12,6 +12,7 @@ Public Class SQLPKFill
         ' from "AB0041".
         sqlcmd.CommandText = "select max(substring(" & fieldname & "," & (zdybm.Length + 1).ToString & "," & CType(xhws, String) & ")) from " & tablename & " where " & fieldname & " like @zdybm"
         sqlcmd.Parameters.AddWithValue("@zdybm", zdybm & "%")
+        Try
         sqlcon.Open()
         sqldr = sqlcmd.ExecuteReader
 
@@ -44,8 +45,10 @@ Public Class SQLPKFill
                 returnstr += "1"
             End If
         End If
-        sqldr.Close()
-        sqlcon.Close()
+        Finally
+            If sqldr IsNot Nothing Then sqldr.Close()
+            sqlcon.Close()
+        End Try
         Return zdybm + returnstr
     End Function
 End Class
