@@ -24,9 +24,9 @@ Namespace Common.SmartWin32
 #Region "STRUCTURE <ABCFLOAT>"
 	<StructLayout(LayoutKind.Sequential)> _
 	Public Structure ABCFLOAT
-		Public abcfA As Double
-		Public abcfB As Double
-		Public abcfC As Double
+		Public abcfA As Single
+		Public abcfB As Single
+		Public abcfC As Single
 	End Structure
 #End Region
 
@@ -71,10 +71,10 @@ Namespace Common.SmartWin32
 		Public AceType As Byte
 		Public AceFlags As Byte
 		''' <summary>
-		''' With two Bytes before it, AceSize is aligned to offset 4, which makes the structure 8
+		''' With two Bytes before it, AceSize is a Short at offset 2, which makes the structure 4
 		''' bytes.
 		''' </summary>
-		Public AceSize As Integer
+		Public AceSize As Short
 	End Structure
 #End Region
 
@@ -126,10 +126,9 @@ Namespace Common.SmartWin32
 
 #Region "STRUCTURE <ASTAT>"
 	''' <summary>
-	''' Auto layout lets the runtime choose field order and padding, unlike the Sequential
-	''' structures around it.
+	''' Sequential layout keeps field order and padding, like the structures around it.
 	''' </summary>
-	<StructLayout(LayoutKind.Auto)> _
+	<StructLayout(LayoutKind.Sequential)> _
 	Public Structure ASTAT
 		Public adapt As ADAPTER_STATUS
 		''' <summary>
@@ -160,10 +159,10 @@ Namespace Common.SmartWin32
 #End Region
 
 #Region "STRUCTURE <BITMAPFILEHEADER>"
-	<StructLayout(LayoutKind.Sequential)> _
+	<StructLayout(LayoutKind.Sequential, Pack:=2)> _
 	Public Structure BITMAPFILEHEADER
 		''' <summary>
-		''' With default packing, bfSize is aligned to offset 4, so two padding bytes follow bfType.
+		''' With 2-byte packing, bfSize sits at offset 2, so no padding bytes follow bfType.
 		''' </summary>
 		Public bfType As Short
 		Public bfSize As Integer
