@@ -14,11 +14,11 @@ Public MustInherit Class UploadLocationBase
     Protected _outputStream As Stream = Nothing
 
     ''' <summary>
-    ''' If the upload has not completed, the output stream is released first, which also marks the
-    ''' upload complete, before the derived cancel logic runs.
+    ''' If the upload has not completed and an output stream was requested, the output stream is
+    ''' released first, which also marks the upload complete, before the derived cancel logic runs.
     ''' </summary>
     Public Sub CancelUpload() Implements IUploadLocation.CancelUpload
-        If _isComplete = False Then
+        If _isComplete = False AndAlso _outputStream IsNot Nothing Then
             ReleaseOutputStream()
         End If
         CancelUploadInternal()
