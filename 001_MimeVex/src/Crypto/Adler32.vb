@@ -9,10 +9,13 @@ Public NotInheritable Class Adler32
 	End Function
 	Overloads Public Shared Function Adler(ByVal sourceFile As String) As Integer
 		If Not File.Exists(sourceFile) Then Throw New Exception("Filename could not be found")
-		Dim fs As New FileStream(sourceFile, FileMode.Open)
+		Dim fs As New FileStream(sourceFile, FileMode.Open, FileAccess.Read, FileShare.Read)
 		Dim value As Integer
-		value = Adler(fs)
-		fs.Close()
+		Try
+			value = Adler(fs)
+		Finally
+			fs.Close()
+		End Try
 		Return value
 	End Function
 	Overloads  Public Shared Function Adler(ByVal stream As System.IO.Stream, _
