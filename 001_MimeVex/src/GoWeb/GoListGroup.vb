@@ -75,9 +75,9 @@ Public Class GoListGroup
             Dim old As Integer = myAlignment
             If old <> value Then
                 myAlignment = value
-                ' Unlike Spacing, a new Alignment doesn't trigger a layout here. Items keep their
-                ' places until LayoutChildren runs again.
+                ' Like Spacing, a new Alignment triggers a layout unless Initializing.
                 Changed(ChangedAlignment, old, Nothing, NullRect, value, Nothing, NullRect)
+                If Not Initializing Then LayoutChildren(Nothing)
             End If
         End Set
     End Property
