@@ -120,6 +120,9 @@ Public Class MenuItemCollection
     End Sub
 
     Public Sub Clear() Implements IList.Clear
+        For Each item As MenuItem In myList
+            If Not item Is Nothing Then item.myParent = Nothing
+        Next
         myList.Clear()
     End Sub
 
