@@ -22,9 +22,16 @@ Public Class MenuItem
         Me.Text = caption
         Dim target As Object = onClick.Target
         Dim method As System.Reflection.MethodInfo = onClick.Method
-        ' The handler is kept only as the target's type name and the method name joined by a dot.
+        ' The handler is kept only as the target's type name (the declaring type for a shared
+        ' method) and the method name joined by a dot.
         ' The delegate itself isn't stored. flagServerEvent marks this form.
-        Me.Click = target.GetType.Name & "." & method.Name
+        Dim ownerType As Type
+        If target Is Nothing Then
+            ownerType = method.DeclaringType
+        Else
+            ownerType = target.GetType
+        End If
+        Me.Click = ownerType.Name & "." & method.Name
         myFlags = myFlags Or flagServerEvent
     End Sub
 
