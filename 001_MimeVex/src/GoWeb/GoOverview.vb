@@ -152,6 +152,7 @@ Public Class GoOverview
         MyBase.LoadView(saved)
         ' Throws InvalidCastException if saved is not a GoOverview.
         Dim from As GoOverview = DirectCast(saved, GoOverview)
+        If myObserved Is Nothing Then myObserved = from.myObserved
         myOverviewRect = from.myOverviewRect
         myZoomTool = from.myZoomTool
         myZoomTool.View = Me
