@@ -511,6 +511,8 @@ Namespace GoWeb
             Dim y As Single = SafeParseF(yS, Me.DocPosition.Y)
             Dim imageWidth As Integer = SafeParse(widthS, CInt(Fix(Me.Width.Value)))
             Dim imageHeight As Integer = SafeParse(heightS, CInt(Fix(Me.Height.Value)))
+            imageWidth = Math.Min(Math.Max(imageWidth, 1), Math.Max(2000, CInt(Fix(Me.Width.Value))))
+            imageHeight = Math.Min(Math.Max(imageHeight, 1), Math.Max(2000, CInt(Fix(Me.Height.Value))))
             Dim px As Integer = SafeParse(pxS, 0)
             Dim py As Integer = SafeParse(pyS, 0)
             Dim numpx As Integer = SafeParse(numpxS, 1)
