@@ -385,10 +385,11 @@ Namespace GoWeb.Instruments
          Dim path As GraphicsPath = Me.GetPath()
          DrawPath(g, view, Me.Pen, Me.Brush, path)
          Dim scaledLength As Single = Me.Length * view.DocScale
-         ' This is the same density test as in ComputeTicks, but the length is scaled by DocScale.
+         ' This is the same density test as in ComputeTicks, applied to the length scaled by
+         ' DocScale and to the unscaled length that ComputeTicks used.
          ' Zooming out can therefore fall back to drawing a single tick even though the full tick
          ' set was computed.
-         Dim drawMinorTicks As Boolean = Me.Range > 0 AndAlso scaledLength > CSng(Me.Range / (Me.TickMajorFrequency * Me.TickUnit))
+         Dim drawMinorTicks As Boolean = Me.Range > 0 AndAlso scaledLength > CSng(Me.Range / (Me.TickMajorFrequency * Me.TickUnit)) AndAlso Me.Length > Me.Range / (Me.TickMajorFrequency * Me.TickUnit)
          Dim drawSmallTicks As Boolean = drawMinorTicks AndAlso scaledLength / 2 > CSng(Me.Range / Me.TickUnit)
          If drawMinorTicks Then
             If drawSmallTicks Then
