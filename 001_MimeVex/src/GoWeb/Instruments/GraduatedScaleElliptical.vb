@@ -362,7 +362,7 @@ Namespace GoWeb.Instruments
                         val = GetValueForAngle(turn, sa, sw)
                         Return True
                     Else
-                        If sa - turn < turn - (sa + sw - 360) Then
+                        If (sa - turn + 360) Mod 360 < (turn - (sa + sw) + 360) Mod 360 Then
                             val = Minimum
                         Else
                             val = Maximum
@@ -393,8 +393,8 @@ Namespace GoWeb.Instruments
         ''' </summary>
         Public Overrides ReadOnly Property Length() As Single
             Get
-                Dim a As Single = Math.Max(Width, Height)
-                Dim b As Single = Math.Min(Width, Height)
+                Dim a As Single = Math.Max(Width, Height) / 2
+                Dim b As Single = Math.Min(Width, Height) / 2
                 Dim len As Single = CSng((Math.PI * Math.Sqrt(CDbl(2 * (a * a + b * b) - (((a - b) * (a - b)) / 2)))))
                 Return len * (Math.Abs(SweepAngle) / 360.0F)
             End Get
