@@ -100,7 +100,8 @@ Public MustInherit Class Indicator
     ' *******************************************************************
 
     Public Overridable Function GetValueForPoint(ByVal p As PointF) As Double
-        ' Requires a Scale.
+        ' Without a Scale the current value is returned.
+        If Scale Is Nothing Then Return Value
         Return Scale.GetValueAtPoint(p)
     End Function
 
