@@ -202,7 +202,7 @@ Namespace GoWeb.Instruments
 			If (i < PhaseCount) Then
 				myPhases.Insert(i, p)
 			Else
-				myPhases.Add(p)
+				i = myPhases.Add(p)
 			End If
 			Changed(InsertedPhase, i, p, NullRect, 0, Nothing, NullRect)
 		End Sub
@@ -371,9 +371,9 @@ Namespace GoWeb.Instruments
 				Dim pc As PointF = Me.Center
 				Dim pa As PointF
 				If (end1.Y = pc.Y) Then
-					pa = New PointF(end1.X, end1.Y - halfR)
+					pa = New PointF(end1.X - Math.Sign(end1.X - pc.X) * halfR, end1.Y)
 				ElseIf (end1.X = pc.X) Then
-					pa = New PointF(end1.X - halfR, end1.Y)
+					pa = New PointF(end1.X, end1.Y - Math.Sign(end1.Y - pc.Y) * halfR)
 				Else
 					' The slope of the radius through end1. deltaY is negated above the centre so
 					' that pa always moves towards the centre.
@@ -421,7 +421,7 @@ Namespace GoWeb.Instruments
 					trueSweep += 360
 				End If
 				' Counter-clockwise fill takes the complement, so 120 becomes -240.
-				If (Not Me.FillClockwise) Then trueSweep -= 360
+				If (Not Me.FillClockwise) AndAlso (trueSweep <> 0) Then trueSweep -= 360
 
 				Dim r2 As RectangleF = Me.Bounds ' Same bounds as Arc
 				path.AddArc(r2, startAngle, trueSweep)
