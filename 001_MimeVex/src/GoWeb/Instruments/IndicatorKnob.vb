@@ -114,11 +114,15 @@ Namespace GoWeb.Instruments
             If Me.Pen IsNot Nothing Then
                 ' This inset must match t in ComputePath, or the marker tip leaves the ring.
                 MimeVex.GoWeb.Instruments.GraduatedScale.InflateRect(r, -Math.Min(Me.Width, Me.Height) / 8, -Math.Min(Me.Width, Me.Height) / 8)
-                DrawEllipse(g, view, New Pen(Color.LightGray), Nothing, r.X, r.Y, r.Width, r.Height)
+                Using ringPen As New Pen(Color.LightGray)
+                    DrawEllipse(g, view, ringPen, Nothing, r.X, r.Y, r.Width, r.Height)
+                End Using
             End If
             If Not path Is Nothing Then
                 If Me.MarkerColor <> Color.Empty Then
-                    DrawPath(g, view, New Pen(Me.MarkerColor), New SolidBrush(Me.MarkerColor), path)
+                    Using markerPen As New Pen(Me.MarkerColor), markerBrush As New SolidBrush(Me.MarkerColor)
+                        DrawPath(g, view, markerPen, markerBrush, path)
+                    End Using
                 End If
             End If
         End Sub
