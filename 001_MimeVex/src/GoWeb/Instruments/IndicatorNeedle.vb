@@ -228,7 +228,8 @@ Namespace GoWeb.Instruments
             Select Case Me.Style
                 Case IndicatorNeedleStyle.Line
                     Dim ptNear As PointF
-                    GoStroke.NearestPointOnLine(Me.PivotPoint, Me.Scale.GetPointForValue(Me.Value), p, ptNear)
+                    Dim pts As PointF() = Me.GetPath().PathPoints
+                    GoStroke.NearestPointOnLine(Me.PivotPoint, pts(pts.Length - 1), p, ptNear)
                     Return ((p.X - ptNear.X) * (p.X - ptNear.X) + (p.Y - ptNear.Y) * (p.Y - ptNear.Y) <= LINE_FUZZ * LINE_FUZZ)
                 Case Else
                     ' The base test is a cheap reject before the costlier path test.
