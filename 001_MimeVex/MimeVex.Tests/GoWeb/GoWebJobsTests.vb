@@ -321,4 +321,16 @@ Public Class GoWebJobsTests
         Return sb.ToString()
     End Function
 
+    <Fact>
+    Public Sub ReplacingAnIndicatorKeepsTheOthers()
+        Dim multi As New MultipleIndicatorMeter()
+        Dim a As New IndicatorNeedle(), b As New IndicatorNeedle(), c As New IndicatorNeedle()
+        multi.AddIndicator(a)
+        multi.AddIndicator(b)
+        multi.SetIndicator(0, c)
+        Assert.Equal(2, multi.IndicatorCount)
+        Assert.Same(c, multi.GetIndicator(0))
+        Assert.Same(b, multi.GetIndicator(1))
+    End Sub
+
 End Class

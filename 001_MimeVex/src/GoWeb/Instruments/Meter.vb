@@ -330,7 +330,7 @@ Public Class Meter
                 myLabelRelativeSpot = value
 
                 Changed(ChangedLabelRelativeSpot, old, Nothing, GoObject.NullRect, value, Nothing, GoObject.NullRect)
-                LayoutChildren(Label)
+                LayoutChildren(Background)
             End If
         End Set
     End Property
@@ -345,7 +345,7 @@ Public Class Meter
                 myLabelSpot = value
 
                 Changed(ChangedLabelSpot, old, Nothing, GoObject.NullRect, value, Nothing, GoObject.NullRect)
-                LayoutChildren(Label)
+                LayoutChildren(Background)
             End If
         End Set
     End Property
@@ -801,13 +801,13 @@ Public Class MultipleIndicatorMeter
         If index < 0 OrElse index >= myIndicators.Count Then Return
         Dim old As Indicator = CType(myIndicators.Item(index), Indicator)
         If old Is ind Then Return
-        Remove(old)
         If ind Is Nothing Then
             myIndicators.RemoveAt(index)
         Else
             myIndicators.Item(index) = ind
-            Add(ind)
         End If
+        Remove(old)
+        If ind IsNot Nothing Then Add(ind)
         Changed(ReplacedIndicator, index, old, GoObject.NullRect, index, ind, GoObject.NullRect)
     End Sub
 
