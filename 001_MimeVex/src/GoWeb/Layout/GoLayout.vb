@@ -33,8 +33,9 @@ Namespace GoWeb.Layout
         ' Invoke method
         Protected Overridable Sub OnProgress(ByVal evt As GoLayoutProgressEventArgs)
             ' With no subscribers the report is dropped.
-            If Not (hp Is Nothing) Then
-                hp.Invoke(Me, evt)
+            Dim handler As GoLayoutProgressEventHandler = hp
+            If Not (handler Is Nothing) Then
+                handler.Invoke(Me, evt)
             End If
         End Sub
 
