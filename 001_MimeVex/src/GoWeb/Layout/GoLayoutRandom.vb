@@ -57,8 +57,8 @@ Namespace GoWeb.Layout
                     ' with MinX = 10 and MaxX = 20 the divisor is 11, so xr Mod 11 gives 0 to 10
                     ' and X is 10 to 20. MaxX must not be less than MinX, or the divisor is zero
                     ' or negative.
-                    pos.X = Me.MinX + (xr Mod (Me.MaxX - Me.MinX + 1))
-                    pos.Y = Me.MinY + (yr Mod (Me.MaxY - Me.MinY + 1))
+                    pos.X = Me.MinX + (xr Mod (CSng(Math.Floor(Me.MaxX - Me.MinX)) + 1))
+                    pos.Y = Me.MinY + (yr Mod (CSng(Math.Floor(Me.MaxY - Me.MinY)) + 1))
 
                     n.Center = pos
                     ' Each node is committed as soon as it is placed, not after the loop.
