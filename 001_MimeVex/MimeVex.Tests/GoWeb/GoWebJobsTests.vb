@@ -333,4 +333,18 @@ Public Class GoWebJobsTests
         Assert.Same(b, multi.GetIndicator(1))
     End Sub
 
+    <Fact>
+    Public Sub TreeLayoutWithoutCompactionKeepsNodeSpacing()
+        Dim doc As New GoDocument()
+        Dim nodes As List(Of GoNode) = MakeTree(doc)
+        Dim lay As New GoLayoutTree()
+        lay.Document = doc
+        lay.Angle = 90
+        lay.Compaction = GoLayoutTreeCompaction.None
+        lay.PerformLayout()
+        ' Every sibling after the first stands NodeSpacing away from the one before it.
+        Assert.True(nodes(4).Left - nodes(3).Right >= lay.NodeSpacing - 1)
+        Assert.True(nodes(2).Left - nodes(1).Right >= lay.NodeSpacing - 1)
+    End Sub
+
 End Class

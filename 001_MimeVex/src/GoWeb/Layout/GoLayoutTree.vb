@@ -160,7 +160,7 @@ Namespace GoWeb.Layout
                 ' Network is assigned first, while Roots still holds a collection, because the
                 ' Network setter clears Roots.
                 Me.Network = Nothing ' don't copy the Network or the Roots
-                Me.Roots = Nothing
+                Me.Roots = New GoCollection()
                 ' do copy the properties
                 myRootDefaults = New GoLayoutTreeNode()
                 ' Only the inherited properties of the two defaults nodes are copied; fields held
@@ -1022,6 +1022,7 @@ Namespace GoWeb.Layout
                 End If
 
                 colcount += 1
+                nodespace = node.NodeSpacing
             Next childrenIndex
 
             If rowcount > 0 Then
