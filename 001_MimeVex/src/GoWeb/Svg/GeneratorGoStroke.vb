@@ -60,7 +60,7 @@ Namespace GoWeb.Svg
                 Dim translate As String = "translate(" & XmlConvert.ToString(shadowOffset.Width) & "," & XmlConvert.ToString(shadowOffset.Height) & ")"
                 Me.WriteAttrVal("transform", translate)
 
-                Dim shadowPen As Pen = str.GetShadowPen(Me.View, str.Pen.Width)
+                Dim shadowPen As Pen = If(str.Pen Is Nothing, Nothing, str.GetShadowPen(Me.View, str.Pen.Width))
                 Dim shadowBrush As Brush = str.GetShadowBrush(Me.View)
                 Me.WritePath(shadowPen, Nothing, pstr)
 
