@@ -183,6 +183,7 @@ Namespace GoWeb.Svg
             Loop ' while not eol
 
             g.Dispose()
+            fmt.Dispose()
 
         End Sub
 
