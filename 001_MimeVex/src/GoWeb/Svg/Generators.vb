@@ -46,7 +46,7 @@ Public Class GoSvgGenerator
 				close = True
 				t = (t And 127)
 			End If
-			Dim b As Integer = t And 63
+			Dim b As Integer = t And 7
 			Select Case b
 				Case 0
 					desired = "M"
