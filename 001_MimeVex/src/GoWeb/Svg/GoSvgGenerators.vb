@@ -71,7 +71,7 @@ Friend Class GeneratorPen
                 End If
                 ' DashPattern is in units of pen width, so each entry is scaled by the width. A
                 ' pattern of {3,1} at width 2 gives "6,2".
-                result &= nums(i) * w
+                result &= (nums(i) * If(Convert.ToInt32(w) = 0, 1.0F, w)).ToString(System.Globalization.CultureInfo.InvariantCulture)
             Next i
             WriteAttrVal("stroke-dasharray", result)
         End If
