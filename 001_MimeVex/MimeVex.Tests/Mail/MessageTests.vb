@@ -181,6 +181,15 @@ Public Class MessageTests
         Assert.Equal("cat", names("u.txt"))
         Assert.Equal("eight", names("e.txt"))
     End Sub
+
+    <Fact>
+    Public Sub QuotedPrintableBodyEndingInSoftBreakGetsNoStrayByte()
+        Dim p As Parse.EmailMessage = Reparse(String.Join(vbCrLf, New String() {
+            "From: a@example.test", "To: b@example.test", "Subject: qp", "MIME-Version: 1.0",
+            "Content-Type: text/plain; charset=utf-8", "Content-Transfer-Encoding: quoted-printable",
+            "", "caf=C3=A9="}))
+        Assert.Equal("café", p.BodyParts(0).BodyText)
+    End Sub
 End Class
 
 Public Class ImportFromUriTests

@@ -28,7 +28,7 @@ Namespace Mail.Imap
 
                             Dim len As Integer = reader.Read(hex, 0, 2)
 
-                            If len = -1 Then
+                            If len < 2 Then
                                 Exit For
                             End If
 
@@ -39,8 +39,7 @@ Namespace Mail.Imap
                                 Try
                                     ' Invalid hex digits skip the pair, and copying goes on.
                                     [to].WriteByte(CByte((Uri.FromHex(hex(0)) * 16 + Uri.FromHex(hex(1)))))
-                                Catch
-                                    ' if error occured then exit
+                                Catch ex As Exception When Not TypeOf ex Is IOException
                                 End Try
                             End If ' end soft line break bypass
 
@@ -54,7 +53,7 @@ Namespace Mail.Imap
                         End If 'end not a quoted char
                     Next
 
-                Catch
+                Catch ex As Exception When Not TypeOf ex Is IOException
                     ' ignore bad encodings.
 
                 End Try
