@@ -190,6 +190,17 @@ Public Class MessageTests
             "", "caf=C3=A9="}))
         Assert.Equal("café", p.BodyParts(0).BodyText)
     End Sub
+
+    <Fact>
+    Public Sub NonMimeUuencodedFileWithEndInItsNameKeepsItsData()
+        Dim raw As String = String.Join(vbCrLf, New String() {"From: a@example.test", "Subject: uu", "", "See attached.", "begin 644 legend.txt", "#8V%T", "`", "end", "Bye.", ""})
+        Dim p As Parse.EmailMessage = Reparse(raw)
+        Dim out As New MemoryStream
+        Dim decoded As Boolean
+        p.Attachments(0).Save(out, decoded)
+        Assert.Equal("cat", Encoding.ASCII.GetString(out.ToArray()).TrimEnd())
+        Assert.Equal("See attached." & vbCrLf & "Bye.", p.BodyParts(0).BodyText.TrimEnd())
+    End Sub
 End Class
 
 Public Class ImportFromUriTests

@@ -78,11 +78,16 @@ Public Class EmailMessage
                 ' The file is decoded with CharsetEncoding, so set that before calling ImportBody.
                 StreamReader = New StreamReader(MyStream, Me.CharsetEncoding)
             Catch e As Exception
+                If MyStream IsNot Nothing Then MyStream.Close()
                 Throw New FileIOException("Error opening file.", e)
             End Try
 
             Dim MyMIMEPart As New MimePartBody
-            MyMIMEPart.Data = StreamReader.ReadToEnd
+            Try
+                MyMIMEPart.Data = StreamReader.ReadToEnd
+            Finally
+                StreamReader.Close()
+            End Try
             If (Format = BodyPartFormat.Plain) Then
                 MyMIMEPart.ContentType = "text/plain"
             ElseIf Format = BodyPartFormat.Enriched Then
