@@ -768,6 +768,7 @@ Namespace Mail.Message.Parse
 
                             ' set end part
                             subPart.g_ = message.Position
+                            line = message.GetLine()
 
                             ' hunt for the end 
                             While (Not line Is Nothing) AndAlso line.IndexOf("end") = -1
