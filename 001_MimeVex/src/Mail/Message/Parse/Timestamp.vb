@@ -19,15 +19,16 @@ Public Class Timestamp
         ' Any exception is swallowed, so null or malformed input returns a partly filled or empty
         ' Timestamp instead of an error.
         Try
-            Dim length As Integer = str.Length
             Dim strTemp As String = str.TrimStart(New Char() {})
+            str = strTemp
+            Dim length As Integer = str.Length
             Dim iPosFrom As Integer = 0
             Dim iType As RecievedItem = RecievedItem.None
             Dim indexChar As Integer
             ' Matching is case-sensitive, and a repeated keyword overwrites the earlier value of
             ' its field.
             For indexChar = 0 To length - 1
-                If strTemp.Substring(indexChar).StartsWith("from") Then
+                If strTemp.Substring(indexChar).StartsWith("from ") Then
                     iType = RecievedItem.from
                     ' Moving the index past the keyword stops its letters from matching again. The
                     ' later checks in this pass test the text right after it.
