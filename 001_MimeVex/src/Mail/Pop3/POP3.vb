@@ -27,23 +27,26 @@ Namespace Mail.Pop3
 		''' failure into POP3CancelException.
 		''' </summary>
 		Public Sub Cancel()
+			cancelled_ = True
 			Try
 				proto_.Shutdown(Net.Sockets.SocketShutdown.Both)
 			Catch
 			End Try
-			cancelled_ = True
 		End Sub
 
 		Public Sub Connect(ByVal server As String)
 			' Closes any existing transport and reconnects over a fresh plain one on the standard
 			' POP3 port.
+			Dim t As Integer = proto_.GetTimeoutValue
 			proto_.Close()
 			proto_ = New NotSSL
 			proto_.SetWriteToLog(New WriteToLog(AddressOf Log))
+			proto_.SetTimeoutValue(t)
 			Connect(server, 110)
 		End Sub
 
 		Public Sub Connect(ByVal server As String, ByVal port As Integer)
+			cancelled_ = False
 			Try
 				proto_.connect(server, port)
 				' The greeting is read in a single receive of at most 4096 bytes.
@@ -123,7 +126,6 @@ Namespace Mail.Pop3
 					If b(0) = Convert.ToByte("."c) Then idx += 1
 
 					OutStream.Write(b, idx, b.Length - idx)
-					b = r.GetBytes
 
 					If Not DownloadStatusEvent Is Nothing Then
 						reported += b.Length
@@ -132,6 +134,7 @@ Namespace Mail.Pop3
 						If reported > size Then size = reported
 						RaiseEvent DownloadStatus(size, reported)
 					End If
+					b = r.GetBytes
 
 				Loop
 
@@ -173,13 +176,13 @@ Namespace Mail.Pop3
 					If b(0) = Convert.ToByte("."c) Then idx += 1
 
 					OutStream.Write(b, idx, b.Length - idx)
-					b = r.GetBytes
 
 					If Not DownloadStatusEvent Is Nothing Then
 						reported += b.Length
 						If reported > size Then size = reported
 						RaiseEvent DownloadStatus(size, reported)
 					End If
+					b = r.GetBytes
 
 				Loop
 
