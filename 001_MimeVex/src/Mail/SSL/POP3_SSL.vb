@@ -24,6 +24,7 @@ Namespace Mail.SSL
 
 		Private socket_ As Encryption.Security.Ssl.SecureSocket
 		Private stream_ As SecureNetworkStream = Nothing
+		Private reader_ As StreamReader = Nothing
 
 		Public Sub Close() Implements IPOP3Transport.Close
 			socket_.Close()
@@ -62,6 +63,7 @@ Namespace Mail.SSL
 				socket_.CommonName = server
 				socket_.Connect(ep)
 				stream_ = New SecureNetworkStream(socket_)
+				reader_ = New StreamReader(stream_)
 				Return 0
 			Catch ex As Exception
 				If logger_ IsNot Nothing Then
@@ -111,7 +113,7 @@ Namespace Mail.SSL
 			End If
 			Try
 				Dim buf As New StringBuilder(CInt(Fix(i * 1.5)))
-				Dim strmReader As New StreamReader(stream_)
+				Dim strmReader As StreamReader = reader_
 				Dim line As String = strmReader.ReadLine()
 				If line Is Nothing Then
 					Throw New POP3InnerException("Error receiving data from socket. ")
