@@ -56,6 +56,7 @@ Namespace Mail.Smtp
 			Return 0
 		End Function
 		Public Overloads Function send(bytes() As [Byte], num As Integer) As Long Implements ISMTPTransport.send
+			Flush()
 			stream_.Write(bytes, 0, num)
 			Return 0
 		End Function
@@ -68,6 +69,7 @@ Namespace Mail.Smtp
 			Dim p As Byte()
 			p = encoding.GetBytes(str)
 			i = p.Length
+			Flush()
 			stream_.Write(p, 0, i)
 			Return 0
 		End Function
