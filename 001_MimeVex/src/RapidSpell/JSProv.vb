@@ -194,7 +194,7 @@ Namespace RapidSpell
             ' ignoreAll.
             Return "var spellCheckFinished=false;var duplicateWord=false;" & _
                            "var showXMLTags=true;var userDicFile='';var mode='popup';var callBack='';var cur" & _
-                           "rentWordIndex=0;var ignoreWordIndexes=new Object();var documentTextBoxStyle=""<s" & _
+                           "rentWordIndex=0;var ignoreWordIndexes=new Array();var documentTextBoxStyle=""<s" & _
                            "tyle></style>"";var hist = new Array();" & vbTab & "var histPtr=0;function updateHistory(){" & vbTab & _
                            IIf(enableUndo, "var curChecking = -1;" & vbTab & "if(" & openerWindow & " != null && typeof (" & openerWindow & ".currentlyChecking) !=" & _
                            " 'undefined')" & vbTab & "curChecking = " & openerWindow & ".currentlyChecking;" & vbTab & "var fieldDisEl = document.getElementById(rsw_fieldDispl" & _
