@@ -60,7 +60,11 @@ Public Class PreviewPaneStyle
         End If
 
         If Font.Strikeout Then
-            fontStyle &= "text-decoration: line-through;"
+            If Font.Underline Then
+                fontStyle &= "text-decoration: underline line-through;"
+            Else
+                fontStyle &= "text-decoration: line-through;"
+            End If
         End If
 
         Dim preFix As String = "font-family:" & Font.Name & "; font-size:" & Font.Size.ToString() & "; " & fontStyle
