@@ -164,5 +164,14 @@ Namespace RapidSpell
                 IO.File.Delete(file)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub InlineValidatorHonoursIgnoreCapitalizedWords()
+            Dim page As New System.Web.UI.Page()
+            page.Controls.Add(New System.Web.UI.WebControls.TextBox() With {.ID = "TextBox1", .Text = "Zorblax is here"})
+            Dim inline As New RapidSpellWInline() With {.ID = "I1", .TextComponentID = "TextBox1", .IgnoreCapitalizedWords = True}
+            page.Controls.Add(inline)
+            Assert.False(inline.CheckTextBoxForErrors())
+        End Sub
     End Class
 End Namespace

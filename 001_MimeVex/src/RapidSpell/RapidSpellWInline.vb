@@ -945,6 +945,7 @@ Public Property ShowChangeAllItem() As Boolean
       End If
 
       boo.AllowMixedCase = Me.AllowMixedCase
+      boo.SetIgnoreCapitalizedWords(Me.IgnoreCapitalizedWords)
       boo.CheckCompoundWords = Me.CheckCompoundWords
       boo.IgnoreURLsAndEmailAddresses = Me.IgnoreURLsAndEmailAddresses
       boo.LanguageParser = Me.LanguageParser
