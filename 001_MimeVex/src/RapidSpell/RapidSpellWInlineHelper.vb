@@ -209,8 +209,8 @@ Namespace RapidSpell
         End If
       Catch ex As Exception
         Dim errorMessage As String = "An error occurred in RapidSpell; " + ex.Message.Replace("\", "\\")
-        output.WriteLine("<div id='errorContent'>" + errorMessage + "</div>")
-        output.Write("<script>alert('" + errorMessage + "');parent._rsCallBack("""", 0);</script>")
+        output.WriteLine("<div id='errorContent'>" + HttpUtility.HtmlEncode(errorMessage) + "</div>")
+        output.Write("<script>alert('" + HttpUtility.HtmlEncode(errorMessage).Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") + "');parent._rsCallBack("""", 0);</script>")
       End Try
     End Sub
 
@@ -226,8 +226,8 @@ Namespace RapidSpell
         CheckerEngine.AddWord(word)
       Catch ex As Exception
         Dim errorMessage As String = "An error occurred on the server whilst adding to the user dictionary: " + ex.Message.Replace("\", "\\")
-        output.WriteLine("<div id='errorContent'>" + errorMessage + "</div>")
-        output.WriteLine("<script>alert('" + errorMessage + "')</script>")
+        output.WriteLine("<div id='errorContent'>" + HttpUtility.HtmlEncode(errorMessage) + "</div>")
+        output.WriteLine("<script>alert('" + HttpUtility.HtmlEncode(errorMessage).Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") + "')</script>")
       End Try
     End Sub
 #End Region
