@@ -5,6 +5,7 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports MimeVex.Web.UI
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports System.ComponentModel
 Imports Microsoft.VisualBasic.Strings
 
@@ -289,11 +290,11 @@ Namespace RapidSpell
                     Me.lookIntoHyphenatedText = (Me.Page.Request.Form.Get("LookIntoHyphenatedText").ToLower().Equals("true"))
                 End If
                 CheckerEngine.LookIntoHyphenatedText = Me.lookIntoHyphenatedText
-                If (Not (Me.Page.Request.Form.Get("InterfaceObject") Is Nothing)) Then
+                If (Not (Me.Page.Request.Form.Get("InterfaceObject") Is Nothing)) AndAlso isJsIdentifier(Me.Page.Request.Form.Get("InterfaceObject")) Then
                     Me.interfaceObject = Me.Page.Request.Form.Get("InterfaceObject")
                 End If
 
-                If Not (Me.Page.Request.Form.Get("FinishedListener") Is Nothing) Then
+                If Not (Me.Page.Request.Form.Get("FinishedListener") Is Nothing) AndAlso isJsIdentifier(Me.Page.Request.Form.Get("FinishedListener")) Then
                     Me.finishedListener = Me.Page.Request.Form.Get("FinishedListener")
                 End If
 
@@ -356,7 +357,7 @@ Namespace RapidSpell
                     Me.ignoreWordsWithDigits = (Me.Page.Request.Form.Get("IgnoreWordsWithDigits").ToLower().Equals("true"))
                 End If
                 CheckerEngine.IgnoreWordsWithDigits = Me.ignoreWordsWithDigits
-                If (Not (Me.Page.Request.Form.Get("RswlClientID") Is Nothing)) AndAlso (Not (Me.Page.Request.Form.Get("RswlClientID").Equals(""))) Then
+                If (Not (Me.Page.Request.Form.Get("RswlClientID") Is Nothing)) AndAlso isJsIdentifier(Me.Page.Request.Form.Get("RswlClientID")) Then
                     Me.rswlClientID = Me.Page.Request.Form.Get("RswlClientID")
                 End If
                 If (Not (Me.Page.Request.Form.Get("PostBackOnFinish") Is Nothing)) Then
@@ -379,7 +380,7 @@ Namespace RapidSpell
                 End If
 
                 If (Not (Me.Page.Request.Form.Get("FieldDisplayText") Is Nothing)) AndAlso (Not (Me.Page.Request.Form.Get("FieldDisplayText").Equals(""))) Then
-                    Me._fieldDisplayTextLabel.Text &= Me.Page.Request.Form.Get("FieldDisplayText")
+                    Me._fieldDisplayTextLabel.Text &= HttpUtility.HtmlEncode(Me.Page.Request.Form.Get("FieldDisplayText"))
                 End If
 
                 If (Not (Me.Page.Request.Form.Get("EnableUndo") Is Nothing)) AndAlso (Not (Me.Page.Request.Form.Get("EnableUndo").Equals(""))) Then
@@ -397,7 +398,7 @@ Namespace RapidSpell
 
                 'Output javascript to client
                 If useUpdate Then
-                    javascript = "function refresh(){if(parent.document.getElementById('" & _fieldDisplayTextLabel.ClientID & "')){parent.document.getElementById('" & _fieldDisplayTextLabel.ClientID & "').innerHTML='" & _fieldDisplayTextLabel.Text & "';}parent.badWords = badWords; parent.interfaceObject = parent." & openerWindow & "." & interfaceObject & "; parent.currentWordIndex=0; parent.text = text; parent.refresh();parent.activateButtons();}window.onload=refresh;"
+                    javascript = "function refresh(){if(parent.document.getElementById('" & _fieldDisplayTextLabel.ClientID & "')){parent.document.getElementById('" & _fieldDisplayTextLabel.ClientID & "').innerHTML='" & jsStringEscape(_fieldDisplayTextLabel.Text) & "';}parent.badWords = badWords; parent.interfaceObject = parent." & openerWindow & "." & interfaceObject & "; parent.currentWordIndex=0; parent.text = text; parent.refresh();parent.activateButtons();}window.onload=refresh;"
                 Else
                     javascript &= JSProv.getFinishFunctionJS(openerWindow, If(Me.mode.ToLower() <> "popup", Nothing, Me.interfaceObject), Me.createdPopUpWindow, Me.finishClosesWindow, (Me.Page.Request.Browser.Browser.ToUpper().IndexOf("IE") > -1))
 
@@ -443,7 +444,7 @@ Namespace RapidSpell
                         nextWord = CheckerEngine.NextBadWord()
                     End While
                 Catch ex As Exception
-                    output.Write(ex)
+                    Me.Page.Trace.Warn("RapidSpellWeb", ex.Message, ex)
                 End Try
                 output.Write("    ]; ")
                 output.Write("    </script>")
@@ -451,7 +452,7 @@ Namespace RapidSpell
                     Dim formExists As Boolean = Not getParentForm(Parent) Is Nothing
                     If Not formExists Then
                         If (Me.mode.Equals("separate")) Then
-                            output.Write("    <form name='RapidSpellCheckerForm' method='POST' action='" & Me.callBack & "' onsubmit='change();return false;'>")
+                            output.Write("    <form name='RapidSpellCheckerForm' method='POST' action='" & HttpUtility.HtmlAttributeEncode(Me.callBack).Replace("'", "&#39;") & "' onsubmit='change();return false;'>")
                         Else
                             output.Write("    <form name='RapidSpellCheckerForm' method='POST' action='' onsubmit='change();return false;'>")
                         End If
@@ -648,6 +649,16 @@ Namespace RapidSpell
             Return t.Replace(ControlChars.Lf, "\n")
         End Function
 
+        ' Escapes text for use inside a single or double quoted JavaScript string literal.
+        Private Shared Function jsStringEscape(ByVal t As String) As String
+            Return t.Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace("<", "\x3C").Replace(">", "\x3E").Replace(ControlChars.Cr, "\r").Replace(ControlChars.Lf, "\n")
+        End Function
+
+        ' True when the value is a plain or dotted JavaScript identifier.
+        Private Shared Function isJsIdentifier(ByVal s As String) As Boolean
+            Return Regex.IsMatch(s, "^[A-Za-z_$][\w$]*(\.[A-Za-z_$][\w$]*)*\z")
+        End Function
+
         Protected Overrides Sub RenderContents(ByVal output As HtmlTextWriter)
             DoRender(output)
         End Sub
@@ -817,7 +828,7 @@ Namespace RapidSpell
 
         Private Sub updateUIText()
             Dim correctionNotifyJS As String = ""
-            If (Not Me.correctionNotifyListener Is Nothing) Then
+            If (Not Me.correctionNotifyListener Is Nothing) AndAlso isJsIdentifier(Me.correctionNotifyListener) Then
                 correctionNotifyJS = Me.openerWindow + "." + Me.correctionNotifyListener + "(badWords[index].start, text.substring(badWords[index].start,badWords[index].end), document.forms[0].word.value);"
             End If
             Dim finishedMessageJS As String = JSProv.getFinishedMessageJS(CultureText.Get(_finishedText, guiLanguage))
