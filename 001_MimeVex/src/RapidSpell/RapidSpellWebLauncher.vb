@@ -167,7 +167,7 @@ Namespace RapidSpell
 					"'><input type='hidden' name='ConsiderationRange' value='" & _considerationRange & _
 					"'><input type='hidden' name='UseUpdate' value='""+(typeof(rsw_mult_use_update)!='undefined'?rsw_mult_use_update:'')+""'>" & _
 					"<input type='hidden' name='FieldDisplayText' value='" & _
-						FieldDisplayText.Replace("'", "&quot;") & _
+						FieldDisplayText.Replace("'", "&#39;") & _
 					"'><input type='hidden' name='EnableUndo' value='" & _enableUndo & _
 				"'></fo""+""rm></body>"";")
 				output.Write(" spellBoot += ""</html>"";")
