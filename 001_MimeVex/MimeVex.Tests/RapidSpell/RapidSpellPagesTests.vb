@@ -113,5 +113,21 @@ Namespace RapidSpell
             Dim checker As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "teh", "mode", "popup", "InterfaceObject", "rsTCIntL1", "FinishedListener", "M1_NotifyDone", "InformFinishListenerOfState", "True")
             Assert.Contains("if (window.opener.M1_NotifyDone) window.opener.M1_NotifyDone(spellCheckFinished);", checker)
         End Sub
+
+        <Fact>
+        Public Sub MultipleOpensThePopupAfterAnInlineChecker()
+            Dim main As String = SiteHost.Get("/Main.aspx")
+            Dim script As String = Regex.Match(main, "<span id=""M1""><script type=text/javascript>(.*?)</script>", RegexOptions.Singleline).Groups(1).Value
+            ' The same two boxes with the inline checker listed first.
+            script = script.Replace("[""L1"",""I1""]", "[""I1"",""L1""]").Replace("['L','I']", "['I','L']")
+            Dim steps As String = WebMisc.NodeJs.Run("var log = [];" & _
+                "var window = {open: function () { log.push('open'); return {closed: false, focus: function () {}, close: function () { log.push('close'); } }; }};" & _
+                "function alert(m) { log.push('alert ' + m); }" & _
+                "function popUpCheckSpellingL1(o) { log.push('popup ' + o); }" & _
+                "var rsTCIntL1 = {getText: function () { return 'teh'; }};" & _
+                "var I1_SpellChecker = {state: 'edit', OnSpellButtonClicked: function () { log.push('inline I1'); }};" & _
+                script & vbLf & "M1_RunSpellCheck(true); M1_NotifyDone(true); M1_NotifyDone(true); console.log(log.join('|'));")
+            Assert.Equal("inline I1|open|popup rsTCIntL1|close|alert The Spelling Check Is Complete.", steps)
+        End Sub
     End Class
 End Namespace

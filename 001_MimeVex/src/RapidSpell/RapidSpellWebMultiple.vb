@@ -131,7 +131,7 @@ Namespace RapidSpell
 			If ShowFinishedMessage Then
 				' The alert sits behind spellCheckFinished, so it shows only when the last box was
 				' reached.
-				finishText = "if(spellCheckFinished)alert('" & CultureText.Get(_finishedText, _guiLanguage) & "');"
+				finishText = "if(spellCheckFinished)alert('" & CultureText.Get(_finishedText, _guiLanguage).Replace("\", "\\").Replace("'", "\'") & "');"
 			End If
 
 			'Collect the launchers from the launchers list and from any of themselves
@@ -200,9 +200,9 @@ Namespace RapidSpell
 																 "var isOverlayed=false;" & _
 																 "function " & Me.ID & "_RunSpellCheck(buttonClick)" & _
 																 "{" & _
-																 "if (rapidSpellControlTypes[currentlyChecking]=='I'){" & _
+																 "if (rapidSpellControlTypes[currentlyChecking]=='I'){if (buttonClick) checking=true;" & _
 																 If(StartedOnTextBoxListener <> "", StartedOnTextBoxListener & "(document.getElementById(eval(rapidSpellControls[currentlyChecking]+""_SpellChecker.textBoxID"")));", "") & _
-																 "eval(""var curState=""+rapidSpellControls[currentlyChecking]+""_SpellChecker.state"");if(currentlyChecking==0){isOverlayed=false;for(var ch=0; ch<rapidSpellControls.length; ch++){eval(""var cs=""+rapidSpellControls[ch]+""_SpellChecker.state"");if(cs=='overlay')isOverlayed=true;}}if(isOverlayed && curState!='overlay'){" & Me.ID & "_NotifyDone(true);} else {eval(rapidSpellControls[currentlyChecking]+""_SpellChecker.OnSpellButtonClicked()"");}} else " & _
+																 "eval(""var curState=""+rapidSpellControls[currentlyChecking]+""_SpellChecker.state"");if(currentlyChecking==0){isOverlayed=false;for(var ch=0; ch<rapidSpellControls.length; ch++){if(rapidSpellControlTypes[ch]!='I')continue;eval(""var cs=""+rapidSpellControls[ch]+""_SpellChecker.state"");if(cs=='overlay')isOverlayed=true;}}if(isOverlayed && curState!='overlay'){" & Me.ID & "_NotifyDone(true);} else {eval(rapidSpellControls[currentlyChecking]+""_SpellChecker.OnSpellButtonClicked()"");}} else " & _
 																 "{" & _
 																 "if (buttonClick && " & objectToPopUp & "!=null && !" & objectToPopUp & ".closed) " & _
 																 "{" & _
