@@ -1,6 +1,7 @@
 Imports System.Web.UI.WebControls
 Imports System.Web.UI
 Imports System.Drawing
+Imports System.Globalization
 
 Namespace RapidSpell
 
@@ -69,9 +70,9 @@ Namespace RapidSpell
 
 		Private Shared Sub setProperty(ByVal c As FontUnit, ByVal cssName As String, ByVal cssCol As CssStyleCollection)
 			If c.IsEmpty = False Then
-				' A unit size gives value plus suffix; a named size gives the enum name, for
-				' example "Large".
-				cssCol(cssName) = If(c.Type = FontSize.AsUnit, c.Unit.Value.ToString() + unitTypeInCSS(c.Unit.Type), c.Type.ToString())
+				' A unit size gives value plus suffix; a named size gives the hyphenated keyword, for
+				' example "X-Large".
+				cssCol(cssName) = If(c.Type = FontSize.AsUnit, c.Unit.Value.ToString(CultureInfo.InvariantCulture) + unitTypeInCSS(c.Unit.Type), c.Type.ToString().Replace("X", "X-").Replace("-X", "X"))
 			Else
 				cssCol.Remove(cssName)
 			End If
@@ -80,7 +81,7 @@ Namespace RapidSpell
 		Private Shared Sub setProperty(ByVal c As Unit, ByVal cssName As String, ByVal cssCol As CssStyleCollection)
 			If c <> Unit.Empty Then
 				' Unit.Pixel(12) gives "12px".
-				cssCol(cssName) = c.Value.ToString() + unitTypeInCSS(c.Type)
+				cssCol(cssName) = c.Value.ToString(CultureInfo.InvariantCulture) + unitTypeInCSS(c.Type)
 			Else
 				cssCol.Remove(cssName)
 			End If
@@ -110,8 +111,12 @@ Namespace RapidSpell
 				Return "px"
 			ElseIf u = UnitType.Percentage Then
 				Return "%"
+			ElseIf u = UnitType.Inch Then
+				Return "in"
+			ElseIf u = UnitType.Pica Then
+				Return "pc"
 			Else
-				' Unit types other than pt, px and % fall back to the enum name, for example "Em".
+				' Unit types other than pt, px, %, in and pc fall back to the enum name, for example "Em".
 				Return u.ToString()
 			End If
 		End Function
