@@ -150,6 +150,7 @@ Namespace Web.UI.Barcodes
             Loop
         End Function 'MoveNext
         Public Sub Reset() Implements IEnumerator.Reset
+            _bcenum = _symbol.EnumerateBars()
             _bEnumStart = True
             _currentValid = False
         End Sub 'Reset
