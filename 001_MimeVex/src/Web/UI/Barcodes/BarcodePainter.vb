@@ -22,6 +22,7 @@ Namespace Web.UI.Barcodes
         Private _fmCopyright As FontMetric
         Private _fmUPCSmall As FontMetric
         Private _fontCopyright As Font
+        Private _ffCopyright As FontFamily
         Private _fontNormal As Font
         Private _fontOld As Font
         Private _g As Graphics
@@ -460,6 +461,23 @@ Namespace Web.UI.Barcodes
                 _g.Clip = clip
             End If
             DrawEnd()
+            If _UPCSmallFont IsNot Nothing AndAlso _UPCSmallFont IsNot _fontNormal Then
+                _UPCSmallFont.Dispose()
+            End If
+            If _fontCopyright IsNot Nothing AndAlso _fontCopyright IsNot _fontNormal Then
+                _fontCopyright.Dispose()
+            End If
+            If _fontNormal IsNot Nothing AndAlso _fontNormal IsNot _fontOld Then
+                _fontNormal.Dispose()
+            End If
+            If _ffCopyright IsNot Nothing Then
+                _ffCopyright.Dispose()
+                _ffCopyright = Nothing
+            End If
+            _brushText.Dispose()
+            If _brushBack IsNot Nothing Then
+                _brushBack.Dispose()
+            End If
         End Sub
 
         ''' <summary>
@@ -489,6 +507,7 @@ Namespace Web.UI.Barcodes
                 format.Alignment = StringAlignment.Near
             End If
             g.DrawString(stringToDraw, font, brush, x, y + dy, format)
+            format.Dispose()
         End Sub
 
         ''' <summary>
@@ -635,7 +654,7 @@ Namespace Web.UI.Barcodes
                 iPreXWidth = width
                 ' Bars are filled only in a real drawing pass. In measuring mode the positions and
                 ' rectangles are still computed and stored.
-                If (((_flags And BarcodeDrawFlags.CalculateSizeOnly) = 0) AndAlso ((_flags And BarcodeDrawFlags.DrawTextOnly) = 0)) AndAlso ((_flags And BarcodeDrawFlags.DrawBackgroundOnly) = 0) AndAlso (iTopGapForThisBar + iBottomGapForThisBar < _vrcActualRect2.Width) Then
+                If (((_flags And BarcodeDrawFlags.CalculateSizeOnly) = 0) AndAlso ((_flags And BarcodeDrawFlags.DrawTextOnly) = 0)) AndAlso ((_flags And BarcodeDrawFlags.DrawBackgroundOnly) = 0) AndAlso (iTopGapForThisBar + iBottomGapForThisBar < _vrcActualRect2.Height) Then
                     _g.FillRectangle(_brushText, rect)
                 End If
             End While
@@ -935,6 +954,7 @@ Namespace Web.UI.Barcodes
             End If
             Dim fontHeight As Single = _iCopyrightTextGap
             Dim ff As New FontFamily("Arial")
+            _ffCopyright = ff
             _fontCopyright = New Font(ff, fontHeight, FontStyle.Regular, GraphicsUnit.World)
             _fmCopyright = GetFontMetric(_fontCopyright, _g)
         End Sub
