@@ -131,6 +131,7 @@ Public NotInheritable Class ResourceHttpHandler
 					' never share a line.
 					For Each resourceFragment As String In arRes
 						resources = BusyBox.ScriptResourcePath + resourceFragment
+						If Not rs Is Nothing Then rs.Close()
 						rs = New StreamReader(asm.GetManifestResourceStream(GetType(WebControl), resources))
 						js.Append(rs.ReadToEnd()).Append(Environment.NewLine)
 					Next
