@@ -51,7 +51,7 @@ Namespace Web.UI.BusyBox.Utilities
                 sb.Append(s)
                 ' A "//" forces a line break even in unformatted mode. Without it, the line
                 ' comment would swallow the code appended after it.
-                If s.IndexOf("//") <> -1 Then
+                If s IsNot Nothing AndAlso s.IndexOf("//") <> -1 Then
                     requiresLineBreak = True
                 End If
             Next
