@@ -38,7 +38,7 @@ Namespace Web.UI
                 ' Line breaks are dropped rather than escaped, so "it's" then a newline then "ok"
                 ' becomes 'it\'sok'. Single quotes are escaped because the literal is
                 ' single-quoted.
-                Return "'" + clientTemplate.Text.Replace(vbLf, "").Replace(vbCr, "").Replace("'", "\'") + "'"
+                Return "'" + clientTemplate.Text.Replace(vbLf, "").Replace(vbCr, "").Replace("\", "\\").Replace("'", "\'") + "'"
             Else
                 Return "null"
             End If
