@@ -419,25 +419,17 @@ Public Class DataGridNavigator
             If IsAjax Then
                 Select Case buttonKind
                     Case ButtonType.first
-                        writer.RenderBeginTag(HtmlTextWriterTag.A)
                         writer.AddAttribute("rel", "first")
                         writer.AddAttribute("onclick", ButtonJavascript)
-                        writer.RenderEndTag()
                     Case ButtonType.prev
-                        writer.RenderBeginTag(HtmlTextWriterTag.A)
                         writer.AddAttribute("rel", "prev")
                         writer.AddAttribute("onclick", ButtonJavascript)
-                        writer.RenderEndTag()
                     Case ButtonType.next
-                        writer.RenderBeginTag(HtmlTextWriterTag.A)
                         writer.AddAttribute("rel", "next")
                         writer.AddAttribute("onclick", ButtonJavascript)
-                        writer.RenderEndTag()
                     Case ButtonType.last
-                        writer.RenderBeginTag(HtmlTextWriterTag.A)
                         writer.AddAttribute("rel", "last")
                         writer.AddAttribute("onclick", ButtonJavascript)
-                        writer.RenderEndTag()
                 End Select
             Else
                 ' The link posts commandArg back to RaisePostBackEvent.
@@ -521,9 +513,7 @@ Public Class DataGridNavigator
                 writer.RenderEndTag()
             Else
                 If IsAjax Then
-                    writer.RenderBeginTag(HtmlTextWriterTag.A)
                     writer.AddAttribute("onclick", PagersButtonJavascript)
-                    writer.RenderEndTag()
                 Else
                     ' The argument carries the zero-based index, while the visible number is i +
                     ' 1.
