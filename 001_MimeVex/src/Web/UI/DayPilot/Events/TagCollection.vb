@@ -46,10 +46,10 @@ Namespace Web.UI.DayPilot.Events
         End Sub
 
         Friend Sub New(ByVal fields() As String, ByVal tag As String)
+            Me.fields = fields
             If String.IsNullOrEmpty(tag) Then
                 Return
             End If
-            Me.fields = fields
 
             ' Example: "a&b%20c" gives two values, "a" and "b c". Each part is decoded after the
             ' split, so an encoded "%26" stays inside its own value.
