@@ -22,6 +22,8 @@ Friend Class TimeBlockComparer
 
         If t1.End > t2.End Then
             Return (-1)
+        ElseIf t1.End < t2.End Then
+            Return 1
         End If
 
         Return 0
