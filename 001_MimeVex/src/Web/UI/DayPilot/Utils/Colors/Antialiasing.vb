@@ -15,20 +15,22 @@ Friend Class Antialiasing
 		Dim gemLeft As Integer = 0
 		Dim gemTop As Integer = 0
 
-		Dim b As New Bitmap(bmpWidth, bmpHeight)
-		Dim g As Graphics = Graphics.FromImage(b)
-		g.SmoothingMode = SmoothingMode.AntiAlias
-		' A white background makes the sampled edge pixels blends of the colours with white.
-		g.FillRectangle(New SolidBrush(Color.White), 0, 0, b.Width, b.Height)
-		g.FillEllipse(New SolidBrush(fill), gemLeft, gemTop, gemSize, gemSize)
-		g.DrawEllipse(New Pen(border), gemLeft, gemTop, gemSize, gemSize)
+		Using b As New Bitmap(bmpWidth, bmpHeight), g As Graphics = Graphics.FromImage(b)
+			g.SmoothingMode = SmoothingMode.AntiAlias
+			Using whiteBrush As New SolidBrush(Color.White), fillBrush As New SolidBrush(fill), borderPen As New Pen(border)
+				' A white background makes the sampled edge pixels blends of the colours with white.
+				g.FillRectangle(whiteBrush, 0, 0, b.Width, b.Height)
+				g.FillEllipse(fillBrush, gemLeft, gemTop, gemSize, gemSize)
+				g.DrawEllipse(borderPen, gemLeft, gemTop, gemSize, gemSize)
+			End Using
 
-		Dim cs As New ColorSet
-		cs.Color1 = b.GetPixel(gemLeft + 5, gemTop + 4)
-		cs.Color2 = b.GetPixel(gemLeft + 6, gemTop + 2)
-		cs.Color3 = b.GetPixel(gemLeft + 6, gemTop + 5)
+			Dim cs As New ColorSet
+			cs.Color1 = b.GetPixel(gemLeft + 5, gemTop + 4)
+			cs.Color2 = b.GetPixel(gemLeft + 6, gemTop + 2)
+			cs.Color3 = b.GetPixel(gemLeft + 6, gemTop + 5)
 
-		Return cs
+			Return cs
+		End Using
 	End Function
 End Class
 End Namespace 'DayPilot.Utils
