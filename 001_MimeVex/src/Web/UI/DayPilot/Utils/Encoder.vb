@@ -45,7 +45,6 @@ Public Class Encoder
         result = result.Replace("&gt;", ">")
         result = result.Replace("&apos;", "'")
         result = result.Replace("&quot;", """")
-        result = result.Replace("&amp;", "&")
 
         'this is slow, but works
         If (result.IndexOf("&#x") <> -1) Then
@@ -63,6 +62,7 @@ Public Class Encoder
                 End If
             Next
         End If
+        result = result.Replace("&amp;", "&")
         Return result
     End Function
 #End Region
