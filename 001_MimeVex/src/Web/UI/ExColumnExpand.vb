@@ -4,7 +4,7 @@ Imports System.Web.UI.WebControls
 Namespace Web.UI
 ''' <summary>
 ''' Header cell of a collapsible group: the header text plus an icon whose click calls ToggleExpand
-''' with the group name, the icon and the owning grid's ID.
+''' with the group name, the icon and the owning grid's client ID.
 ''' </summary>
 Public Class ExColumnExpand
     Inherits System.Web.UI.WebControls.BoundColumn
@@ -37,7 +37,7 @@ Public Class ExColumnExpand
 
                 icon.Attributes.Add("onClick", ("javascript:ToggleExpand('" & _
                                   (Me._exGroupName & ("', this, '" _
-                                  & (Me.Owner.ID & "');")))))
+                                  & (Me.Owner.ClientID & "');")))))
                 ' Replaces the earlier "Icon" ID. ExGroupName must be set, or ToString on Nothing
                 ' throws when the header is built.
                 icon.ID = (Me._exGroupName.ToString() & "_ctl_Icon")
