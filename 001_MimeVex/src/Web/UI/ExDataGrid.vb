@@ -93,6 +93,7 @@ Namespace Web.UI
         Protected Overrides Sub OnItemDataBound(ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs)
             If e.Item.ItemType = ListItemType.Item _
                 OrElse e.Item.ItemType = ListItemType.AlternatingItem _
+                OrElse e.Item.ItemType = ListItemType.SelectedItem _
                 OrElse e.Item.ItemType = ListItemType.Header _
                 OrElse e.Item.ItemType = ListItemType.Footer Then
 
@@ -132,7 +133,7 @@ Namespace Web.UI
               "_scriptToggleExpand", _scriptToggle)
 
             Dim script As String = _scriptStartup.Replace("@ExDataGrid_ExpandedIDs_DataGrid", EXPANDEDCLIENTIDS_HIDDENFIELDNAME + Me.ClientID)
-            script = script.Replace("@DataGrid", Me.ID)
+            script = script.Replace("@DataGrid", Me.ClientID)
             Page.RegisterStartupScript(Me.GetType().ToString & Me.UniqueID & "_Startup", script)
         End Sub
 
