@@ -43,14 +43,14 @@ Public Class TypeCommand
         ' This fails with IndexOutOfRangeException if the parsed parameter text is empty.
         m_typeCode = parameters(0)
         If m_typeCode = asciiTypeCode OrElse m_typeCode = ebcdicTypeCode Then
-            Dim expression As Regex = New Regex("(?<=\S+ )\.+")
+            Dim expression As Regex = New Regex("(?<=\S+ ).+")
             Dim match As Match = expression.Match(parameters)
             If match.Success Then
                 m_formatCode = match.Value(0)
             End If
         End If
         If m_typeCode = localByteTypeCode Then
-            Dim expression As Regex = New Regex("(?<=\S+ )\.+")
+            Dim expression As Regex = New Regex("(?<=\S+ ).+")
             Dim match As Match = expression.Match(parameters)
             ' The local byte type requires a byte size. Without one the command is rejected rather
             ' than keeping ByteSize 0.
