@@ -147,6 +147,14 @@ Namespace FtpTests
             End Using
         End Sub
 
+        <Fact>
+        Public Sub ListedYearIsKeptForATimeAheadOfTheClock()
+            Dim ahead As Date = Date.Now.AddHours(2)
+            Dim line As String = ahead.ToString("MM-dd-yyyy  hh:mmtt", Globalization.CultureInfo.InvariantCulture) & "       1234 file.txt"
+            Dim item As DirectoryListItem = DirectoryListParser.ParseDirectoryList(New String() {line})(0)
+            Assert.Equal(New Date(ahead.Year, ahead.Month, ahead.Day, ahead.Hour, ahead.Minute, 0), item.DateTime)
+        End Sub
+
     End Class
 
 End Namespace

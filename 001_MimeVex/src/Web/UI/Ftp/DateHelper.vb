@@ -309,10 +309,11 @@ Namespace Web.UI.Ftp
             '// caller
             Dim modified As DateTime = New DateTime(year, month, day, hour, minute, 0)
 
-            ' A date after the current moment is taken to be from the previous year. For example,
+            ' A date without a year that lands after the current moment is taken to be from the
+            ' previous year. For example,
             ' "Dec 31" with "10:00" read in January becomes December 31 of last year. AddYears
             ' turns February 29 into February 28.
-            If modified > DateTime.Now Then
+            If modified > DateTime.Now AndAlso IsDateFormat1([date]) AndAlso [date].Split(" ").Length = 2 Then
                 Return modified.AddYears(-1)
             Else
                 Return modified
