@@ -122,6 +122,17 @@ Namespace FtpTests
         End Sub
 
         <Fact>
+        Public Sub AccountAskedForButNotGivenFailsTheLogin()
+            Using canned As New CannedFtpServer("220 Ready.", "331 Password.", "332 Account.")
+                Using client As New FtpClient()
+                    Dim ex As FtpException = Assert.Throws(Of FtpException)(Sub() client.Connect("127.0.0.1", canned.Port, "u", "p"))
+                    Assert.Equal(332, ex.FtpCommandReply.ReplyCode)
+                    Assert.False(client.Connected)
+                End Using
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub AutoFallsBackToPortWhenPassiveIsRefused()
             Using canned As New CannedFtpServer("220 Ready.", "230 Logged in.", "200 Type set.", "502 No passive.", "200 Port set.", "550 No such file.")
                 Using client As New FtpClient()

@@ -542,6 +542,10 @@ Namespace Web.UI.Ftp
                         Trace(errorMessage)
                         Throw New FtpException(errorMessage, commandReply)
                     End If
+                Else
+                    Dim errorMessage As String = "Login incomplete - " & commandReply.ToString
+                    Trace(errorMessage)
+                    Throw New FtpException(errorMessage, commandReply)
                 End If
 
             Catch ex As Exception
