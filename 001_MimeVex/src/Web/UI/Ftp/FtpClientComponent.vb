@@ -213,6 +213,7 @@ Namespace Web.UI.Ftp
 
                 Me.m_ftpClient.Dispose()
             End If
+            MyBase.Dispose(disposing)
         End Sub
 
         Public Sub Download(ByVal sourcePathName As String, _
