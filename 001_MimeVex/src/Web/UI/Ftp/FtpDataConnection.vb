@@ -222,6 +222,7 @@ Namespace Web.UI.Ftp
 					Dim socketException As SocketException = CType(ex, SocketException)
 					Ftp.Trace("Socket error code - " & socketException.ErrorCode)
 				End If
+				If Me.tcpClient IsNot Nothing Then Me.tcpClient.Close()
 				Me.tcpClient = Nothing
 
 				Throw New FtpException(errorMessage, ex)
@@ -315,6 +316,7 @@ Namespace Web.UI.Ftp
 				End If
 
 				If Me.tcpListener IsNot Nothing Then Me.tcpListener.Stop()
+				Me.tcpListener = Nothing
 
 				Throw New FtpException(errorMessage, ex)
 
