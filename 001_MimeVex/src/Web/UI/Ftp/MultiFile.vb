@@ -563,6 +563,13 @@ Public Class MultiFile
             Dim directoryListItems As DirectoryListItem() = _
                 DirectoryListParser.ParseDirectoryList(directoryList)
             For Each directoryListItem As DirectoryListItem In directoryListItems
+                If (directoryListItem.Name.IndexOfAny(New Char() {Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar}) >= 0) OrElse _
+                    (directoryListItem.Name = ".") OrElse (directoryListItem.Name = "..") Then
+                    If (Ftp.TraceEnabled) Then
+                        Ftp.Trace(directoryListItem.Name & " is not a valid local name")
+                    End If
+                    Continue For
+                End If
                 Dim remoteAbsoluteName As String = _
                     CreateFullName(sourcePathName, directoryListItem.Name, remoteDirectorySeparator)
                 Dim localAbsoluteName As String = _
@@ -694,10 +701,14 @@ Public Class MultiFile
 
         Dim lastWorkingDirectory As String = ftpClient.RemoteDirectory.GetCurrent
         ftpClient.RemoteDirectory.Change(directoryName)
-        Dim directoryList As String() = ftpClient.RemoteDirectory.List( _
-            Nothing _
-        )
-        ftpClient.RemoteDirectory.Change(lastWorkingDirectory)
+        Dim directoryList As String()
+        Try
+            directoryList = ftpClient.RemoteDirectory.List( _
+                Nothing _
+            )
+        Finally
+            ftpClient.RemoteDirectory.Change(lastWorkingDirectory)
+        End Try
         Return directoryList
 
     End Function
