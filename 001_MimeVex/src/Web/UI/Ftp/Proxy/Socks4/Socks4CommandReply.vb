@@ -55,9 +55,9 @@ Namespace Web.UI.Ftp.Proxy.Socks4
 				If count > minimumReplyLength Then
 
 					_destinationPort = BigEndian.ReadUshort(buffer)
-					' The value is widened to Long because that is the type this IPAddress
-					' constructor takes.
-					Dim dstIP As New System.Net.IPAddress(CLng(BigEndian.ReadUint(buffer)))
+					' The four address bytes are passed in the order they arrive, which is the
+					' order this IPAddress constructor takes.
+					Dim dstIP As New System.Net.IPAddress(buffer.ReadBytes(4))
 					_destinationAddress = dstIP.ToString()
 
 				Else
