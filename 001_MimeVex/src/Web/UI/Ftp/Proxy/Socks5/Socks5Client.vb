@@ -32,7 +32,7 @@ Namespace Web.UI.Ftp.Proxy.Socks5
         End Function
 
         Public Overloads Function Connect(ByVal serverAddress As String, ByVal serverPort As Integer, ByVal userName As String) As TcpClient
-            Return Connect(serverAddress, serverPort, Nothing, Nothing)
+            Return Connect(serverAddress, serverPort, userName, Nothing)
         End Function
 
         ''' <summary>
