@@ -79,7 +79,7 @@ Namespace Web.UI.Ftp.Proxy.Socks5
                     Select Case m_addressType
                         Case AddressType.IPv4
                             ' Get the IP address
-                            m_serverBoundAddress = (New IPAddress(CLng(BigEndian.ReadUint(binaryReader)))).ToString()
+                            m_serverBoundAddress = (New IPAddress(binaryReader.ReadBytes(4))).ToString()
 
                         Case AddressType.DomainName
                             ' Get the length of the value for the address.
