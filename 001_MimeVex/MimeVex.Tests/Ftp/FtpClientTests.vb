@@ -386,6 +386,18 @@ Namespace FtpTests
             End Try
         End Sub
 
+        <Fact>
+        Public Sub DirectoryNamedWithATrailingSlashExists()
+            IO.Directory.CreateDirectory(server.RemotePath("slashed"))
+            Try
+                Using client As FtpClient = server.Connect()
+                    Assert.True(client.RemoteDirectory.Exists("/slashed/"))
+                End Using
+            Finally
+                IO.Directory.Delete(server.RemotePath("slashed"))
+            End Try
+        End Sub
+
     End Class
 
 End Namespace

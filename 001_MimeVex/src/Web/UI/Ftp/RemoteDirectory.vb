@@ -939,10 +939,15 @@ Namespace Web.UI.Ftp
     End Function
 
     ''' <summary>
-    ''' Returns the text after the last slash, so "/pub/docs/readme.txt" gives "readme.txt". A name
+    ''' A trailing slash is dropped first, then the text after the last slash is returned, so
+    ''' "/pub/docs/readme.txt" gives "readme.txt" and "/pub/docs/" gives "docs". A name
     ''' with no slash is returned whole.
     ''' </summary>
     Private Function GetRelativeDirectory(ByVal pathName As String) As String
+
+      If pathName.EndsWith("/") Then
+        pathName = pathName.Substring(0, pathName.Length - 1)
+      End If
 
       Dim separatorIndex As Integer = pathName.LastIndexOf("/"c)
       Select Case separatorIndex
