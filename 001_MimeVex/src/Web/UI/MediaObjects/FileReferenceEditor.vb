@@ -36,7 +36,7 @@ Namespace Web.UI.MediaObjects
 		Private Sub BrowseBtn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BrowseBtn.Click
 			Dim dirName As String 
 			Dim tmpFileRef As String = FileReference
-			Dim dlg As New OpenFileDialog()
+			Using dlg As New OpenFileDialog()
 
 			' FileInfo throws on an empty or malformed path, and the dialog then opens in the
 			' current directory.
@@ -60,6 +60,7 @@ Namespace Web.UI.MediaObjects
 					FileRefText.Focus()
 				End If
 			End With
+			End Using
 		End Sub
 
 		Private Sub CancelBtn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CancelBtn.Click
