@@ -18,7 +18,7 @@ Public Class VBTrainFileReferenceEditor
 	' no components/properties, so there is no other context.
 	Public Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
 		' The dialog is titled with the name of the property being edited.
-		Dim myEditor As New FileReferenceEditor(context.PropertyDescriptor.Name, "the application")
+		Dim myEditor As New FileReferenceEditor(If(context IsNot Nothing AndAlso context.PropertyDescriptor IsNot Nothing, context.PropertyDescriptor.Name, String.Empty), "the application")
 		Dim svc As IWindowsFormsEditorService = CType(provider.GetService(GetType(IWindowsFormsEditorService)), IWindowsFormsEditorService)
 		' The edited value is treated as a String file reference.
 		myEditor.FileReference = CType(value, String)
@@ -44,6 +44,7 @@ Public Class VBTrainFileReferenceEditor
 		If svc.ShowDialog(myEditor) = DialogResult.OK Then
 			value = myEditor.FileReference
 		End If
+		myEditor.Dispose()
 		Return value
 	End Function
 
