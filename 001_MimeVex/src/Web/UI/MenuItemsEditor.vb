@@ -49,10 +49,11 @@ Namespace Web.UI
 				Try
 					'use a custom, interactively designed form to edit the 
 					'collection.
-					Dim dlg As New MenuItemsEditorForm(menu)
-					If dlg.ShowDialog(owner) = DialogResult.OK Then
-						committed = True
-					End If
+					Using dlg As New MenuItemsEditorForm(menu)
+						If dlg.ShowDialog(owner) = DialogResult.OK Then
+							committed = True
+						End If
+					End Using
 				Finally
 
 					'Since we directly manipulate our control collection, 
