@@ -85,6 +85,13 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub MessageBoxKeepsAPipeInTheTypedText()
+        Dim html As String = _site.Get("MsgBox.aspx")
+        Dim back As String = _site.PostBack("MsgBox.aspx", html, Fields("MB1", "4|Bob|Ann", "__EVENTTARGET", "MB1"))
+        Assert.Equal("Click=Button4;Clicked=Button4;Input=Bob|Ann;", LogOf(back))
+    End Sub
+
+    <Fact>
     Public Sub HighlightShowsTheFileEncodedWithTheSiteHighlighter()
         Dim html As String = _site.Get("Highlight.aspx")
         Assert.Contains("<textarea style='height:100%' class='vb' name='code' id='code'>Module M" & vbLf & "    Dim s As String = &quot;&lt;/textarea&gt;&lt;b&gt;&amp;amp;&quot;", html)

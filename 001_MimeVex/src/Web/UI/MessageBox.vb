@@ -208,7 +208,7 @@ Namespace Web.UI
         Public Sub Show(ByVal [Text] As String, ByVal Caption As String, ByVal [Control] As Control)
             Show([Text], Caption, MessageBoxDisplayElements.ElementButton3, _
                 MessageBoxDisplayStyle.DisplayDHTMLModal, _
-                MessageBoxPostbackOptions.PostbackDontPostback, _
+                DefaultPostbackOption, _
                 "", False, _DefaultX, _DefaultY, _DefaultIcon, [Control])
         End Sub
         '---------------
@@ -517,7 +517,7 @@ Namespace Web.UI
         Private Function GetReturnedText(ByVal ReturnedValue As String) As String
             Try
                 ' A value without "|" gives no index 1, so the text is "".
-                GetReturnedText = ReturnedValue.Split("|"c)(1)
+                GetReturnedText = ReturnedValue.Split(New Char() {"|"c}, 2)(1)
             Catch
                 Return ""
             End Try
