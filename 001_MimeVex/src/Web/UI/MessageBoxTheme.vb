@@ -29,9 +29,9 @@ Namespace Web.UI
 		'##############################################
 		Friend ReadOnly Property UniqueThemeID() As String
 			Get
-				' The result is used as a JavaScript variable prefix. Only spaces are replaced, so
-				' a theme "Blue Sky" gives "<ClientID>_Blue_Sky".
-				Return _Parent.ClientID & "_" & _Name.Replace(" ", "_")
+				' The result is used as a JavaScript variable prefix. Every character that is not a
+				' letter, digit, underscore or $ is replaced, so a theme "Blue Sky" gives "<ClientID>_Blue_Sky".
+				Return _Parent.ClientID & "_" & System.Text.RegularExpressions.Regex.Replace(_Name, "[^\w$]", "_")
 			End Get
 		End Property
 		Public Property Name() As String
