@@ -47,9 +47,9 @@ Partial Public Class Label
 
 		Private Sub loadScript()
 			Try
-				' The resource base name comes from the runtime type's namespace. A subclass
-				' declared in another namespace therefore looks for a different resource set.
-				Dim resourceMan As New ResourceManager(Me.GetType().Namespace & "." & RESOURCE_NAME, Assembly.GetExecutingAssembly)
+				' The resource base name comes from this class's namespace. A subclass
+				' declared in another namespace therefore uses the same resource set.
+				Dim resourceMan As New ResourceManager(GetType(Label).Namespace & "." & RESOURCE_NAME, Assembly.GetExecutingAssembly)
 				
 				Me.script_wl_create_designer = resourceMan.GetString(KEY_WL_CREATE_DESIGNER)
 
