@@ -49,9 +49,9 @@ Namespace Web.UI.Renderers
                 writer.AddAttribute("class", _sliderControl.EndImageCss)
             End If
             ' Absolute positioning is measured from the relatively positioned track div. The end
-            ' image is pinned at its top-left corner. The start image has no left or top, so it
+            ' image is pinned at its top-right corner. The start image has no left or top, so it
             ' stays at its normal position.
-            writer.AddAttribute("style", "position:absolute;left:0;top:0;z-index:1;")
+            writer.AddAttribute("style", "position:absolute;right:0;top:0;z-index:1;")
             writer.AddAttribute("id", _sliderControl.ClientID & "_endImage")
             writer.RenderBeginTag(HtmlTextWriterTag.Img)
             writer.RenderEndTag()
