@@ -40,6 +40,11 @@ Namespace WebMisc
             Assert.DoesNotContain("RichSliderClient", firefox)
         End Sub
 
+        <Fact> Public Sub ARequestWithoutUserAgentGetsTheSelect()
+            Dim html As String = _site.Plain.Get("Slider.aspx", "", Nothing).Text
+            Assert.Contains("<select id='slider' name='slider'", html)
+        End Sub
+
         Private Function PostValue(ByVal value As String) As String
             Dim page As String = _site.Modern.Get("Slider.aspx", "", WebHost.Chrome).Text
             Dim viewState As String = Regex.Match(page, "id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value

@@ -23,7 +23,7 @@ Namespace Web.UI.Renderers
 			Dim request As HttpRequest = HttpContext.Current.Request
 			Dim browserCap As HttpBrowserCapabilities = request.Browser
 			' Lowercased once so the "konqueror" and "safari" checks below ignore case.
-			Dim userAgent As String = request.UserAgent.ToLower()
+			Dim userAgent As String = If(request.UserAgent, String.Empty).ToLower()
 
 			If browserCap.Browser = "IE" AndAlso browserCap.MajorVersion >= 5 Then
 				If sliderControl.Orientation = SliderOientation.Horizontal Then
