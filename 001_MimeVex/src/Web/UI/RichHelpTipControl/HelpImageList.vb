@@ -122,7 +122,7 @@ Namespace Web.UI.RichHelpTipControl
 		End Function
 
 		Public Sub Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
-			_images(index) = DirectCast(value, HelpImage)
+			_images.Insert(index, DirectCast(value, HelpImage))
 		End Sub
 
 		''' <summary>
@@ -233,7 +233,7 @@ Namespace Web.UI.RichHelpTipControl
 
 		Public ReadOnly Property SyncRoot() As Object Implements ICollection.SyncRoot
 			Get
-				Return Nothing
+				Return Me
 			End Get
 		End Property
 
