@@ -24,18 +24,18 @@ Namespace Web.UI.RichHelpTipControl
 
         Public Overrides Function ConvertFrom(ByVal context As ITypeDescriptorContext, ByVal culture As CultureInfo, ByVal value As Object) As Object
             ' "Home,/default.aspx" gives a link with text "Home" and URL "/default.aspx". In "a,b,c" everything
-            ' after the second field is dropped. A string with no comma has no second field and
-            ' throws IndexOutOfRangeException.
+            ' after the second field is dropped. A string with no comma gives a link with that text
+            ' and no URL, and an empty string gives Nothing.
             If TypeOf value Is String Then
                 ' Get the string
                 Dim stringValue As String = value.ToString()
                 ' Split the string based on a specific delimiter
                 Dim fields As String() = stringValue.Split(New Char() {","c})
-                If fields.Length = 0 Then
+                If fields.Length = 1 AndAlso fields(0).Length = 0 Then
                     Return Nothing
                 End If
                 ' Return the new Link object with the properties we extracted
-                Return New Link(fields(1), fields(0))
+                Return New Link(If(fields.Length > 1, fields(1), String.Empty), fields(0))
             End If
             Return MyBase.ConvertFrom(context, culture, value)
         End Function
