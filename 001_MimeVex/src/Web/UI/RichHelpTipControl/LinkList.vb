@@ -18,6 +18,7 @@ Namespace Web.UI.RichHelpTipControl
     Public Class LinkList
         Implements IStateManager, IList, ICollection, IEnumerable
         Private _links As New ArrayList
+        Private ReadOnly _syncRoot As New Object
 
         ''' <summary>
         ''' Each added link starts tracking and is marked dirty so its full state goes into the next
@@ -52,9 +53,8 @@ Namespace Web.UI.RichHelpTipControl
         End Function
 
         Public Sub Insert(ByVal index As Integer, ByVal value As Object) Implements System.Collections.IList.Insert
-            ' Replaces the entry at index without shifting others; index must be from 0 to Count -
-            ' 1.
-            _links(index) = CType(value, Link)
+            ' Inserts at index, shifting later entries up; index must be from 0 to Count.
+            _links.Insert(index, CType(value, Link))
         End Sub
 
         Public Sub LoadViewState(ByVal savedState As Object) Implements System.Web.UI.IStateManager.LoadViewState
@@ -174,7 +174,7 @@ Namespace Web.UI.RichHelpTipControl
 
         Public ReadOnly Property SyncRoot() As Object Implements System.Collections.ICollection.SyncRoot
             Get
-                Return Nothing
+                Return _syncRoot
             End Get
         End Property
 
