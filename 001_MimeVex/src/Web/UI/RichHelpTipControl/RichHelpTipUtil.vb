@@ -36,10 +36,10 @@ Friend Class HelpImageConverter
             ' The first part is taken as ImageUrl and the second as Alternate. Any text after a
             ' second comma is dropped.
             Dim st As String() = value.ToString().Split(New Char() {","c})
-            If st.Length = 0 Then
+            If st.Length = 1 AndAlso st(0).Length = 0 Then
                 Return Nothing
             Else
-                Return New HelpImage(st(0), st(1))
+                Return New HelpImage(st(0), If(st.Length > 1, st(1), String.Empty))
             End If
         Else
             Return MyBase.ConvertFrom(context, culture, value)
