@@ -116,6 +116,8 @@ Public MustInherit Class ObjectListEditor
         ' A key press marks the next selection change as keyboard-driven, so arrow keys move
         ' through the list without closing it.
         AddHandler lb.KeyDown, AddressOf lb_KeyDown
+        AddHandler lb.KeyUp, AddressOf lb_KeyUp
+        keyPressed = False
 
         ' This methods shows dropdown control (ListBox)
         svc.DropDownControl(lb)
@@ -151,6 +153,10 @@ Public MustInherit Class ObjectListEditor
     ' Use for select list item with keyboard 
     Private Sub lb_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
         keyPressed = True
+    End Sub
+
+    Private Sub lb_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs)
+        keyPressed = False
     End Sub
 
 End Class
