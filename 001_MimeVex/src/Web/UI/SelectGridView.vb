@@ -82,6 +82,7 @@ Namespace Web.UI
                     ' one row more than the items: 3 items give 4 rows, and 10 items with
                     ' ItemsShow 7 give 7 rows.
                     lb.Height = lb.ItemHeight * If(lb.Items.Count > ItemsShow, ItemsShow, lb.Items.Count + 1)
+                    keyPressed = False
                     AddHandler lb.SelectedIndexChanged, AddressOf lb_SelectedIndexChanged
                     AddHandler lb.KeyDown, AddressOf lb_KeyDown
                     '
