@@ -112,6 +112,7 @@ Public Class SignName
             Dim metafile As Imaging.Metafile = Nothing
             Try
                 ' Create a Metafile and read the signature coordinates
+                g.Dispose()
                 g = Graphics.FromImage(bmp)
                 Using g
                     ' The metafile is recorded against the bitmap's device context, and the handle
@@ -124,7 +125,9 @@ Public Class SignName
                 Using g
                     'Draw Background Image
                     g.DrawImage(bmp, New Rectangle(0, 0, bmp.Width, bmp.Height))
-                    g.DrawRectangle(New Pen(Color.White, 1), 0, 0, SignatureWidth, SignatureHeight)
+                    Using borderPen As New Pen(Color.White, 1)
+                        g.DrawRectangle(borderPen, 0, 0, SignatureWidth, SignatureHeight)
+                    End Using
                     Dim pen As New Pen(Color.Black, 1)
 
                     ' draw drawing
@@ -138,6 +141,7 @@ Public Class SignName
                             g.DrawRectangle(pen, Single.Parse(xy(0)), Single.Parse(xy(1)), Single.Parse(xy(2)), Single.Parse(xy(3)))
                         End If
                     Next
+                    pen.Dispose()
 
                 End Using
 
@@ -151,6 +155,7 @@ Public Class SignName
                     Dim dwBytesRequired As UInteger = GdipEmfToWmfBits(henhmetafile, 0, Nothing, MM_ANISOTROPIC, EmfToWmfBitsFlags.EmfToWmfBitsFlagsDefault)
                     ReDim wmfBuffer(dwBytesRequired - 1)
                     GdipEmfToWmfBits(henhmetafile, dwBytesRequired, wmfBuffer, MM_ANISOTROPIC, EmfToWmfBitsFlags.EmfToWmfBitsFlagsDefault)
+                    DeleteEnhMetaFile(henhmetafile)
                 Catch ex As EntryPointNotFoundException
                     ' libgdiplus has no EMF to WMF conversion: the same picture is written as WMF
                     ' from the coordinates.
@@ -175,6 +180,9 @@ Public Class SignName
 
                 If metafile IsNot Nothing Then
                     metafile.Dispose()
+                End If
+                If bmp IsNot Nothing Then
+                    bmp.Dispose()
                 End If
                 If wmfStream IsNot Nothing Then
                     wmfStream.Close()
@@ -257,6 +265,11 @@ Public Class SignName
     <DllImportAttribute("gdiplus.dll", EntryPoint:="GdipEmfToWmfBits")> _
     Private Shared Function GdipEmfToWmfBits(_hEmf As IntPtr, _bufferSize As UInt32, _buffer As Byte(), _
          _mappingMode As Integer, _flags As EmfToWmfBitsFlags) As UInt32
+
+    End Function
+
+    <DllImportAttribute("gdi32.dll", EntryPoint:="DeleteEnhMetaFile")> _
+    Private Shared Function DeleteEnhMetaFile(_hEmf As IntPtr) As Boolean
 
     End Function
 
