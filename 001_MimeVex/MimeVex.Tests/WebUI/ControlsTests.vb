@@ -181,6 +181,15 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub SmartPhotoAlbumAnswersNotFoundForAnUnknownPhotoAndSizesEachThumb()
+        Assert.Equal(404, _site.Request("Album.aspx", "A1ShowPhoto=true&A1PhotoID=3").Status)
+        Dim data As New Xml.XmlDocument
+        data.LoadXml(_site.Get("Album.aspx", "A1Iframe=true&A1data=true"))
+        Assert.Equal("4", data.SelectSingleNode("//slide[1]/images/image[1]/@size").Value)
+        Assert.Equal("4", data.SelectSingleNode("//slide[1]/images/image[2]/@size").Value)
+    End Sub
+
+    <Fact>
     Public Sub UploadDialogButtonOpensTheDialogWithItsSettingsInSession()
         Dim html As String = _site.Get("Upload.aspx")
         Assert.Contains("<input type=""button"" value=""Browse..."" onClick=""var host = window.open('UploadDialog.aspx?Id=File1'", html)

@@ -49,7 +49,14 @@ Public Class SmartPhotoAlbum
             Dim photoID As Integer = Integer.Parse(Me.Context.Request(Me.UniqueMark + "PhotoID"))
 
             'Get the photo from the data source
-            Dim dr As DataRow = Me.DataSource.Select("ID=" + photoID.ToString())(0)
+            Dim found As DataRow() = Me.DataSource.Select("ID=" + photoID.ToString())
+            If found.Length = 0 Then
+                Me.Context.Response.Clear()
+                Me.Context.Response.StatusCode = 404
+                Me.Context.Response.End()
+                Return
+            End If
+            Dim dr As DataRow = found(0)
 
             'write the photo out to the browser with proper header information
             Me.Context.Response.ContentType = dr("type").ToString()
@@ -295,7 +302,7 @@ Public Class SmartPhotoAlbum
         Dim h_attr As XmlAttribute = doc.CreateAttribute("height")
         h_attr.Value = dr("height").ToString()
         bigimage.InnerText = Me.basePath + "ShowPhoto=true&" + Me.UniqueMark + "PhotoID=" + dr("id").ToString()
-        bigimage.Attributes.Append(size)
+        bigimage.Attributes.Append(DirectCast(size.Clone(), XmlAttribute))
         bigimage.Attributes.Append(w_attr)
         bigimage.Attributes.Append(h_attr)
         images.AppendChild(thumb)
