@@ -14,20 +14,21 @@ Public Class SmartPhotoAlbumDesigner
     End Sub
 
     Public Overrides Function GetDesignTimeHtml() As String
-        Dim imgPath As String = System.Environment.SystemDirectory & "\splash.gif"
+        Dim imgPath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "splash.gif")
         Dim width As String = ""
         Dim height As String = ""
 
         Dim executingAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
 
         ' The picture is pulled from the embedded resource only when the file is absent; later
-        ' calls reuse the copy in the system directory.
+        ' calls reuse the copy in the temp directory.
         If Not System.IO.File.Exists(imgPath) Then
-            Dim stream As System.IO.Stream = Me.GetType().Assembly.GetManifestResourceStream("MimeVex.Web.UI.Resource.SmartPhotoAlbum." & _
+            Using stream As System.IO.Stream = Me.GetType().Assembly.GetManifestResourceStream("MimeVex.Web.UI.Resource.SmartPhotoAlbum." & _
             "splash.gif")
-            Dim img As System.Drawing.Bitmap = New System.Drawing.Bitmap(stream)
-            img.Save(imgPath, System.Drawing.Imaging.ImageFormat.Gif)
-            img.Dispose()
+                Using img As System.Drawing.Bitmap = New System.Drawing.Bitmap(stream)
+                    img.Save(imgPath, System.Drawing.Imaging.ImageFormat.Gif)
+                End Using
+            End Using
         End If
 
 
