@@ -5,6 +5,8 @@ Namespace Web.UI.XGrid.Components.Model
     Public Class ComponentModelRegistry
         Inherits SerializerRegistry
 
+        Private Shared ReadOnly registrantsLock As New Object()
+
         Friend Sub New()
             MyBase.New()
         End Sub
@@ -33,14 +35,17 @@ Namespace Web.UI.XGrid.Components.Model
         Public Shared Shadows ReadOnly Property Registrants() As SerializerRegistry
 
             Get
-                If instance Is Nothing Then
-                    instance = New ComponentModelRegistry()
-                    ' Runs after the assignment, so instance is already set while the classes are
-                    ' being registered.
-                    instance.RegisterClasses()
-                End If
+                SyncLock registrantsLock
+                    If instance Is Nothing Then
+                        Dim registry As New ComponentModelRegistry()
+                        ' Runs before the assignment, so instance is set only once the classes are
+                        ' registered.
+                        registry.RegisterClasses()
+                        instance = registry
+                    End If
 
-                Return instance
+                    Return instance
+                End SyncLock
             End Get
         End Property
     End Class
