@@ -22,12 +22,13 @@ Namespace Web.UI.XGrid.Components.Model
 #End Region
         ''' <summary>
         ''' Only a DataSet or DataTable fills the lists; any other source leaves FieldNames empty.
-        ''' Keys is not cleared here.
+        ''' Both lists are cleared first.
         ''' </summary>
         Friend Sub DataBind(ByVal ds As DataSource)
             Dim FieldNames As IList = Me.FieldNames
             Dim Keys As IList = Me.Keys
             FieldNames.Clear()
+            Keys.Clear()
             Dim dataSource As Object = ds.Source
             If TypeOf (dataSource) Is DataSet Then
                 Dim tempDS As DataSet = CType(dataSource, DataSet)
