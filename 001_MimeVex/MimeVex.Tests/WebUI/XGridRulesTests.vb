@@ -42,4 +42,15 @@ Public Class XGridRulesTests
         Assert.False(g.Columns(1).SortEnabled)
         Assert.Null(g.Columns(1).Editor)
     End Sub
+
+    <Fact>
+    Public Sub ColumnNameWithASpaceBinds()
+        Dim t As New System.Data.DataTable()
+        t.Columns.Add("First Name")
+        t.Rows.Add("Ann")
+        Dim ds As DataSource = New MarkupGrid("<ntb:columns/>").DataSources.PrimaryData
+        ds.Source = t
+        ds.DataBind()
+        Assert.Equal(1, ds.Rows.Count)
+    End Sub
 End Class

@@ -211,9 +211,9 @@ Namespace Web.UI.XGrid.Components.Model
 					If TypeOf (e.Current) Is ICustomTypeDescriptor Then
 						instance = CType(e.Current, ICustomTypeDescriptor)
 						For Each prop As PropertyDescriptor In instance.GetProperties()
-							writer.WriteFullBeginTag(prop.DisplayName)
+							writer.WriteFullBeginTag(XmlConvert.EncodeLocalName(prop.DisplayName))
 							writer.Write(XmlEncode((prop.GetValue(instance).ToString)))
-							writer.WriteEndTag(prop.DisplayName)
+							writer.WriteEndTag(XmlConvert.EncodeLocalName(prop.DisplayName))
 						Next
 
 					ElseIf TypeOf (e.Current) Is DictionaryEntry Then
