@@ -166,12 +166,12 @@ Namespace Web.UI.XGrid.Foundation
             Return ToString(list)
         End Function
         ''' <summary>
-        ''' A single empty item is written as "|" so it never becomes the empty string. Items must
+        ''' A single empty item is written as "", which FromString reads back as one empty item. Items must
         ''' not contain "|", because nothing is escaped and reading back would split them.
         ''' </summary>
         Public Shared Overloads Function ToString(ByVal al As ArrayList) As String
             If al.Count = 1 AndAlso CType(al(0), String) = "" Then
-                Return "|"
+                Return ""
             Else
                 ' Any item that is not a String throws InvalidCastException here.
                 Dim ars() As String = CType(al.ToArray(GetType(String)), String())
