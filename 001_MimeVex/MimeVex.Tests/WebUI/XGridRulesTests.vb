@@ -53,4 +53,11 @@ Public Class XGridRulesTests
         ds.DataBind()
         Assert.Equal(1, ds.Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub ColumnAddedToMarkupColumnsIsAppended()
+        Dim g As New MarkupGrid("<ntb:columns><ntb:textcolumn xdatafld='Id'/></ntb:columns>")
+        g.Columns.Add(New TextColumn())
+        Assert.Equal(2, g.Columns.Count)
+    End Sub
 End Class

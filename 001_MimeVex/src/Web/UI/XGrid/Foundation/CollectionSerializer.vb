@@ -119,8 +119,10 @@ Public MustInherit Class CollectionSerializer
 	''' </summary>
 	''' <filterpriority>1</filterpriority>
 	Public Sub Clear() Implements System.Collections.IList.Clear
-		' XmlNode.RemoveAll removes this node's attributes as well as its children.
-		XmlNode.RemoveAll()
+		' Only the child nodes are removed; this node's attributes are kept.
+		Do While XmlNode.HasChildNodes
+			XmlNode.RemoveChild(XmlNode.FirstChild)
+		Loop
 		objectList.Clear()
 	End Sub
 
@@ -222,6 +224,8 @@ Public MustInherit Class CollectionSerializer
 		childSerializer.XmlNode = XmlNode.InsertBefore(XmlNode.OwnerDocument.ImportNode(childSerializer.XmlNode, True), _xmlNode.ChildNodes(index))
 
 		objectList.Insert(index, value)
+
+		reattachChildren()
 	End Sub
 
 	''' <summary>
@@ -233,6 +237,7 @@ Public MustInherit Class CollectionSerializer
 		Dim nodeList As XmlNodeList = XmlNode.ChildNodes
 
 		For Each child As Object In objectList
+			If Not child Is Nothing Then
 			Dim currentChild As Serializer = CType(child, Serializer)
 
 			Dim currentNode As XmlNode = currentChild.XmlNode
@@ -246,6 +251,7 @@ Public MustInherit Class CollectionSerializer
 				ndx += 1
 			Next
 			currentChild.reattachChildren()
+			End If
 		Next
 	End Sub
 
@@ -266,7 +272,7 @@ Public MustInherit Class CollectionSerializer
 	''' <param name="index">The zero-based index of the element to remove.</param><exception cref="T:System.NotSupportedException">The System.Collections.ArrayList is read-only.-or- The System.Collections.ArrayList has a fixed size.</exception><exception cref="T:System.ArgumentOutOfRangeException">index is less than zero.-or-index is equal to or greater than System.Collections.ArrayList.Count.</exception><filterpriority>1</filterpriority>
 	Public Sub RemoveAt(ByVal index As Integer) Implements System.Collections.IList.RemoveAt
 		' The XML node is removed before the slot, so positions and slots shift together.
-		Dim childSerializer As Serializer = CType(objectList.Item(index), Serializer)
+		Dim childSerializer As Serializer = CType(getItem(index), Serializer)
 		childSerializer.XmlNode.ParentNode.RemoveChild(childSerializer.XmlNode)
 
 		objectList.RemoveAt(index)
@@ -279,7 +285,9 @@ Public MustInherit Class CollectionSerializer
 		objectList.Item(index) = value
 
 		Dim childSerializer As Serializer = CType(value, Serializer)
-		childSerializer.XmlNode = XmlNode.OwnerDocument.ImportNode(childSerializer.XmlNode, True)
+		Dim newNode As XmlNode = XmlNode.OwnerDocument.ImportNode(childSerializer.XmlNode, True)
+		XmlNode.ReplaceChild(newNode, XmlNode.ChildNodes(index))
+		childSerializer.XmlNode = newNode
 	End Sub
 
 	''' <summary>
