@@ -146,12 +146,19 @@ Namespace Web.UI.XGrid.Foundation
             AbstractName = RemoveTagPrefix(AbstractName)
             Dim position As Integer
             Dim idField As String
-            For Each child As System.Xml.XmlNode In XmlNode.ChildNodes
+            Dim children As New ArrayList()
+            For Each node As System.Xml.XmlNode In XmlNode.ChildNodes
+                children.Add(node)
+            Next
+            For Each child As System.Xml.XmlNode In children
                 position = child.Name.IndexOf(AbstractName)
                 If position + AbstractName.Length = child.Name.Length Then
                     idField = Factory.Registry(child.Name).IdField
                     If idField Is Nothing Then
                         DeleteSerializer(child.Name)
+                    ElseIf child.Attributes.GetNamedItem(idField) Is Nothing Then
+                        objectHash.Remove(child.Name)
+                        XmlNode.RemoveChild(child)
                     Else
                         DeleteSerializer(child.Name, child.Attributes.GetNamedItem(idField).Value, idField)
                     End If
@@ -186,7 +193,7 @@ Namespace Web.UI.XGrid.Foundation
         Public Overridable Sub DeserializeFromXml(ByVal xml As String)
             Dim doc As System.Xml.XmlDocument
             Dim parent As System.Xml.XmlNode
-            If _xmlNode IsNot Nothing Then
+            If _xmlNode IsNot Nothing AndAlso _xmlNode.ParentNode IsNot Nothing Then
                 doc = New System.Xml.XmlDocument()
                 ' With no resolver, the parser fetches nothing the text refers to outside itself.
                 doc.XmlResolver = Nothing
@@ -196,12 +203,14 @@ Namespace Web.UI.XGrid.Foundation
                 ' FirstChild is taken as the root, so the text must begin with the root element.
                 XmlNode = parent.OwnerDocument.ImportNode(doc.FirstChild, True)
                 parent.AppendChild(XmlNode)
+                objectHash.Clear()
                 Return
             End If
             Dim newDoc As New System.Xml.XmlDocument()
             newDoc.XmlResolver = Nothing
             newDoc.LoadXml(xml)
             XmlNode = newDoc.FirstChild
+            objectHash.Clear()
         End Sub
 
         Protected Function GetAbstractSerializerChild(ByVal AbstractName As String) As Serializer
