@@ -83,6 +83,13 @@ Namespace Web.UI.XGrid
             Me.AutoInitializeClientGrid = True
 
             Me.AutoKeyEnabled = True
+        End Sub
+
+        ''' <summary>
+        ''' The request kind is read at Init, once the control has its ID and parent.
+        ''' </summary>
+        Protected Overrides Sub OnInit(ByVal e As System.EventArgs)
+            MyBase.OnInit(e)
 
             If Not HttpContext.Current Is Nothing Then
                 Dim sRequestType As String = HttpContext.Current.Request("RequestType")
@@ -378,7 +385,7 @@ Namespace Web.UI.XGrid
                 ' Use the control's unique ID as the grid ID.
                 If MyBase.UniqueID IsNot Nothing Then
                     ' The grid's id is the control's UniqueID, which is the value the client sends
-                    ' back as GridId and the constructor and OnLoad compare against.
+                    ' back as GridId and OnInit and OnLoad compare against.
                     ajaxGrid.Id = MyBase.UniqueID
                 End If
 
@@ -972,7 +979,7 @@ Namespace Web.UI.XGrid
         ''' </summary>
         Public Property RequestType() As Components.Grid.GridRequestType
             Get
-                ' Set only by the constructor; remains None when the request is not aimed at this
+                ' Set only by OnInit; remains None when the request is not aimed at this
                 ' grid.
                 Return _requestType
             End Get
