@@ -120,7 +120,7 @@ Namespace Web.UI
 		
 		Public ReadOnly Property IsSynchronized() As Boolean Implements System.Collections.ICollection.IsSynchronized
 			Get
-				Return True
+				Return Me._formats.IsSynchronized
 			End Get
 		End Property
 		
