@@ -6,12 +6,15 @@ Namespace Web.UI.pinToolbar
 Public Class TextBox
   Inherits ToolbarObject
 
+    Private Shared ReadOnly s_rnd As New Random
+
     ''' <summary>
     ''' The Id is "txt" followed by a non-negative random number, such as "txt12345".
     ''' </summary>
     Public Sub New()
-        Dim rnd As New Random
-        Me.Id = "txt" & rnd.Next
+        SyncLock s_rnd
+            Me.Id = "txt" & s_rnd.Next
+        End SyncLock
     End Sub
 
     ''' <summary>
