@@ -74,10 +74,11 @@ Namespace Web.UI.pinToolbar
       End Get
       Set(ByVal Value As String)
         If Not (Value = "") Then
-          If Char.IsDigit(Value.Chars(0)) Then
+          Value = Trim(Value)
+          If Value <> "" AndAlso Char.IsDigit(Value.Chars(0)) Then
             MsgBox("ID must not start with a digit !", MsgBoxStyle.Critical)
           Else
-            m_sId = Trim(Value)
+            m_sId = Value
           End If
         End If
       End Set
