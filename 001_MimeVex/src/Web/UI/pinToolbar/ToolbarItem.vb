@@ -134,11 +134,14 @@ Public Class MenuButton
 
 
 
+        Private Shared ReadOnly s_objRandom As New Random
+
         Public Sub New()
-            Dim objRandom As New Random
-            ' Every new instance gets "mnu" plus a non-negative integer from a fresh Random, e.g.
+            ' Every new instance gets "mnu" plus a non-negative integer from a shared Random, e.g.
             ' "mnu1804289383".
-            Id = "mnu" & CStr(objRandom.Next)
+            SyncLock s_objRandom
+                Id = "mnu" & CStr(s_objRandom.Next)
+            End SyncLock
         End Sub
     End Class
 
