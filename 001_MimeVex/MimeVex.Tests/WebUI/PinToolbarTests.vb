@@ -43,4 +43,14 @@ Public Class PinToolbarTests
         fields("__EVENTARGUMENT") = "find"
         Assert.Equal("TextEntered:find=abc;", Log(_host.PostBack("pinToolbar.aspx", html, fields)))
     End Sub
+
+    <Fact>
+    Public Sub PostedTextKeepsItsColon()
+        Dim html As String = _host.Get("pinToolbar.aspx")
+        Dim fields As New NameValueCollection
+        fields("__EVENTTARGET") = "pt"
+        fields("__EVENTARGUMENT") = "find"
+        fields("__pt_status") = "find:10:30;"
+        Assert.Equal("TextEntered:find=10:30;", Log(_host.PostBack("pinToolbar.aspx", html, fields)))
+    End Sub
 End Class

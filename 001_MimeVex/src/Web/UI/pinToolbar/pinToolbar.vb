@@ -218,13 +218,15 @@ Namespace Web.UI.pinToolbar
                 For iCount = 0 To sItems.Length - 1
                     If sItems(iCount) <> "" Then
                         Dim pch2 As Char() = New Char() {":"}
-                        Dim sEntry As String() = sItems(iCount).Split(pch2)
+                        Dim sEntry As String() = sItems(iCount).Split(pch2, 2)
+                        If sEntry.Length < 2 Then Continue For
                         Dim sId As String = Trim(sEntry(0))
                         Dim sValue As String = Trim(sEntry(1))
 
                         ' Type checks are exact, so only the listed classes themselves are
                         ' restored; subclasses are not matched.
                         Dim item As ToolbarObject = Me.GetObjectById(sId)
+                        If item Is Nothing Then Continue For
                         If item.GetType Is GetType(CheckButton) Then
                             ' The client sends "1" for a selected check button; any other value
                             ' clears it.
@@ -375,10 +377,10 @@ Namespace Web.UI.pinToolbar
                         temp = New String(4) {sOut, "__objToolbars_", Me.ClientID(), " = objToolbars;", vbCrLf}
                         sOut = String.Concat(temp)
 
-                        ' BackColor.Name is eight hex digits for colors built from ARGB values.
+                        ' BackColor.ToArgb gives eight hex digits for any color.
                         ' Right keeps the RGB part, e.g. "ff336699" gives "#336699".
                         If Not BackColor.Equals(Color.Empty) Then
-                            temp = New String(4) {sOut, "objToolbars.backcolor='#", Right(BackColor.Name, 6), "';", vbCrLf}
+                            temp = New String(4) {sOut, "objToolbars.backcolor='#", Right(BackColor.ToArgb().ToString("x8"), 6), "';", vbCrLf}
                             sOut = String.Concat(temp)
                         End If
 
@@ -526,7 +528,7 @@ Namespace Web.UI.pinToolbar
 
                                         ' MaxLength 100 is treated as the default and is not
                                         ' written to the client.
-                                        If oTextBox.MaxLength <> 100 Or oTextBox.TextMode = TextBox.enTextMode.SingleLine Then
+                                        If oTextBox.MaxLength <> 100 Or oTextBox.TextMode = TextBox.enTextMode.Password Then
                                             temp = New String(10) {sOut, "var temp = objToolbars.createInput(""", oTextBox.Width, """,""", JsString(oTextBox.Text), """,""", action, """,""", oTextBox.Id, """);", vbCrLf}
                                             sOut = String.Concat(temp)
                                             If oTextBox.MaxLength <> 100 Then
@@ -652,6 +654,7 @@ Namespace Web.UI.pinToolbar
         ''' share ButtonClick; MenuButton and DropDownList share ItemChanged.
         ''' </summary>
         Public Sub RaisePostDataChangedEvent() Implements System.Web.UI.IPostBackDataHandler.RaisePostDataChangedEvent
+            If Page.Request("__EVENTTARGET") <> Me.ClientID Then Exit Sub
             Dim sTarget As String = Page.Request("__EVENTARGUMENT")
 
             For Each tb As Toolbar In Me.Items
