@@ -33,7 +33,9 @@ Public Class SLPropertyUITypeEditor
             MyEditorService.DropDownControl(pPicker)
 
             ' Return the value in the format appropriate for the data field.
-            Return MyBase.EditValue(context, provider, pPicker.PropertyPath)
+            Dim pickedPath As Object = pPicker.PropertyPath
+            pPicker.Dispose()
+            Return MyBase.EditValue(context, provider, pickedPath)
         End If
 
         Return MyBase.EditValue(context, provider, value)
