@@ -28,6 +28,7 @@ Namespace Win.UI.SizeLib
         ''' Stays (0,0) until assigned; ResizeControls does nothing while either dimension is 0.
         ''' </summary>
         Protected PMainContainerStartSize As New Size(0, 0)
+        Private ScaledImages As New HashSet(Of Image)
         Private XScale As Double = 1
         Private YScale As Double = 1
 #End Region
@@ -806,8 +807,13 @@ Namespace Win.UI.SizeLib
 
                             ' Each resize draws a new bitmap from the stored original and assigns
                             ' it to the control.
+                            Dim oldImage As Image = TryCast(MySLControl.ImageProperty.GetValue(MySLControl.Control), Image)
                             MySLControl.ImageProperty.SetValue(MySLControl.Control, newImage)
                             g.Dispose()
+                            If oldImage IsNot Nothing AndAlso ScaledImages.Remove(oldImage) Then
+                                oldImage.Dispose()
+                            End If
+                            ScaledImages.Add(newImage)
                         End If
                     End If
 
