@@ -76,8 +76,9 @@ Public Class Utils
     Public Shared Function sendBase64File(ByVal name As String, ByVal proto As ISMTPTransport, ByVal deleg As Object, ByRef out_param As Long, ByVal param As Long) As Long
         Dim l As Long
         Try
-            Dim stream As Stream = New FileStream(name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-            l = sendBase64Stream(stream, proto, deleg, out_param, param)
+            Using stream As Stream = New FileStream(name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                l = sendBase64Stream(stream, proto, deleg, out_param, param)
+            End Using
         Catch ex As Exception
             Throw New SMTPInnerException("Error sending base64 file: " & name & vbNewLine & ex.ToString(), ex)
         End Try
@@ -148,8 +149,9 @@ Public Class Utils
     Public Shared Function sendQpFile(ByVal name As String, ByVal proto As ISMTPTransport, ByVal deleg As Object, ByRef out_param As Long, ByVal param As Long) As Long
         Dim l As Long
         Try
-            Dim stream As Stream = New FileStream(name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-            l = sendQpStream(stream, proto, deleg, out_param, param)
+            Using stream As Stream = New FileStream(name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                l = sendQpStream(stream, proto, deleg, out_param, param)
+            End Using
         Catch ex As Exception
             Throw New SMTPInnerException("Error sending quoted-printable file: " & name & vbNewLine & ex.ToString(), ex)
         End Try
