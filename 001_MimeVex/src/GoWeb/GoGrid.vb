@@ -172,7 +172,9 @@ Namespace GoWeb
                     Case GoViewGridStyle.Dot
                         For i As Integer = i0 To i1
                             For j As Integer = j0 To j1
-                                g.FillRectangle(New SolidBrush(myLineColor), o.X + i * cw, o.Y + j * ch, Math.Max(1, myLineWidth), Math.Max(1, myLineWidth))
+                                Using b As New SolidBrush(myLineColor)
+                                    g.FillRectangle(b, o.X + i * cw, o.Y + j * ch, Math.Max(1, myLineWidth), Math.Max(1, myLineWidth))
+                                End Using
                             Next
                         Next
                     Case GoViewGridStyle.Cross

@@ -307,11 +307,12 @@ Namespace GoWeb
                     myMeasureBitmap = New Bitmap(1, 1)
                     myMeasureGraphics = Graphics.FromImage(myMeasureBitmap)
                 End If
-                Dim sf As StringFormat = MakeFormat()
-                Dim w As Integer = If(myWrapping, CInt(Math.Max(1, myWrappingWidth)), 100000)
-                Dim sz As SizeF = myMeasureGraphics.MeasureString(s, Font, w, sf)
-                Dim h As Single = Math.Max(sz.Height, Font.GetHeight())
-                Return New SizeF(CSng(Math.Ceiling(sz.Width + 2)), CSng(Math.Ceiling(h)))
+                Using sf As StringFormat = MakeFormat()
+                    Dim w As Integer = If(myWrapping, CInt(Math.Max(1, myWrappingWidth)), 100000)
+                    Dim sz As SizeF = myMeasureGraphics.MeasureString(s, Font, w, sf)
+                    Dim h As Single = Math.Max(sz.Height, Font.GetHeight())
+                    Return New SizeF(CSng(Math.Ceiling(sz.Width + 2)), CSng(Math.Ceiling(h)))
+                End Using
             End SyncLock
         End Function
 
@@ -353,12 +354,14 @@ Namespace GoWeb
             End If
             Dim s As String = myText
             If Not myMultiline Then s = s.Replace(ControlChars.Cr, " "c).Replace(ControlChars.Lf, " "c)
-            If Shadowed Then
-                Dim off As SizeF = GetShadowOffset(view)
-                g.DrawString(s, Font, GetShadowBrush(view), New RectangleF(r.X + off.Width, r.Y + off.Height, r.Width, r.Height), MakeFormat())
-            End If
-            Using b As New SolidBrush(myTextColor)
-                g.DrawString(s, Font, b, r, MakeFormat())
+            Using sf As StringFormat = MakeFormat()
+                If Shadowed Then
+                    Dim off As SizeF = GetShadowOffset(view)
+                    g.DrawString(s, Font, GetShadowBrush(view), New RectangleF(r.X + off.Width, r.Y + off.Height, r.Width, r.Height), sf)
+                End If
+                Using b As New SolidBrush(myTextColor)
+                    g.DrawString(s, Font, b, r, sf)
+                End Using
             End Using
         End Sub
 
