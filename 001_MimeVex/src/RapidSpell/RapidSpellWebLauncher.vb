@@ -434,6 +434,7 @@ Namespace RapidSpell
 				speller.SetUserDictionary(UserDictionaryFile)
 			End If
 			speller.AllowMixedCase = AllowMixedCase
+			speller.SetIgnoreCapitalizedWords(IgnoreCapitalizedWords)
 			speller.CheckCompoundWords = CheckCompoundWords
 			speller.IgnoreURLsAndEmailAddresses = IgnoreURLsAndEmailAddresses
 			speller.LanguageParser = LanguageParser
