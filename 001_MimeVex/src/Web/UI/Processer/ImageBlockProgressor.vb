@@ -147,9 +147,9 @@ Namespace Web.UI.Processer
 
         Private Sub loadScript()
             Try
-                ' The resource base name uses the runtime type's namespace, so a subclass in
-                ' another namespace looks for another resource set, but always in this assembly.
-                Dim objResourceManager As ResourceManager = New ResourceManager(Me.GetType().Namespace + "." + ImageBlockProgressor.RESOURCE_NAME, System.Reflection.Assembly.GetExecutingAssembly())
+                ' The resource base name uses this class's namespace, so a subclass in another
+                ' namespace uses the same resource set, in this assembly.
+                Dim objResourceManager As ResourceManager = New ResourceManager(GetType(ImageBlockProgressor).Namespace + "." + ImageBlockProgressor.RESOURCE_NAME, System.Reflection.Assembly.GetExecutingAssembly())
                 script_wp_create_designer = objResourceManager.GetString(KEY_WP_CREATE_DESIGNER)
                 script_wp_block_designer = objResourceManager.GetString(KEY_WP_BLOCK_DESIGNER)
                 script_wp_create = objResourceManager.GetString(KEY_WP_CREATE)

@@ -97,10 +97,10 @@ Namespace Web.UI.Processer
 		End Sub
 		Private Sub loadScript()
 			Try
-				' The resource base name comes from the runtime type's namespace, so a subclass
-				' declared in another namespace looks for a different resource. If the lookup
-				' throws, script_alt_image stays Nothing and the message is appended to initError.
-				Me.script_alt_image = New System.Resources.ResourceManager(Me.GetType.Namespace & "." & RESOURCE_NAME, System.Reflection.Assembly.GetExecutingAssembly).GetString(KEY_SCRIPT_ALT_IMAGE)
+				' The resource base name comes from this class's namespace, so a subclass declared
+				' in another namespace uses the same resource. If the lookup throws,
+				' script_alt_image stays Nothing and the message is appended to initError.
+				Me.script_alt_image = New System.Resources.ResourceManager(GetType(Progressor).Namespace & "." & RESOURCE_NAME, System.Reflection.Assembly.GetExecutingAssembly).GetString(KEY_SCRIPT_ALT_IMAGE)
 			Catch ex As Exception
 				Me.initError &= ex.Message
 			End Try

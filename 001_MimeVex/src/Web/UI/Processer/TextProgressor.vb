@@ -213,7 +213,7 @@ Namespace Web.UI.Processer
         ''' </summary>
         Private Sub loadScript()
             Try
-                Dim rm As ResourceManager = New ResourceManager(Me.GetType.Namespace + "." + RESOURCE_NAME, Reflection.Assembly.GetExecutingAssembly)
+                Dim rm As ResourceManager = New ResourceManager(GetType(TextProgressor).Namespace + "." + RESOURCE_NAME, Reflection.Assembly.GetExecutingAssembly)
                 script_wp_create_designer = rm.GetString(KEY_WP_CREATE_DESIGNER)
                 script_wp_create = rm.GetString(KEY_WP_CREATE)
                 script_wp_create_ns4 = rm.GetString(KEY_WP_CREATE_NS4)
