@@ -263,7 +263,7 @@ Namespace Web.UI
          ' Exactly one of two script sets is chosen. An agent with neither "MSIE" nor "Gecko" gets
          ' no mask script and relies on server validation. Render makes the same test, so the two
          ' must stay in step.
-         Dim userAgent As String = HttpContext.Current.Request.ServerVariables.Get("HTTP_USER_AGENT")
+         Dim userAgent As String = If(HttpContext.Current.Request.ServerVariables.Get("HTTP_USER_AGENT"), "")
          If userAgent.IndexOf("MSIE") >= 0 Then 'its IE browser
             ' ResolveUrl turns a "~/" path into one relative to the application root.
             ResourceHelper.RegisterScriptBlock(GetType(MaskedTextBox), Page, "MaskedTextBox", "SupportedIE", UseExternalResource, Page.ResolveUrl(ExternalResourcePath))
@@ -355,7 +355,7 @@ Namespace Web.UI
          ' exist.
          m_span.RenderControl(output)
 
-         Dim userAgent As String = HttpContext.Current.Request.ServerVariables.Get("HTTP_USER_AGENT")
+         Dim userAgent As String = If(HttpContext.Current.Request.ServerVariables.Get("HTTP_USER_AGENT"), "")
          ' This browser test must match the one in OnPreRender, or the attributes would call
          ' functions that were never written.
          If userAgent.IndexOf("MSIE") >= 0 Then 'its IE browser
