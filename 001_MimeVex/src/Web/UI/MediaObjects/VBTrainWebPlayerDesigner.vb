@@ -172,6 +172,7 @@ Namespace Web.UI.MediaObjects
             End With
 
             If (inputForm.ShowDialog() <> DialogResult.OK) Then
+                inputForm.Dispose()
                 Return
             End If
 
@@ -240,6 +241,7 @@ Namespace Web.UI.MediaObjects
                 UpdateProperty("Volume", chosenPlayer.Volume, .Volume)
 
             End With
+            inputForm.Dispose()
 
         End Sub
 
