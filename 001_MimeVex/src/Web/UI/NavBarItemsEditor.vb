@@ -54,6 +54,7 @@ Namespace Web.UI
 					If (editorForm.ShowDialog(owner) = DialogResult.OK) Then
 						changed = True
 					End If
+					editorForm.Dispose()
 				Finally
 					' This fires only after OK, pairing with OnComponentChanging so the designer
 					' saves the new items.

@@ -81,6 +81,7 @@ Namespace Web.UI
                     Dim tabsEditor As TabStripTabsEditorForm = New TabStripTabsEditorForm(selectedTabStrip)
 
                     Dim res As DialogResult = tabsEditor.ShowDialog(owner)
+                    tabsEditor.Dispose()
                     If res = DialogResult.OK Then
                         changed = True
                     End If

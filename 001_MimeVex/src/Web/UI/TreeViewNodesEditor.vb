@@ -46,6 +46,7 @@ Namespace Web.UI
                     If (dlg.ShowDialog(owner) = DialogResult.OK) Then
                         componentChanged = True
                     End If
+                    dlg.Dispose()
                 Finally
                     ' Raised only after OK, so a cancelled dialog reports no change.
                     If (componentChanged AndAlso (Not (componentChangeService) Is Nothing)) Then
