@@ -1103,7 +1103,7 @@ Namespace GoWeb
                 End While
                 If Not ok Then Return Nothing
             End If
-            Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic
+            Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic
             Dim m As Reflection.MethodInfo = t.GetMethod(name, flags, Nothing, New Type() {GetType(Object), GetType(EventArgs)}, Nothing)
             If m Is Nothing Then Return Nothing
             m.Invoke(target, New Object() {target, EventArgs.Empty})
