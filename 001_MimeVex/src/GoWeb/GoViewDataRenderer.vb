@@ -362,25 +362,25 @@ Namespace GoWeb
             ' object picked there. Each distinct other object found gets an empty-cursor entry
             ' ahead of this object's named entry. A probe that repeats an earlier result is not
             ' entered twice.
-            Dim obj1 As GoObject = Me.View.PickObject(True, True, obj.Center, False)
-            Dim obj2 As GoObject = Me.View.PickObject(True, True, New PointF(obj.Left + 1, obj.Top + 1), False)
-            Dim obj3 As GoObject = Me.View.PickObject(True, True, New PointF(obj.Left + obj.Width - 1, obj.Top + 1), False)
-            Dim obj4 As GoObject = Me.View.PickObject(True, True, New PointF(obj.Left + obj.Width - 1, obj.Top + obj.Height - 1), False)
-            Dim obj5 As GoObject = Me.View.PickObject(True, True, New PointF(obj.Left + 1, obj.Top + obj.Height - 1), False)
-            If (Not obj1 Is Nothing) AndAlso Not obj1 Is obj Then
-                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(obj1.Bounds), "")
+            Dim atCenter As GoObject = Me.View.PickObject(True, True, obj.Center, False)
+            Dim atTopLeft As GoObject = Me.View.PickObject(True, True, New PointF(obj.Left + 1, obj.Top + 1), False)
+            Dim atTopRight As GoObject = Me.View.PickObject(True, True, New PointF(obj.Left + obj.Width - 1, obj.Top + 1), False)
+            Dim atBottomRight As GoObject = Me.View.PickObject(True, True, New PointF(obj.Left + obj.Width - 1, obj.Top + obj.Height - 1), False)
+            Dim atBottomLeft As GoObject = Me.View.PickObject(True, True, New PointF(obj.Left + 1, obj.Top + obj.Height - 1), False)
+            If (Not atCenter Is Nothing) AndAlso Not atCenter Is obj Then
+                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(atCenter.Bounds), "")
             End If
-            If (Not obj2 Is Nothing) AndAlso Not obj2 Is obj AndAlso Not obj2 Is obj1 Then
-                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(obj2.Bounds), "")
+            If (Not atTopLeft Is Nothing) AndAlso Not atTopLeft Is obj AndAlso Not atTopLeft Is atCenter Then
+                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(atTopLeft.Bounds), "")
             End If
-            If (Not obj3 Is Nothing) AndAlso Not obj3 Is obj AndAlso Not obj3 Is obj2 AndAlso Not obj3 Is obj1 Then
-                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(obj3.Bounds), "")
+            If (Not atTopRight Is Nothing) AndAlso Not atTopRight Is obj AndAlso Not atTopRight Is atTopLeft AndAlso Not atTopRight Is atCenter Then
+                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(atTopRight.Bounds), "")
             End If
-            If (Not obj4 Is Nothing) AndAlso Not obj4 Is obj AndAlso Not obj4 Is obj3 AndAlso Not obj4 Is obj2 AndAlso Not obj4 Is obj1 Then
-                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(obj4.Bounds), "")
+            If (Not atBottomRight Is Nothing) AndAlso Not atBottomRight Is obj AndAlso Not atBottomRight Is atTopRight AndAlso Not atBottomRight Is atTopLeft AndAlso Not atBottomRight Is atCenter Then
+                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(atBottomRight.Bounds), "")
             End If
-            If (Not obj5 Is Nothing) AndAlso Not obj5 Is obj AndAlso Not obj5 Is obj4 AndAlso Not obj5 Is obj3 AndAlso Not obj5 Is obj2 AndAlso Not obj5 Is obj1 Then
-                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(obj5.Bounds), "")
+            If (Not atBottomLeft Is Nothing) AndAlso Not atBottomLeft Is obj AndAlso Not atBottomLeft Is atBottomRight AndAlso Not atBottomLeft Is atTopRight AndAlso Not atBottomLeft Is atTopLeft AndAlso Not atBottomLeft Is atCenter Then
+                Me.AddSearchArrayEntry(Me.View.ConvertDocToView(atBottomLeft.Bounds), "")
             End If
             ' The empty string means no cursor. It differs from Nothing, which returns early above
             ' and writes nothing.

@@ -927,32 +927,32 @@ Public Property ShowChangeAllItem() As Boolean
       ' Returns True when the text box holds at least one error. A new RapidSpellWeb is created on
       ' each call, and only the settings assigned below are given to its engine.
       Dim rs As New RapidSpellWeb
-      Dim boo As ICheckerEngine
+      Dim engine As ICheckerEngine
 
-      boo = rs.CheckerEngine
+      engine = rs.CheckerEngine
 
-      boo.IgnoreXML = IgnoreXML
-      boo.IgnoreWordsWithDigits = IgnoreWordsWithDigits
+      engine.IgnoreXML = IgnoreXML
+      engine.IgnoreWordsWithDigits = IgnoreWordsWithDigits
 
       ' An empty or missing path leaves DictFilePath unassigned.
       If Not (Me.DictFile Is Nothing) AndAlso Me.DictFile <> "" Then
-         boo.DictFilePath = Me.DictFile
+         engine.DictFilePath = Me.DictFile
       End If
 
       ' An empty or missing path leaves the user dictionary unset.
       If Not (Me.UserDictionaryFile Is Nothing) AndAlso UserDictionaryFile <> "" Then
-         boo.SetUserDictionary(Me.UserDictionaryFile)
+         engine.SetUserDictionary(Me.UserDictionaryFile)
       End If
 
-      boo.AllowMixedCase = Me.AllowMixedCase
-      boo.SetIgnoreCapitalizedWords(Me.IgnoreCapitalizedWords)
-      boo.CheckCompoundWords = Me.CheckCompoundWords
-      boo.IgnoreURLsAndEmailAddresses = Me.IgnoreURLsAndEmailAddresses
-      boo.LanguageParser = Me.LanguageParser
-      boo.LookIntoHyphenatedText = Me.LookIntoHyphenatedText
-      boo.SetSeparateHyphenWords(_separateHyphenWords)
-      boo.V2Parser = Me.V2Parser
-      boo.WarnDuplicates = Me.WarnDuplicates
+      engine.AllowMixedCase = Me.AllowMixedCase
+      engine.SetIgnoreCapitalizedWords(Me.IgnoreCapitalizedWords)
+      engine.CheckCompoundWords = Me.CheckCompoundWords
+      engine.IgnoreURLsAndEmailAddresses = Me.IgnoreURLsAndEmailAddresses
+      engine.LanguageParser = Me.LanguageParser
+      engine.LookIntoHyphenatedText = Me.LookIntoHyphenatedText
+      engine.SetSeparateHyphenWords(_separateHyphenWords)
+      engine.V2Parser = Me.V2Parser
+      engine.WarnDuplicates = Me.WarnDuplicates
 
       ' The lookup covers only the parent's naming container. If the ID is not found there, or the
       ' control found is not a TextBox, the result is False, meaning no errors, so validation
@@ -960,9 +960,9 @@ Public Property ShowChangeAllItem() As Boolean
       Dim txtC As Control = MyBase.Parent.FindControl(Me.TextComponentID)
 
       If Not (txtC Is Nothing) AndAlso TypeOf (txtC) Is TextBox Then
-         boo.Check(CType(txtC, TextBox).Text)
+         engine.Check(CType(txtC, TextBox).Text)
          ' A non-Nothing NextBadWord after Check means at least one word was flagged.
-         Return Not (boo.NextBadWord() Is Nothing)
+         Return Not (engine.NextBadWord() Is Nothing)
       Else
          Return False
       End If
