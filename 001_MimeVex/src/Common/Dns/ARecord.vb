@@ -31,13 +31,13 @@ Namespace  Common.Dns
             End Using
         End Sub
         Public Overrides Function ToByteArray() As Byte()
-            Dim b1() As Byte = MyBase.ToByteArray()
-            Dim b2() As Byte = New Byte((b1.Length + AddressLength) - 1) {}
-            Using bw As New BinaryWriter(New MemoryStream(b2))
-                bw.Write(b1)
+            Dim headerBytes() As Byte = MyBase.ToByteArray()
+            Dim messageBytes() As Byte = New Byte((headerBytes.Length + AddressLength) - 1) {}
+            Using bw As New BinaryWriter(New MemoryStream(messageBytes))
+                bw.Write(headerBytes)
                 bw.Write(m_address)
             End Using
-            Return b2
+            Return messageBytes
         End Function
         Public Overrides Function ToString() As String
             Dim sb As New StringBuilder

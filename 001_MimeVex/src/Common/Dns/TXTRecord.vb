@@ -60,19 +60,19 @@ Public Class TXTRecord
     Public Overrides Function ToByteArray() As Byte()
         ' Text must be set before calling. The parameterless constructor leaves it Nothing, which
         ' makes this line throw.
-        Dim ary1 As Byte() = MyBase.ToByteArray()
-        Dim ary2 As Byte() = Me._text.ToByteArray()
+        Dim headerBytes As Byte() = MyBase.ToByteArray()
+        Dim textBytes As Byte() = Me._text.ToByteArray()
 
         ' The array is sized to exactly the two parts, header first and then text. For example, 12
         ' header bytes and 42 text bytes give a 54-byte array (indexes 0 to 53), which the fixed
         ' MemoryStream fills completely.
-        Dim ary As Byte() = New Byte(ary1.Length + ary2.Length - 1) {}
-        Using writer As New BinaryWriter(New MemoryStream(ary))
-            writer.Write(ary1)
-            writer.Write(ary2)
+        Dim messageBytes As Byte() = New Byte(headerBytes.Length + textBytes.Length - 1) {}
+        Using writer As New BinaryWriter(New MemoryStream(messageBytes))
+            writer.Write(headerBytes)
+            writer.Write(textBytes)
         End Using
 
-        Return ary
+        Return messageBytes
     End Function
 
     ''' <summary>

@@ -350,14 +350,14 @@ Namespace Mail.Smtp
                 If Not response.StartsWith("250") Then
                     Throw New SMTPInnerException(response)
                 End If
-                Dim i2 As Integer = 0
-                Dim num As Integer = pmessage.Recipients.Count
-                While i2 < num
+                Dim replyCount As Integer = 0
+                Dim recipientCount As Integer = pmessage.Recipients.Count
+                While replyCount < recipientCount
                     Me.proto_.recv(response, 1500)
                     If Not response.StartsWith("250") AndAlso Not response.StartsWith("251") Then
                         Throw New SMTPInnerException(response)
                     End If
-                    i2 += 1
+                    replyCount += 1
                 End While
             End If
             response = Me.sendCommand("DATA" + ControlChars.CrLf)
