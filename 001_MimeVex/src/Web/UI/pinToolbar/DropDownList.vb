@@ -24,16 +24,13 @@ Namespace Web.UI.pinToolbar
         Private m_sWidth As String = ""
         Private m_sPopupWidth As String = ""
         Private m_sPopupHeight As String = ""
-        Private Shared ReadOnly s_objRandom As New Random
 
         ''' <summary>
         ''' Each list gets an Id of "cmb" followed by a random non-negative integer, for example
         ''' "cmb12345".
         ''' </summary>
         Public Sub New()
-            SyncLock s_objRandom
-                Me.Id = "cmb" & s_objRandom.Next
-            End SyncLock
+            Me.Id = RandomId("cmb")
         End Sub
         ''' <summary>
         ''' Returns the first item whose Selected flag is set. Returns Nothing when the list is

@@ -75,15 +75,12 @@ Namespace Web.UI.pinToolbar
 		Private m_sImage As String = ""
 		Private m_sTooltip As String = ""
 		Private m_bSelected As Boolean = False
-		Private Shared s_rnd As New Random()
 
 		''' <summary>
 		''' This runs after the base constructor, so the "li" id is replaced by one prefixed "lst".
 		''' </summary>
 		Sub New()
-			SyncLock s_rnd
-				Id = "lst" & s_rnd.Next()
-			End SyncLock
+			Id = ToolbarObject.RandomId("lst")
 		End Sub
 
         ''' <summary>

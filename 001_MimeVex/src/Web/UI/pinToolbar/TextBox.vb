@@ -6,15 +6,11 @@ Namespace Web.UI.pinToolbar
 Public Class TextBox
   Inherits ToolbarObject
 
-    Private Shared ReadOnly s_rnd As New Random
-
     ''' <summary>
     ''' The Id is "txt" followed by a non-negative random number, such as "txt12345".
     ''' </summary>
     Public Sub New()
-        SyncLock s_rnd
-            Me.Id = "txt" & s_rnd.Next
-        End SyncLock
+        Me.Id = RandomId("txt")
     End Sub
 
     ''' <summary>

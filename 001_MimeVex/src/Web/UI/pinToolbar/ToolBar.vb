@@ -9,12 +9,8 @@ Namespace Web.UI.pinToolbar
         Public Sub New()
             ' The Id is "btn" followed by a non-negative random integer, for example
             ' "btn1804289383".
-            SyncLock m_oRand
-                Me.Id = "btn" & m_oRand.Next
-            End SyncLock
+            Me.Id = RandomId("btn")
         End Sub
-
-        Private Shared m_oRand As New Random
 
         Private m_sText As String = ""
         <System.ComponentModel.Bindable(False), System.ComponentModel.Category("Appearance"), System.ComponentModel.Description("Defines button text"), System.ComponentModel.DefaultValue(""), System.Web.UI.PersistenceMode(System.Web.UI.PersistenceMode.Attribute)> _
@@ -69,12 +65,8 @@ Namespace Web.UI.pinToolbar
         Public Sub New()
             ' The base Button constructor runs first and sets a "btn" Id. This line replaces it,
             ' so check buttons always carry a "chk" prefix.
-            SyncLock m_oChkRand
-                Me.Id = "chk" & m_oChkRand.Next
-            End SyncLock
+            Me.Id = RandomId("chk")
         End Sub
-
-        Private Shared m_oChkRand As New Random
 
         Private m_sGroup As String = ""
         <System.ComponentModel.Bindable(False), System.ComponentModel.Category("Behavior"), System.ComponentModel.Description("Defines the group of the button."), System.ComponentModel.DefaultValue(""), System.Web.UI.PersistenceMode(System.Web.UI.PersistenceMode.Attribute)> _

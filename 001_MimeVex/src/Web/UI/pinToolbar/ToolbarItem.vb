@@ -134,14 +134,10 @@ Public Class MenuButton
 
 
 
-        Private Shared ReadOnly s_objRandom As New Random
-
         Public Sub New()
             ' Every new instance gets "mnu" plus a non-negative integer from a shared Random, e.g.
             ' "mnu1804289383".
-            SyncLock s_objRandom
-                Id = "mnu" & CStr(s_objRandom.Next)
-            End SyncLock
+            Id = RandomId("mnu")
         End Sub
     End Class
 

@@ -18,6 +18,17 @@ Namespace Web.UI.pinToolbar
     Private m_sId As String
     Private m_sTag As String
     Private m_sTooltip As String
+    Private Shared ReadOnly s_idRandom As New Random
+
+    ''' <summary>
+    ''' The prefix followed by a non-negative number from one generator shared by every toolbar
+    ''' item, so items made in the same instant still get distinct Ids.
+    ''' </summary>
+    Friend Shared Function RandomId(ByVal prefix As String) As String
+      SyncLock s_idRandom
+        Return prefix & s_idRandom.Next
+      End SyncLock
+    End Function
 
     Sub New()
       m_sId = ""

@@ -84,12 +84,9 @@ Namespace Web.UI.pinToolbar
         Private m_sImage2 As String = ""
         Private m_sTooltip2 As String = ""
         Private m_sColor As String = ""
-        Private Shared ReadOnly s_objRandom As New Random
 
         Public Sub New()
-            SyncLock s_objRandom
-                Me.Id = "col" & s_objRandom.Next
-            End SyncLock
+            Me.Id = RandomId("col")
         End Sub
 
         <Bindable(False), Category("Appearance"), DefaultValue(""), PersistenceMode(PersistenceMode.Attribute), Description("Url of the image of the colour list part.")> _
@@ -138,12 +135,9 @@ Namespace Web.UI.pinToolbar
         Private m_sPopupWidth As String = ""
         Private m_sPopupHeight As String = ""
         Private m_sValue As String = ""
-        Private Shared ReadOnly s_objRandom As New Random
 
         Public Sub New()
-            SyncLock s_objRandom
-                Me.Id = "pop" & s_objRandom.Next
-            End SyncLock
+            Me.Id = RandomId("pop")
         End Sub
 
         <Bindable(False), Category("Behavior"), DefaultValue(""), PersistenceMode(PersistenceMode.Attribute), Description("Url of the popup page.")> _
