@@ -170,13 +170,13 @@ Namespace GoWeb
                 p.DashStyle = myLineDashStyle
                 Select Case myStyle
                     Case GoViewGridStyle.Dot
-                        For i As Integer = i0 To i1
-                            For j As Integer = j0 To j1
-                                Using b As New SolidBrush(myLineColor)
+                        Using b As New SolidBrush(myLineColor)
+                            For i As Integer = i0 To i1
+                                For j As Integer = j0 To j1
                                     g.FillRectangle(b, o.X + i * cw, o.Y + j * ch, Math.Max(1, myLineWidth), Math.Max(1, myLineWidth))
-                                End Using
+                                Next
                             Next
-                        Next
+                        End Using
                     Case GoViewGridStyle.Cross
                         Dim cx As Single = Math.Min(4, cw / 4), cy As Single = Math.Min(4, ch / 4)
                         For i As Integer = i0 To i1

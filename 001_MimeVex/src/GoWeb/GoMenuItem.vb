@@ -25,12 +25,7 @@ Public Class MenuItem
         ' The handler is kept only as the target's type name (the declaring type for a shared
         ' method) and the method name joined by a dot.
         ' The delegate itself isn't stored. flagServerEvent marks this form.
-        Dim ownerType As Type
-        If target Is Nothing Then
-            ownerType = method.DeclaringType
-        Else
-            ownerType = target.GetType
-        End If
+        Dim ownerType As Type = If(target Is Nothing, method.DeclaringType, target.GetType)
         Me.Click = ownerType.Name & "." & method.Name
         myFlags = myFlags Or flagServerEvent
     End Sub
