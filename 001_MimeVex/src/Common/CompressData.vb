@@ -58,16 +58,12 @@ Public Class CompressData
     End Function
 
     Public Shared Function Compress(Of T)(ByVal value As T) As Byte()
-        Try
-            Dim formatter As New BinaryFormatter
-            Dim stream As New MemoryStream
-            formatter.Serialize(stream, value)
-            Dim info As Byte() = stream.ToArray
-            Dim comByte As Byte() = New CompressionHelper(CompressionLevel.BestSpeed).CompressToBytes(info)
-            Return comByte
-        Catch ex As Exception
-            Throw
-        End Try
+        Dim formatter As New BinaryFormatter
+        Dim stream As New MemoryStream
+        formatter.Serialize(stream, value)
+        Dim info As Byte() = stream.ToArray
+        Dim comByte As Byte() = New CompressionHelper(CompressionLevel.BestSpeed).CompressToBytes(info)
+        Return comByte
     End Function
 
     Public Shared Function UnCompress(ByVal data As Byte()) As DataSet
