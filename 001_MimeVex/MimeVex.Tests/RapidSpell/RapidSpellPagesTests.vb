@@ -93,22 +93,26 @@ Namespace RapidSpell
             Assert.Contains("<input type=""text"" name=""IB1"" id=""IB1"" style=""height:22px;width:155px;"" />", chromium)
         End Sub
 
-        <Fact>
-        Public Sub MultipleChecksEachBoxInTurnThenFinishes()
-            Dim main As String = SiteHost.Get("/Main.aspx")
-            Assert.Contains("<input type='hidden' name='FinishedListener' value='M1_NotifyDone'>", main)
-            Assert.Contains("I1_SpellChecker.finishedListener = 'M1_NotifyDone';", main)
-            Assert.Contains("onClick=""M1_RunSpellCheck(true)""", main)
-            ' The multiple's own script, run with the launcher, the inline checker and the window
-            ' standing in for the page: the button, then each box's Finish.
-            Dim script As String = Regex.Match(main, "<span id=""M1""><script type=text/javascript>(.*?)</script>", RegexOptions.Singleline).Groups(1).Value
-            Dim steps As String = WebMisc.NodeJs.Run("var log = [];" & _
+        ' Runs the multiple's own script with the launcher, the inline checker and the window
+        ' standing in for the page: the button, then each box's Finish.
+        Private Shared Function RunMultiple(ByVal script As String) As String
+            Return WebMisc.NodeJs.Run("var log = [];" & _
                 "var window = {open: function () { log.push('open'); return {closed: false, focus: function () {}, close: function () { log.push('close'); } }; }};" & _
                 "function alert(m) { log.push('alert ' + m); }" & _
                 "function popUpCheckSpellingL1(o) { log.push('popup ' + o); }" & _
                 "var rsTCIntL1 = {getText: function () { return 'teh'; }};" & _
                 "var I1_SpellChecker = {state: 'edit', OnSpellButtonClicked: function () { log.push('inline I1'); }};" & _
                 script & vbLf & "M1_RunSpellCheck(true); M1_NotifyDone(true); M1_NotifyDone(true); console.log(log.join('|'));")
+        End Function
+
+        <Fact>
+        Public Sub MultipleChecksEachBoxInTurnThenFinishes()
+            Dim main As String = SiteHost.Get("/Main.aspx")
+            Assert.Contains("<input type='hidden' name='FinishedListener' value='M1_NotifyDone'>", main)
+            Assert.Contains("I1_SpellChecker.finishedListener = 'M1_NotifyDone';", main)
+            Assert.Contains("onClick=""M1_RunSpellCheck(true)""", main)
+            Dim script As String = Regex.Match(main, "<span id=""M1""><script type=text/javascript>(.*?)</script>", RegexOptions.Singleline).Groups(1).Value
+            Dim steps As String = RunMultiple(script)
             Assert.Equal("open|popup rsTCIntL1|inline I1|close|alert The Spelling Check Is Complete.", steps)
             Dim checker As String = SiteHost.PostForm("/Checker.aspx", "textToCheck", "teh", "mode", "popup", "InterfaceObject", "rsTCIntL1", "FinishedListener", "M1_NotifyDone", "InformFinishListenerOfState", "True")
             Assert.Contains("if (window.opener.M1_NotifyDone) window.opener.M1_NotifyDone(spellCheckFinished);", checker)
@@ -120,13 +124,7 @@ Namespace RapidSpell
             Dim script As String = Regex.Match(main, "<span id=""M1""><script type=text/javascript>(.*?)</script>", RegexOptions.Singleline).Groups(1).Value
             ' The same two boxes with the inline checker listed first.
             script = script.Replace("[""L1"",""I1""]", "[""I1"",""L1""]").Replace("['L','I']", "['I','L']")
-            Dim steps As String = WebMisc.NodeJs.Run("var log = [];" & _
-                "var window = {open: function () { log.push('open'); return {closed: false, focus: function () {}, close: function () { log.push('close'); } }; }};" & _
-                "function alert(m) { log.push('alert ' + m); }" & _
-                "function popUpCheckSpellingL1(o) { log.push('popup ' + o); }" & _
-                "var rsTCIntL1 = {getText: function () { return 'teh'; }};" & _
-                "var I1_SpellChecker = {state: 'edit', OnSpellButtonClicked: function () { log.push('inline I1'); }};" & _
-                script & vbLf & "M1_RunSpellCheck(true); M1_NotifyDone(true); M1_NotifyDone(true); console.log(log.join('|'));")
+            Dim steps As String = RunMultiple(script)
             Assert.Equal("inline I1|open|popup rsTCIntL1|close|alert The Spelling Check Is Complete.", steps)
         End Sub
     End Class
