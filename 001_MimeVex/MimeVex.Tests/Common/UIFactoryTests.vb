@@ -148,6 +148,15 @@ Public Class UIFactoryTests
     End Sub
 
     <Fact>
+    Public Sub ClearingAPageWithAFileInputStillClearsTheRest()
+        Dim name As TextBox = Box("txtbDyName")
+        name.Text = "Ann"
+        Dim page As Control = Form(name, New System.Web.UI.HtmlControls.HtmlInputFile() With {.ID = "filbDyFile"})
+        Assert.True(CBool(UIFactory.UIFactory_Clear(page)("UIStatic")))
+        Assert.Equal("", name.Text)
+    End Sub
+
+    <Fact>
     Public Sub CollectingStartsAtThePagesGrandchildrenAndSkipsHiddenOnes()
         Dim top As TextBox = Box("txtbDyName"), deep As TextBox = Box("txtbDyCity"), hidden As TextBox = Box("txtbDyNote")
         Dim page As Control = Form()

@@ -215,7 +215,8 @@ Namespace Common
                         CType(newHashtable(key), System.Web.UI.HtmlControls.HtmlInputHidden).Value = ""
                     End If
                     If controlType = UIFactory.ControlType.HtmlInputFile.ToString Then
-                        CType(newHashtable(key), System.Web.UI.HtmlControls.HtmlInputFile).Value = ""
+                        ' A file input's Value cannot be set (it throws) and is never sent back to
+                        ' the browser, so there is nothing to clear.
                     End If
                 Catch ex As Exception
                     ' The first exception ends the walk, and controls not yet reached keep their
