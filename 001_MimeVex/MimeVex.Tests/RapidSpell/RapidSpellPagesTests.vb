@@ -51,6 +51,18 @@ Namespace RapidSpell
         End Sub
 
         <Fact>
+        Public Sub AddWordOnlyToAUserDictionaryInsideTheSite()
+            Dim file As String = Path.Combine(SiteHost.Folder, "..", Path.GetFileName(UserDictionaryPath("outside")))
+            Try
+                Assert.Contains("errorContent", SiteHost.PostForm("/Helper.aspx", "action", "add", "w", "qwibble", "UserDictionaryFile", file))
+                Assert.Contains("An error occured writing to the user dictionary", SiteHost.Get("/Checker.aspx", "fMessage=addWord&GuiLanguage=ENGLISH&word=qwibble&UserDictionaryFile=" & HttpUtility.UrlEncode(file)))
+                Assert.False(IO.File.Exists(file))
+            Finally
+                IO.File.Delete(file)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub InlineHelperMarksErrorsInBothTransports()
             Dim answer As String = SiteHost.PostForm("/Helper.aspx", "textToCheck", "a teh <b>" & vbLf & "is is", "IAW", "")
             Assert.Equal("<script type=""text/javascript"">parent._rsCallBack(""a <span class=rs_err_hl onmouseup=\""rsw_showMenu(['the','eh','t eh','teeth'],this,event)\"">teh</span> &lt;b&gt;\nis<span class=rs_err_hl onmouseup=\""rsw_showMenu(['#Remove duplicate word'],this,event)\""> is</span>"", 2);</script>", answer.Trim())

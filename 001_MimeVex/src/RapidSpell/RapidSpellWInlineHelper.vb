@@ -222,7 +222,7 @@ Namespace RapidSpell
           Case Nothing, ""
             Throw New Exception("A user dictionary file was not specified in the UserDictionaryFile property.")
         End Select
-        CheckerEngine.SetUserDictionary(userDictionaryFile)
+        CheckerEngine.SetUserDictionary(Globals.appFilePath(Me.Page, userDictionaryFile))
         CheckerEngine.AddWord(word)
       Catch ex As Exception
         Dim errorMessage As String = "An error occurred on the server whilst adding to the user dictionary: " + ex.Message.Replace("\", "\\")

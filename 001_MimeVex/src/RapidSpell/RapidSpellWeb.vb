@@ -222,7 +222,7 @@ Namespace RapidSpell
                         Me.userDictionaryFile = ""
                     End If
                     If (Not (Me.userDictionaryFile.Equals(""))) Then
-                        CheckerEngine.SetUserDictionary(Me.userDictionaryFile)
+                        CheckerEngine.SetUserDictionary(Globals.appFilePath(Me.Page, Me.userDictionaryFile))
                         CheckerEngine.AddWord(Me.Page.Request.Params("word"))
                     End If
                     output.Write(JSProv.getAddButtonInformJS(_addButton.Value))
