@@ -130,6 +130,13 @@ Namespace Upload
         End Sub
 
         <Fact>
+        Public Sub BrowseStaysInsideTheUploadDirectory()
+            Open()
+            IO.File.WriteAllBytes(Path.Combine(_site.Root, "above.png"), UploadSite.MakeImage(4, 4, Color.Blue))
+            Assert.DoesNotContain("above.png", Dialog("mode=browse&view=List&dir=/../"))
+        End Sub
+
+        <Fact>
         Public Sub UploadSavesIntoTheChosenFolderAndGoesBackWithTheFile()
             Open()
             Dim page As String = Upload("up.png", "image/png", UploadSite.MakeImage(10, 10, Color.Blue))

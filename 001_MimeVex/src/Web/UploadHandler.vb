@@ -2259,6 +2259,10 @@ Public Class UploadHandler
                     Dim pathToAppend As String = (_context.Request.QueryString("dir")).Substring(1).Replace("/"c, Path.DirectorySeparatorChar)
 
                     uploadDirectory = IO.Path.Combine(_uploadDirectory, pathToAppend)
+                    If (Not IsInsideUploadDirectory(uploadDirectory)) Then
+                        WriteHtmlFoot()
+                        Return
+                    End If
                 End If
 
                 If Not _virtualDirectory Is Nothing Then
