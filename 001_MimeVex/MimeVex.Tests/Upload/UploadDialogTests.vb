@@ -159,6 +159,13 @@ Namespace Upload
         End Sub
 
         <Fact>
+        Public Sub UploadRefusesAnExtensionNotAllowedThoughTheTypeIs()
+            Open()
+            Assert.Contains("alert('The selected files type is not .jpg, .gif or .png.');", Upload("t.txt", "image/png", New Byte() {65}))
+            Assert.False(IO.File.Exists(Path.Combine(_dir, "t.txt")))
+        End Sub
+
+        <Fact>
         Public Sub UploadDeletesImagesOutsideTheDimensions()
             Open("AllowUpload=True&MinWidth=20&MaxWidth=30")
             Dim page As String = Upload("wide.png", "image/png", UploadSite.MakeImage(40, 10, Color.Blue))

@@ -947,7 +947,7 @@ Public Class UploadHandler
                     End If
                 Next
 
-                If (MimeTypes.ContainsValue(postedFile.ContentType) OrElse correctExt) Then
+                If ((MimeTypes.ContainsValue(postedFile.ContentType) AndAlso Array.IndexOf(_fileTypesArray, Path.GetExtension(postedFile.FileName).TrimStart("."c).ToLower()) > -1) OrElse correctExt) Then
                     Dim uploadDirectory As String = _uploadDirectory
 
                     If (_context.Request.Form("folder") IsNot Nothing AndAlso (_context.Request.Form("folder")).Length > 0) Then
