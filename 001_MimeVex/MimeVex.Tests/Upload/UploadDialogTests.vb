@@ -137,6 +137,12 @@ Namespace Upload
         End Sub
 
         <Fact>
+        Public Sub AFolderThatCannotBeMadeIsNamedInTheAlertAsAScriptString()
+            Open("AllowCreateDirectory=True")
+            Assert.Contains("alert('The directory ""/../a\u0027b"" could not be created.');", Dialog("createfolder=/../a'b"))
+        End Sub
+
+        <Fact>
         Public Sub UploadSavesIntoTheChosenFolderAndGoesBackWithTheFile()
             Open()
             Dim page As String = Upload("up.png", "image/png", UploadSite.MakeImage(10, 10, Color.Blue))

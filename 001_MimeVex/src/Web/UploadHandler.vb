@@ -172,7 +172,7 @@ Public Class UploadHandler
             Catch e As Exception
                 Trace.Write(e.ToString())
                 _context.Response.Write("<script language=""javascript"">" + VbLf)
-                _context.Response.Write("alert('" + _translator.GetString("The file or directory %1 could not be renamed.").ToString().Replace("'", "\'").Replace("%1", """<%=File%>""").Replace("<%=File%>", _context.Request.QueryString("rename")) + If(_showExceptions, "\n\n" + e.ToString().Replace("'", "\'").Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "").Replace("\", "\\"), "") + "');" + VbLf)
+                _context.Response.Write("alert('" + _translator.GetString("The file or directory %1 could not be renamed.").ToString().Replace("'", "\'").Replace("%1", """<%=File%>""").Replace("<%=File%>", HttpUtility.JavaScriptStringEncode(_context.Request.QueryString("rename"))) + If(_showExceptions, "\n\n" + HttpUtility.JavaScriptStringEncode(e.ToString().Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "")), "") + "');" + VbLf)
                 _context.Response.Write("</script>" + VbLf)
             End Try
 
@@ -190,12 +190,12 @@ Public Class UploadHandler
                 End If
 
                 _context.Response.Write("<script language=""javascript"">" + VbLf)
-                _context.Response.Write("document.location = '" + _formName + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + SelectFile + "'")
+                _context.Response.Write("document.location = '" + _formName + "?Id=" + _context.Request.QueryString("Id") + "&selectedfile=" + HttpUtility.JavaScriptStringEncode(SelectFile) + "'")
                 _context.Response.Write("</script>" + VbLf)
             Catch e As Exception
                 Trace.Write(e.ToString())
                 _context.Response.Write("<script language=""javascript"">" + VbLf)
-                _context.Response.Write("alert('" + GetTranslation("The file or directory %1 could not be renamed.").ToString().Replace("'", "\'").Replace("%1", """<%=File%>""").Replace("<%=File%>", _context.Request.QueryString("rename")) + If(_showExceptions, "\n\n" + e.ToString().Replace("'", "\'").Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "").Replace("\", "\\"), "") + "');" + VbLf)
+                _context.Response.Write("alert('" + GetTranslation("The file or directory %1 could not be renamed.").ToString().Replace("'", "\'").Replace("%1", """<%=File%>""").Replace("<%=File%>", HttpUtility.JavaScriptStringEncode(_context.Request.QueryString("rename"))) + If(_showExceptions, "\n\n" + HttpUtility.JavaScriptStringEncode(e.ToString().Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "")), "") + "');" + VbLf)
                 _context.Response.Write("</script>" + VbLf)
             End Try
 
@@ -231,7 +231,7 @@ Public Class UploadHandler
         Catch e As Exception
             Trace.Write(e.ToString())
             _context.Response.Write("<script language=""javascript"">" + VbLf)
-            _context.Response.Write("alert('" + GetTranslation("The file or directory %1 could not be deleted.").ToString().Replace("'", "\'").Replace("%1", """<%=File%>""").Replace("<%=File%>", _context.Request.QueryString("delete")) + If(_showExceptions, "\n\n" + e.ToString().Replace("'", "\'").Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "").Replace("\", "\\"), "") + "');" + VbLf)
+            _context.Response.Write("alert('" + GetTranslation("The file or directory %1 could not be deleted.").ToString().Replace("'", "\'").Replace("%1", """<%=File%>""").Replace("<%=File%>", HttpUtility.JavaScriptStringEncode(_context.Request.QueryString("delete"))) + If(_showExceptions, "\n\n" + HttpUtility.JavaScriptStringEncode(e.ToString().Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "")), "") + "');" + VbLf)
             _context.Response.Write("</script>" + VbLf)
         End Try
     End Sub
@@ -255,7 +255,7 @@ Public Class UploadHandler
         Catch e As Exception
             Trace.Write(e.ToString())
             _context.Response.Write("<script language=""javascript"">" + VbLf)
-            _context.Response.Write("alert('" + _translator.GetString("The directory %1 could not be created.").ToString().Replace("%1", """<%=Folder%>""").Replace("<%=Folder%>", _context.Request.QueryString("createfolder")) + If(_showExceptions, "\n\n" + e.ToString().Replace("'", "\'").Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "").Replace("\", "\\"), "") + "');" + VbLf)
+            _context.Response.Write("alert('" + _translator.GetString("The directory %1 could not be created.").ToString().Replace("%1", """<%=Folder%>""").Replace("<%=Folder%>", HttpUtility.JavaScriptStringEncode(_context.Request.QueryString("createfolder"))) + If(_showExceptions, "\n\n" + HttpUtility.JavaScriptStringEncode(e.ToString().Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, "")), "") + "');" + VbLf)
             _context.Response.Write("</script>" + VbLf)
         End Try
 
