@@ -97,6 +97,12 @@ Namespace Upload
         End Sub
 
         <Fact>
+        Public Sub EditorPreviewEncodesTheImagePathInItsAttribute()
+            Open("AllowEdit=True")
+            Assert.Contains("<img id=""EditImg"" src=""/files/a&quot;b.png?trick_cache=", Dialog("mode=editpreview&r=true&ip=/files/a""b.png"))
+        End Sub
+
+        <Fact>
         Public Sub CreateRenameAndDeleteNeedTheirAllowFlags()
             Dim file As String = Put("a.png", 4, 4)
             Open()

@@ -2066,10 +2066,10 @@ Public Class UploadHandler
         End If
 
 
-        _context.Response.Write("<form method=""POST"" action=""" + _context.Request.Path + "?mode=edit&Id=" + _context.Request.QueryString("Id") + "&ip=" + ip + """>" + vbLf)
+        _context.Response.Write("<form method=""POST"" action=""" + _context.Request.Path + "?mode=edit&Id=" + _context.Request.QueryString("Id") + "&ip=" + HttpUtility.HtmlAttributeEncode(ip) + """>" + vbLf)
         _context.Response.Write("<table width=""100%"" height=""100%"" border=""0"" cellspacing=""0"" cellpadding=""0"">" + vbLf)
         _context.Response.Write("	<tr>" + vbLf)
-        _context.Response.Write("		<td valign=""top"">" + "<iframe id=""edit"" style=""border: 0px;"" src=""" + _formName + "?mode=editpreview&Id=" + _context.Request.QueryString("Id") + "&ip=" + ip + """ width=""100%"" height=""100%"" scrolling=""yes""></iframe>" + "</td>")
+        _context.Response.Write("		<td valign=""top"">" + "<iframe id=""edit"" style=""border: 0px;"" src=""" + _formName + "?mode=editpreview&Id=" + _context.Request.QueryString("Id") + "&ip=" + HttpUtility.HtmlAttributeEncode(ip) + """ width=""100%"" height=""100%"" scrolling=""yes""></iframe>" + "</td>")
         _context.Response.Write("		<td valign=""top"" width=""190"" style=""padding-left: 5px; padding-right: 5px;"">")
 
         _context.Response.Write("<fieldset><LEGEND>" + effectScale + ":</LEGEND>")
@@ -2163,7 +2163,7 @@ Public Class UploadHandler
         _context.Response.Write("	<tr>" + vbLf)
         _context.Response.Write("		<td width=""20"" style=""width: 20px"">" + "<img width=""20"" src=""" + _context.Request.Path + "?getfile=scale_left.gif""" & """ border=""0"" />" + "</td>")
         _context.Response.Write("		<td valign=""top"" width=""" + If(_context.Request.Browser.Browser.IndexOf("IE") > -1, "100%", "*") + """ background=""" + _context.Request.Path + "?getfile=trans_bg.gif"">")
-        _context.Response.Write("<img id=""EditImg"" src=""" + _context.Request.QueryString("ip") + "?trick_cache=" + Guid.NewGuid().ToString() + """ onmousedown=""setCoordinates(this, event);"" GALLERYIMG=""no"" />")
+        _context.Response.Write("<img id=""EditImg"" src=""" + HttpUtility.HtmlAttributeEncode(_context.Request.QueryString("ip")) + "?trick_cache=" + Guid.NewGuid().ToString() + """ onmousedown=""setCoordinates(this, event);"" GALLERYIMG=""no"" />")
 
         If _context.Request.QueryString("r") Is Nothing Then
             _context.Response.Write("<script language=""javascript"">" + vbLf + "document.location=location.href.replace('?','?r=true&');" + vbLf + "</script>")
