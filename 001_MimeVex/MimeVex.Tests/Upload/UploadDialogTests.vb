@@ -103,6 +103,12 @@ Namespace Upload
         End Sub
 
         <Fact>
+        Public Sub PreviewImageEncodesPathAndSizeInItsAttributes()
+            Open()
+            Assert.Contains("<img id=""previewimage"" src=""/files/a&quot;b.png"" width=""4&quot;"" height=""3&quot;""", Dialog("mode=previewimage&ip=/files/a""b.png&iw=4""&ih=3"""))
+        End Sub
+
+        <Fact>
         Public Sub CreateRenameAndDeleteNeedTheirAllowFlags()
             Dim file As String = Put("a.png", 4, 4)
             Open()

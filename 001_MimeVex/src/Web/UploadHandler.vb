@@ -1607,7 +1607,7 @@ Public Class UploadHandler
 
         If (imageanme.Length > 3) Then
             If (imageanme.Substring(imageanme.Length - 3) = "gif" OrElse imageanme.Substring(imageanme.Length - 3) = "jpg" OrElse imageanme.Substring(imageanme.Length - 3) = "png") Then
-                _context.Response.Write("<div align=""center"" style=""vertical-align: middle;"">" + vbLf + "<img id=""previewimage"" src=""" + imageanme + """ width=""" + imageWidth + """ height=""" + imageHeight + """ align=""middle"" GALLERYIMG=""no"" />" + vbLf + "</div>" + vbLf)
+                _context.Response.Write("<div align=""center"" style=""vertical-align: middle;"">" + vbLf + "<img id=""previewimage"" src=""" + HttpUtility.HtmlAttributeEncode(imageanme) + """ width=""" + HttpUtility.HtmlAttributeEncode(imageWidth) + """ height=""" + HttpUtility.HtmlAttributeEncode(imageHeight) + """ align=""middle"" GALLERYIMG=""no"" />" + vbLf + "</div>" + vbLf)
             End If
         End If
 
