@@ -63,6 +63,23 @@ Namespace RapidSpell
         End Sub
 
         <Fact>
+        Public Sub DictionariesOnlyFromInsideTheSite()
+            Dim inside As String = UserDictionaryPath("main")
+            Dim outside As String = Path.Combine(SiteHost.Folder, "..", Path.GetFileName(inside))
+            IO.File.WriteAllText(inside, "zorblax" & vbLf)
+            IO.File.Copy(inside, outside)
+            Try
+                Assert.Contains("parent._rsCallBack(""zorblax"", 0);", SiteHost.PostForm("/Helper.aspx", "textToCheck", "zorblax", "DictFile", inside))
+                Assert.Contains("not inside the application", SiteHost.PostForm("/Helper.aspx", "textToCheck", "zorblax", "DictFile", outside))
+                Assert.Contains("not inside the application", SiteHost.PostForm("/Helper.aspx", "textToCheck", "zorblax", "UserDictionaryFile", outside))
+                Assert.Contains("var badWords = [    ];", SiteHost.PostForm("/Checker.aspx", "textToCheck", "zorblax", "mode", "popup", "DictFile", inside))
+                Assert.Contains("not inside the application", SiteHost.PostForm("/Checker.aspx", "textToCheck", "zorblax", "mode", "popup", "DictFile", outside))
+            Finally
+                IO.File.Delete(outside)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub InlineHelperMarksErrorsInBothTransports()
             Dim answer As String = SiteHost.PostForm("/Helper.aspx", "textToCheck", "a teh <b>" & vbLf & "is is", "IAW", "")
             Assert.Equal("<script type=""text/javascript"">parent._rsCallBack(""a <span class=rs_err_hl onmouseup=\""rsw_showMenu(['the','eh','t eh','teeth'],this,event)\"">teh</span> &lt;b&gt;\nis<span class=rs_err_hl onmouseup=\""rsw_showMenu(['#Remove duplicate word'],this,event)\""> is</span>"", 2);</script>", answer.Trim())

@@ -263,7 +263,7 @@ Namespace RapidSpell
       ' 2) Get dictFile value and see if it is Not Nothing AND its length is > 0. If not the case do nothing. If it has a value set it into checkerEngine
       dictFile = requestData("DictFile")
       If Not dictFile Is Nothing AndAlso Not dictFile.Equals("") Then
-        CheckerEngine.DictFilePath = dictFile
+        CheckerEngine.DictFilePath = Globals.appFilePath(Me.Page, dictFile)
       End If
 
 
@@ -273,7 +273,7 @@ Namespace RapidSpell
         userDictionaryFile = ""
       End If
       If (Not userDictionaryFile.Equals("")) Then
-        CheckerEngine.SetUserDictionary(userDictionaryFile)
+        CheckerEngine.SetUserDictionary(Globals.appFilePath(Me.Page, userDictionaryFile))
       End If
       If (Not _userDictionary Is Nothing AndAlso _userDictionary.IsValid) Then
         CheckerEngine.SetUserDictionary(Me._userDictionary)

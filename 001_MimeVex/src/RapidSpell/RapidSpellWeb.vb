@@ -262,14 +262,14 @@ Namespace RapidSpell
 
                 Me.dictFile = Me.Page.Request.Form.Get("DictFile")
                 If (Not (Me.dictFile Is Nothing)) AndAlso (Not (Me.dictFile.Equals(""))) Then
-                    CheckerEngine.DictFilePath = Me.dictFile
+                    CheckerEngine.DictFilePath = Globals.appFilePath(Me.Page, Me.dictFile)
                 End If
                 Me.userDictionaryFile = Me.Page.Request.Form.Get("UserDictionaryFile")
                 If (Me.userDictionaryFile Is Nothing) Then
                     Me.userDictionaryFile = ""
                 End If
                 If (Not (Me.userDictionaryFile.Equals(""))) Then
-                    CheckerEngine.SetUserDictionary(Me.userDictionaryFile)
+                    CheckerEngine.SetUserDictionary(Globals.appFilePath(Me.Page, Me.userDictionaryFile))
                 End If
                 If Not Me._userDictionary Is Nothing AndAlso Me._userDictionary.IsValid Then CheckerEngine.SetUserDictionary(Me._userDictionary)
                 Me.suggestionsMethod = Me.Page.Request.Form.Get("SuggestionsMethod")
