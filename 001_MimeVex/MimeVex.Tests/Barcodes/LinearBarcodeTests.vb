@@ -96,6 +96,27 @@ Public Class LinearBarcodeTests
     End Sub
 
     <Fact>
+    Public Sub DrawWithASidewaysArgumentFillsTheTargetRectangle()
+        Dim bc As New LinearBarcode(BarcodeType.CODE128B)
+        bc.Data = "Rotated"
+        Dim height As Integer = bc.ModuleCount * 2
+        Using bmp As New Bitmap(400, height + 100)
+            Using g As Graphics = Graphics.FromImage(bmp)
+                g.Clear(Color.White)
+                ' The Orientation property stays BottomFacing; the argument turns the barcode.
+                bc.Draw(g, New RectangleF(0, 0, 60, height), GraphicsUnit.World, 1.0F, BarcodeOrientation.LeftFacing,
+                        bc.Font, Color.Black, Color.White, CType(0, BarcodeDrawFlags), Nothing)
+            End Using
+            For x As Integer = 60 To bmp.Width - 1
+                For y As Integer = 0 To bmp.Height - 1
+                    Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(x, y).ToArgb())
+                Next
+            Next
+            Assert.Equal("Rotated", Decode(bmp, Fmt.CODE_128).Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PixelWidthIsRoundedDownToWholeModules()
         Dim bc As New LinearBarcode(BarcodeType.CODE128B)
         bc.Data = "ABC-123"

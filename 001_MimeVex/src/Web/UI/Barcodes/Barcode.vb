@@ -351,10 +351,9 @@ Namespace Web.UI.Barcodes
 
             ' swap the logical width and height when needed
             Dim width, height As Single
-            ' When the Orientation property is sideways, width and height are traded once more. If
-            ' the argument is sideways too, the two swaps cancel and the rectangle keeps rect's
-            ' own size.
-            If Me._orientation = BarcodeOrientation.BottomFacing OrElse Me._orientation = BarcodeOrientation.TopFacing Then
+            ' When the orientation argument is sideways, width and height are traded once more. The
+            ' two swaps cancel and the rectangle keeps rect's own size.
+            If orientation = BarcodeOrientation.BottomFacing OrElse orientation = BarcodeOrientation.TopFacing Then
                 width = drawingWidth : height = drawingHeight
             Else
                 width = drawingHeight : height = drawingWidth
