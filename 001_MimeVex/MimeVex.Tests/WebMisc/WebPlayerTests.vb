@@ -39,6 +39,13 @@ Namespace WebMisc
             Assert.Contains("clsid:CFCDAA03-8BE4-11cf-B84B-0020AFBBCCFA", Player("type=Real_Player_G2_or_Newer&url=song.rm", IE6))
         End Sub
 
+        <Fact> Public Sub MediaUrlJoinsThePageFolderAlone()
+            ' A quote and a slash in the page's own query stay out of the player's file URL.
+            Dim wmp As String = Player("type=Windows_Media_Player_6&url=clip.wmv&from=a'b/c", IE6)
+            Dim value As String = Regex.Match(wmp, "<PARAM NAME='Filename' VALUE='([^']*)'>").Groups(1).Value
+            Assert.Matches("^http://[^?]*/clip\.wmv$", value)
+        End Sub
+
         <Fact> Public Sub TextOnlyWritesTheEncodedText()
             Dim text As String = Player("type=TextOnly&url=x.wmv&text=" & System.Web.HttpUtility.UrlEncode("a&b" & vbCrLf & "c"), WebHost.Chrome)
             Assert.Contains("a&amp;b<br>c</div>", text)

@@ -1274,8 +1274,8 @@ Namespace Web.UI.MediaObjects
         returnValue = urlVar
 
         If urlVar.IndexOf(":") <= - 1 Then
-            hostinfo = RemoveFileFromURL(Page.Request.Url.ToString)
-            returnValue = hostinfo & returnValue
+            hostinfo = RemoveFileFromURL(Page.Request.Url.GetLeftPart(UriPartial.Path))
+            returnValue = HttpUtility.HtmlAttributeEncode(hostinfo) & returnValue
         End If
 
         Return returnValue
