@@ -109,6 +109,17 @@ Public Class DnsClientTests
     End Sub
 
     <Fact>
+    Public Sub IsdnRecordWithoutSubAddressIsParsed()
+        ' The sub-address is optional: here the data holds only the address "123".
+        Dim message As New List(Of Byte)
+        message.AddRange(New Byte() {0, 0, &H81, &H80, 0, 0, 0, 1, 0, 0, 0, 0})
+        message.AddRange(New Byte() {1, AscW("a"c), 0, 0, 20, 0, 1, 0, 0, 0, 60, 0, 4, 3, AscW("1"c), AscW("2"c), AscW("3"c)})
+        Dim data As Byte() = message.ToArray()
+        Dim parsed As New DnsMessage(data, 0, data.Length)
+        Assert.EndsWith("ISDN-address=123, sa=", Assert.Single(parsed.AnswerResourceRecords).ToString())
+    End Sub
+
+    <Fact>
     Public Sub BeginLookupRaisesLookupCompleted()
         Using c As DnsClient = Client()
             Dim done As New Threading.ManualResetEvent(False)

@@ -66,10 +66,15 @@ Friend Class ISDNRecord
     Public Sub New(ByVal bytes As Byte(), ByRef index As Integer, ByRef count As Integer)
         MyBase.New(bytes, index, count)
 
+        Dim dataEnd As Integer = index + DataLength
         Me._address = New DnsString(bytes, index, count)
-        ' The sub-address is read unconditionally, straight after the address, so the data must
-        ' hold a second character-string at that position.
-        Me._subAddress = New DnsString(bytes, index, count)
+        ' The sub-address is optional: it is read only when the data holds more than the address,
+        ' and is empty otherwise.
+        If index < dataEnd Then
+            Me._subAddress = New DnsString(bytes, index, count)
+        Else
+            Me._subAddress = New DnsString()
+        End If
 
     End Sub
 
