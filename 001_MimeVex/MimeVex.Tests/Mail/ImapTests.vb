@@ -97,6 +97,27 @@ Public Class ImapTests
     End Sub
 
     <Fact>
+    Public Sub KeepsEveryParameterOfAPart()
+        Dim c As IMAP = Connect()
+        c.Login("carol", "secret")
+        c.CreateMailbox("Params")
+        c.Append("Params", FlagValues.None, New MemoryStream(Encoding.ASCII.GetBytes(
+            "Subject: p" & vbCrLf & "Content-Type: text/plain; charset=utf-8; format=flowed" & vbCrLf &
+            "Content-Disposition: attachment; filename=""a.txt""; size=5" & vbCrLf & vbCrLf & "hello" & vbCrLf)))
+        c.SelectMailbox("Params")
+        Dim s As BodyStructurePart = c.GetBodyStructure("1", MessageID.OrdinalPosition)
+        Dim pairs As New List(Of String)
+        For Each p As ValuePair In s.ContentTypeValuePairs
+            pairs.Add(p.Name.ToLower() & "=" & p.Value.ToLower())
+        Next
+        For Each p As ValuePair In s.ContentDispValuePairs
+            pairs.Add(p.Name.ToLower() & "=" & p.Value.ToLower())
+        Next
+        Assert.Equal(New String() {"charset=utf-8", "format=flowed", "filename=a.txt", "size=5"}, pairs.ToArray())
+        c.Logout()
+    End Sub
+
+    <Fact>
     Public Sub WorksOverACallerWrittenTlsTransport()
         Dim c As New IMAP
         c.Connect("localhost", 10993, New ImapsTransport())

@@ -231,8 +231,9 @@ Namespace Mail.Imap
                     End If
 
                     ' The loop stops when the next token in the list is empty, which means the
-                    ' list is used up.
-                    Dim close As String = parseList(paramOrNil, r)
+                    ' list is used up. The token is read from a copy, so the next pair keeps it.
+                    Dim rest As String = paramOrNil
+                    Dim close As String = parseList(rest, Nothing)
                     current.ContentTypeValuePairs.Add(p)
                     If close.Length < 1 Then
                         ' If a literal inside the list pulled in the next line, that continuation
@@ -306,11 +307,12 @@ Namespace Mail.Imap
                             qq.value_ = decodeParameter(qq.value_)
                         End If
 
-                        Dim close As String = parseList(qParamOrNil, r)
+                        Dim rest As String = qParamOrNil
+                        Dim close As String = parseList(rest, Nothing)
                         current.ContentDispValuePairs.Add(qq)
-                        ' A following token longer than one character means more pairs remain, so
-                        ' parsing continues while text is left.
-                        If close.Length > 1 Then
+                        ' A following token, read from a copy so that the next pair keeps it, means
+                        ' more pairs remain, so parsing continues while text is left.
+                        If close.Length > 0 Then
                             If qParamOrNil.Length > 0 Then
                                 Continue While
                             Else
