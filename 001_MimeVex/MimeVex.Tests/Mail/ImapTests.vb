@@ -118,6 +118,19 @@ Public Class ImapTests
     End Sub
 
     <Fact>
+    Public Sub FindsTheBoundaryAfterOtherParameters()
+        Dim c As IMAP = Connect()
+        c.Login("carol", "secret")
+        c.CreateMailbox("Related")
+        c.Append("Related", FlagValues.None, New MemoryStream(Encoding.ASCII.GetBytes(
+            "Subject: r" & vbCrLf & "Content-Type: multipart/related; type=""text/html""; boundary=""RR""" & vbCrLf & vbCrLf &
+            "--RR" & vbCrLf & "Content-Type: text/html" & vbCrLf & vbCrLf & "<p>hi</p>" & vbCrLf & "--RR--" & vbCrLf)))
+        c.SelectMailbox("Related")
+        Assert.Equal("RR", c.GetBodyStructure("1", MessageID.OrdinalPosition).Boundary)
+        c.Logout()
+    End Sub
+
+    <Fact>
     Public Sub WorksOverACallerWrittenTlsTransport()
         Dim c As New IMAP
         c.Connect("localhost", 10993, New ImapsTransport())

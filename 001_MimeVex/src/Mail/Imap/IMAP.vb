@@ -179,14 +179,15 @@ Namespace Mail.Imap
                 If current IsNot Nothing Then
                     current.contentType_ = "multipart"
                     current.contentSubType_ = parseList(line, r)
-                    ' This reads the multipart's parameter list, for example ("boundary" "xyz").
-                    ' The first name is skipped without being checked, and its value is kept as
-                    ' the boundary.
+                    ' This reads the multipart's parameter list, for example ("type" "text/html"
+                    ' "boundary" "xyz"), and keeps the value of the pair named boundary.
                     Dim p As String = parseList(line, r)
-                    If p.Length > 0 Then
-                        parseList(p, r)
-                        current.boundary_ = parseList(p, r)
-                    End If
+                    Dim name As String = parseList(p, r)
+                    Do While name.Length > 0
+                        Dim value As String = parseList(p, r)
+                        If String.Compare(name, "boundary", True) = 0 Then current.boundary_ = value
+                        name = parseList(p, r)
+                    Loop
                     ' Disposition and language are optional extensions. They are read only while
                     ' the multipart's closing ')' has not been reached.
                     If line.Chars(0) <> ")"c Then
