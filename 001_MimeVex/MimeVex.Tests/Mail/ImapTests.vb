@@ -98,14 +98,9 @@ Public Class ImapTests
 
     <Fact>
     Public Sub KeepsEveryParameterOfAPart()
-        Dim c As IMAP = Connect()
-        c.Login("carol", "secret")
-        c.CreateMailbox("Params")
-        c.Append("Params", FlagValues.None, New MemoryStream(Encoding.ASCII.GetBytes(
+        Dim s As BodyStructurePart = StructureOfOnlyMessage("Params",
             "Subject: p" & vbCrLf & "Content-Type: text/plain; charset=utf-8; format=flowed" & vbCrLf &
-            "Content-Disposition: attachment; filename=""a.txt""; size=5" & vbCrLf & vbCrLf & "hello" & vbCrLf)))
-        c.SelectMailbox("Params")
-        Dim s As BodyStructurePart = c.GetBodyStructure("1", MessageID.OrdinalPosition)
+            "Content-Disposition: attachment; filename=""a.txt""; size=5" & vbCrLf & vbCrLf & "hello" & vbCrLf)
         Dim pairs As New List(Of String)
         For Each p As ValuePair In s.ContentTypeValuePairs
             pairs.Add(p.Name.ToLower() & "=" & p.Value.ToLower())
@@ -114,21 +109,26 @@ Public Class ImapTests
             pairs.Add(p.Name.ToLower() & "=" & p.Value.ToLower())
         Next
         Assert.Equal(New String() {"charset=utf-8", "format=flowed", "filename=a.txt", "size=5"}, pairs.ToArray())
-        c.Logout()
     End Sub
 
     <Fact>
     Public Sub FindsTheBoundaryAfterOtherParameters()
+        Assert.Equal("RR", StructureOfOnlyMessage("Related",
+            "Subject: r" & vbCrLf & "Content-Type: multipart/related; type=""text/html""; boundary=""RR""" & vbCrLf & vbCrLf &
+            "--RR" & vbCrLf & "Content-Type: text/html" & vbCrLf & vbCrLf & "<p>hi</p>" & vbCrLf & "--RR--" & vbCrLf).Boundary)
+    End Sub
+
+    ' Appends the message to a new mailbox and reads back its body structure.
+    Private Shared Function StructureOfOnlyMessage(ByVal box As String, ByVal message As String) As BodyStructurePart
         Dim c As IMAP = Connect()
         c.Login("carol", "secret")
-        c.CreateMailbox("Related")
-        c.Append("Related", FlagValues.None, New MemoryStream(Encoding.ASCII.GetBytes(
-            "Subject: r" & vbCrLf & "Content-Type: multipart/related; type=""text/html""; boundary=""RR""" & vbCrLf & vbCrLf &
-            "--RR" & vbCrLf & "Content-Type: text/html" & vbCrLf & vbCrLf & "<p>hi</p>" & vbCrLf & "--RR--" & vbCrLf)))
-        c.SelectMailbox("Related")
-        Assert.Equal("RR", c.GetBodyStructure("1", MessageID.OrdinalPosition).Boundary)
+        c.CreateMailbox(box)
+        c.Append(box, FlagValues.None, New MemoryStream(Encoding.ASCII.GetBytes(message)))
+        c.SelectMailbox(box)
+        Dim s As BodyStructurePart = c.GetBodyStructure("1", MessageID.OrdinalPosition)
         c.Logout()
-    End Sub
+        Return s
+    End Function
 
     <Fact>
     Public Sub WorksOverACallerWrittenTlsTransport()
