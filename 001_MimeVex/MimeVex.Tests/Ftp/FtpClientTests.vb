@@ -370,6 +370,26 @@ Namespace FtpTests
         End Sub
 
         <Fact>
+        Public Sub WebRequestSendsANameWithASpaceUnescaped()
+            Dim prefix As String = "ftp://" & Host & ":" & server.Port & "/"
+            WebRequest.RegisterPrefix(prefix, New FtpWebRequestCreator())
+
+            Dim upload As WebRequest = WebRequest.Create(prefix & "web space.dat")
+            upload.Method = "STOR"
+            upload.Credentials = New NetworkCredential(UserName, Password)
+            upload.GetRequestStream().Write(binaryData, 0, binaryData.Length)
+            upload.GetResponse().Close()
+            Assert.Equal(binaryData, IO.File.ReadAllBytes(server.RemotePath("web space.dat")))
+
+            Dim download As WebRequest = WebRequest.Create(prefix & "web space.dat")
+            download.Credentials = New NetworkCredential(UserName, Password)
+            Dim data As New IO.MemoryStream()
+            download.GetRequestStream().CopyTo(data)
+            download.GetResponse().Close()
+            Assert.Equal(binaryData, data.ToArray())
+        End Sub
+
+        <Fact>
         Public Sub SharedShortcutsUseTheDefaultPort()
             Dim local As String = IO.Path.GetTempFileName()
             Try

@@ -221,7 +221,7 @@ Public Class FtpWebRequest
 		m_ftpClient.FtpCommandConnection.OpenDataConnection(m_ftpClient.FtpDataConnection, m_ftpClient.DataConnectionType)
 		' send the download command to the server
 		Dim command As RetrieveCommand = New RetrieveCommand()
-        command.PathName = uri.AbsolutePath
+        command.PathName = System.Uri.UnescapeDataString(uri.AbsolutePath)
 		m_ftpClient.FtpCommandConnection.Send(command)
 		' receive a response from the server
         Dim reply As FtpCommandReply = m_ftpClient.FtpCommandConnection.Receive()
@@ -252,7 +252,7 @@ Public Class FtpWebRequest
         ' initialize the data connection
 		m_ftpClient.FtpCommandConnection.OpenDataConnection(m_ftpClient.FtpDataConnection, m_ftpClient.DataConnectionType)
 		' send the upload command to the server
-        Dim pathName As String = uri.AbsolutePath
+        Dim pathName As String = System.Uri.UnescapeDataString(uri.AbsolutePath)
         ' STOU lets the server pick the file name. It is sent only when the URI gives no path.
         If pathName IsNot Nothing AndAlso pathName.Length > 0 AndAlso pathName <> "/" Then
             Dim store As StoreCommand = New StoreCommand()
