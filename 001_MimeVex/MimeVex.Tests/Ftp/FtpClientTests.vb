@@ -390,6 +390,20 @@ Namespace FtpTests
         End Sub
 
         <Fact>
+        Public Sub WebRequestRefusedByTheServerDisconnects()
+            Dim prefix As String = "ftp://" & Host & ":" & server.Port & "/"
+            WebRequest.RegisterPrefix(prefix, New FtpWebRequestCreator())
+            For Each name As String In {"missing.dat", "no-such-folder/up.dat"}
+                Dim request As Web.UI.Ftp.FtpWebRequest = DirectCast(WebRequest.Create(prefix & name), Web.UI.Ftp.FtpWebRequest)
+                If name.Contains("/") Then request.Method = "STOR"
+                request.Credentials = New NetworkCredential(UserName, Password)
+                Assert.Throws(Of WebException)(Function() request.GetRequestStream())
+                Assert.False(request.FtpClient.Connected)
+                Assert.False(request.FtpClient.FtpDataConnection.Connected)
+            Next
+        End Sub
+
+        <Fact>
         Public Sub SharedShortcutsUseTheDefaultPort()
             Dim local As String = IO.Path.GetTempFileName()
             Try

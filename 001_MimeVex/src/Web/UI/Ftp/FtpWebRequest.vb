@@ -230,6 +230,7 @@ Public Class FtpWebRequest
         If Not reply.IsPositivePreliminaryReply() Then
 			Dim message As String = "Failed to download - " & reply.ToString()
 			Ftp.Trace(message)
+			m_ftpClient.Disconnect()
 			Throw New FtpException(message, reply)
 		End If
 		' accept the data connection
@@ -267,6 +268,7 @@ Public Class FtpWebRequest
         If Not reply.IsPositivePreliminaryReply() Then
 			Dim message As String = "Failed to upload - " & reply.ToString()
 			Ftp.Trace(message)
+			m_ftpClient.Disconnect()
             Throw New FtpException(message, reply)
         End If
         ' accept the data connection
