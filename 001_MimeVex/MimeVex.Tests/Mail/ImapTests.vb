@@ -188,4 +188,33 @@ Public Class ImapTests
             server.Stop()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub StopsWhenTheConnectionClosesInsideALiteral()
+        ' A server that announces a 100-character message, sends 5 characters and hangs up.
+        Dim port As Integer = Peers.FreePort()
+        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
+        server.Start()
+        Dim t As New Threading.Thread(Sub()
+                                          Using conn As Net.Sockets.TcpClient = server.AcceptTcpClient()
+                                              Dim st As Net.Sockets.NetworkStream = conn.GetStream()
+                                              Dim w As New StreamWriter(st) With {.NewLine = vbCrLf, .AutoFlush = True}
+                                              w.WriteLine("* OK ready")
+                                              Dim command As String = New StreamReader(st).ReadLine()
+                                              w.Write("* 1 FETCH (RFC822 {100}" & vbCrLf & "Subje")
+                                          End Using
+                                      End Sub)
+        t.Start()
+        Try
+            Dim c As New IMAP
+            c.Connect("localhost", port)
+            Dim fetch As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() c.DownloadMessage("1", MessageID.OrdinalPosition, New MemoryStream()))
+            ' Wait throws the download's error; a download that never ends throws nothing.
+            Dim e As AggregateException = Assert.Throws(Of AggregateException)(Sub() fetch.Wait(10000))
+            Assert.IsType(Of IMAP4ConnectionException)(e.InnerException)
+        Finally
+            t.Join(5000)
+            server.Stop()
+        End Try
+    End Sub
 End Class

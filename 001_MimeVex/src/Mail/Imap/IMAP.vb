@@ -825,6 +825,9 @@ Namespace Mail.Imap
                     bufferSize = leftOver
                 End If
                 Dim read As Integer = r.Read(buffer, 0, bufferSize)
+                If read = 0 AndAlso leftOver > 0 Then
+                    Throw New IMAP4ConnectionException("The connection closed before the whole literal arrived.")
+                End If
                 Dim b As Byte() = encoder.GetBytes(buffer, 0, read)
 
                 Dim bytesRead As Integer = b.Length
