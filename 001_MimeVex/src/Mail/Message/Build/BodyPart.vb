@@ -84,8 +84,13 @@ Namespace Mail.Message.Build
 
             'Read in html page
             Try
-                ' The page is decoded as UTF-8 whatever charset the server sends.
-                Dim reader As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
+                ' The page is decoded in the charset the server names in its Content-Type, else as UTF-8.
+                Dim pageEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
+                If TypeOf response Is HttpWebResponse Then
+                    Dim charset As Match = Regex.Match(response.ContentType, "charset\s*=\s*""?([^"";\s]+)", RegexOptions.IgnoreCase)
+                    If charset.Success Then pageEncoding = System.Text.Encoding.GetEncoding(charset.Groups(1).Value)
+                End If
+                Dim reader As StreamReader = New StreamReader(response.GetResponseStream, pageEncoding)
                 body_ = reader.ReadToEnd()
                 reader.Close()
             Catch err As Exception
