@@ -251,4 +251,15 @@ Public Class ImportFromUriTests
             server.Stop()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ImportedPageKeepsLinksThatNeedNoBase()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim page As String = "<a href=""mailto:ann@example.test"">m</a><a href=""#top"">t</a><img src=""data:image/gif;base64,R0lGODlh""><img src=""//cdn.example.test/b.gif"">"
+        File.WriteAllText(Path.Combine(dir, "page.html"), page)
+        Dim part As New Build.BodyPart
+        part.ImportFromURI(New Uri(Path.Combine(dir, "page.html")).AbsoluteUri, "http://example.test/base")
+        Assert.Equal(page, part.Body)
+    End Sub
 End Class

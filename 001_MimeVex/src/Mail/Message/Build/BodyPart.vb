@@ -107,13 +107,16 @@ Namespace Mail.Message.Build
                 Dim locationshift As Integer = 0
                 While matchResult.Success
 
-                    ' Values starting with "http" in any case, including https, are left
-                    ' unchanged. This Substring is outside the inner Try, so a match within four
-                    ' characters of the end raises ParsingHTML.
+                    ' Values starting with "http" in any case, including https, and mail links,
+                    ' fragments, data URIs and protocol-relative links are left unchanged. This
+                    ' Substring is outside the inner Try, so a match within four characters of the
+                    ' end raises ParsingHTML.
                     Dim curstring As String = body_.Substring(matchResult.Groups(1).Index + locationshift, 4)
+                    Dim link As String = matchResult.Groups(1).ToString().ToLower
 
                     Try
-                        If curstring.ToLower <> "http" Then
+                        If curstring.ToLower <> "http" AndAlso Not link.StartsWith("mailto:") AndAlso Not link.StartsWith("#") _
+                                AndAlso Not link.StartsWith("data:") AndAlso Not link.StartsWith("//") Then
                             ' An empty quoted value throws here and is skipped by the empty Catch.
                             If matchResult.Groups(1).ToString()(0) = "/"c Then 'Absolute path
                                 body_ = body_.Insert(matchResult.Groups(1).Index + locationshift, Base.Substring(0, Base.Length - 1))
