@@ -67,6 +67,13 @@ Public Class EzCryptoTests
         Assert.Equal(plain, decrypted.ToArray())
     End Sub
 
+    <Fact>
+    Public Sub AnEngineMadeFromAProviderRoundTrips()
+        Dim engine As New SymmetricAlgorithmEngine(New System.Security.Cryptography.RijndaelManaged())
+        Dim cipher As String = engine.Encrypting(Text, "provider key", "provider iv")
+        Assert.Equal(Text, engine.Decrypting(cipher, "provider key", "provider iv"))
+    End Sub
+
     <Theory>
     <InlineData(CharSet.ASCII)>
     <InlineData(CharSet.UniCode)>

@@ -78,6 +78,9 @@ Namespace Crypto
         ''' </param>
         Public Sub New(ByVal ServiceProvider As SymmetricAlgorithm)
             EncodeMethod = ServiceProvider
+
+            'No owner was given: a component with default settings takes the events
+            _owner = New ezCrypto()
         End Sub
 
 #Region "Decryption"
