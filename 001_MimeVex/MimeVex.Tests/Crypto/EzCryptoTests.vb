@@ -89,6 +89,26 @@ Public Class EzCryptoTests
     End Sub
 
     <Fact>
+    Public Sub AOneWayStreamIsEncryptedWithItsPasswordCheck()
+        Dim crypto As New ezCrypto()
+        crypto.EncryptWithPasswordCheck = True
+        Dim results As New List(Of Boolean)
+        AddHandler crypto.PasswordValidation, Sub(sender, e) results.Add(e.Valid)
+        Dim plain As Byte() = Encoding.ASCII.GetBytes(Text)
+        Dim packed As New MemoryStream
+        Using z As New IO.Compression.GZipStream(packed, IO.Compression.CompressionMode.Compress, True)
+            z.Write(plain, 0, plain.Length)
+        End Using
+        packed.Position = 0
+        Dim encrypted As New MemoryStream
+        Assert.True(crypto.Encrypt(New IO.Compression.GZipStream(packed, IO.Compression.CompressionMode.Decompress), encrypted, "stream key"))
+        Dim decrypted As New MemoryStream
+        Assert.True(crypto.Decrypt(New MemoryStream(encrypted.ToArray()), decrypted, "stream key"))
+        Assert.Equal(plain, decrypted.ToArray())
+        Assert.Equal(New Boolean() {True}, results.ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AsyncFileRunsRaiseProcessCompleted()
         Dim folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)

@@ -900,6 +900,12 @@ Namespace Crypto
                 'Implement Password Check
                 If EncryptWithPasswordCheck Then
 
+                    'The CRC goes first, so a one-way stream is read into memory and encrypted from there
+                    If Not source.CanSeek Then
+                        Dim copy As New MemoryStream
+                        source.CopyTo(copy)
+                        source = copy
+                    End If
                     validationCRC = CRC.CalculateCrc32(source, 0, source.Length)
 
                 End If
