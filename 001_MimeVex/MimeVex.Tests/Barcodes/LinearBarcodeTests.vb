@@ -96,6 +96,19 @@ Public Class LinearBarcodeTests
     End Sub
 
     <Fact>
+    Public Sub SaveImageReplacesALargerFile()
+        Dim bc As New LinearBarcode(BarcodeType.CODE128B)
+        bc.Data = "Saved"
+        Dim ms As New MemoryStream()
+        bc.MakeImage(ImageFormat.Bmp, 2, 60, True, False, Nothing, ms)
+        Dim path As String = System.IO.Path.GetTempFileName()
+        File.WriteAllBytes(path, New Byte(CInt(ms.Length) + 1000) {})
+        bc.SaveImage(ImageFormat.Bmp, 2, 60, True, False, Nothing, path)
+        Assert.Equal(ms.ToArray(), File.ReadAllBytes(path))
+        File.Delete(path)
+    End Sub
+
+    <Fact>
     Public Sub DrawWithASidewaysArgumentFillsTheTargetRectangle()
         Dim bc As New LinearBarcode(BarcodeType.CODE128B)
         bc.Data = "Rotated"

@@ -1473,8 +1473,8 @@ Namespace Web.UI.Barcodes
             ByVal barcodeWidth As Integer, ByVal barcodeHeight As Integer, _
             ByVal isBarWidth As Boolean, ByVal transparent As Boolean, _
             ByVal textOnly As String, ByVal pathFile As String)
-            ' File.OpenWrite creates the file when it does not exist.
-            Dim fs As FileStream = System.IO.File.OpenWrite(pathFile)
+            ' File.Create creates the file, or empties one that exists.
+            Dim fs As FileStream = System.IO.File.Create(pathFile)
             Me.MakeImage(imageType, barcodeWidth, barcodeHeight, isBarWidth, transparent, textOnly, fs)
             fs.Close()
         End Sub 'SaveImage
