@@ -76,6 +76,17 @@ Public Class EaseBarcodeTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AFiveMilNarrowBarIsDrawn()
+        Using ctl As New EaseWinControl()
+            ctl.TopComment = ""
+            ctl.NarrowBarWidth = 5
+            Dim ms As New MemoryStream()
+            ctl.Picture.Save(ms, ImageFormat.Png)
+            Assert.Equal("12345678902", DecodeStream(ms, Fmt.CODE_39).Text)
+        End Using
+    End Sub
+
     Private Shared Function Back(ByVal rotation As Rotation) As RotateFlipType
         Select Case rotation
             Case Rotation.Clockwise_90_Degree : Return RotateFlipType.Rotate270FlipNone

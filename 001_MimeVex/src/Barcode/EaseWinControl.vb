@@ -666,11 +666,10 @@ Namespace Barcode
 
             ' This is the integer ratio of narrow bar pixels at ResolutionDPI to narrow bar pixels
             ' on screen, with each side rounded first. For 10 mils at 300 dpi it is Round(3.0) = 3
-            ' over Round(0.96) = 1, which gives 3. Math.Round sends halves to even, so the screen
-            ' term is 0 below about 5.21 mils. The division then has no finite result and CInt
-            ' throws OverflowException.
+            ' over Round(0.96) = 1, which gives 3. Below about 5.21 mils the screen term rounds to
+            ' 0; like the narrow bar drawn on screen, it is then raised to 1 px.
             scaleratio = CInt(Fix(Math.Round(m_narrowbarwidth * m_resolutiondpi / 1000) _
-                / Math.Round(m_narrowbarwidth * 96 / 1000)))
+                / Math.Max(1, Math.Round(m_narrowbarwidth * 96 / 1000))))
 
             'Draw PDF417
             If m_symbology = Symbology.PDF417 Then
