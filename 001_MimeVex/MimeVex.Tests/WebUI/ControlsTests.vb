@@ -70,6 +70,14 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub MaskedTextBoxAppendsItsFocusMaskToTheAuthorsOnFocus()
+        Dim html As String = _site.Get("Masked.aspx")
+        Assert.Contains("onfocus=""this.select();MaskedTextBox_NS_FocusMask(event, &#39;Phone&#39;, &#39;(999) 999-9999&#39;);""", html)
+        Assert.Contains("onfocus=""this.select();MaskedTextBox_NS_FocusMask(event, &#39;Phone&#39;, &#39;(999) 999-9999&#39;);""", _site.PostBack("Masked.aspx", html, Fields("Phone", "(555) 123-4567")))
+        Assert.Contains("onfocus=""this.select();MaskedTextBox_IE_FocusMask(event);""", _site.Get("Masked.aspx", "", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.1)"))
+    End Sub
+
+    <Fact>
     Public Sub MessageBoxShowsThemedBoxAndRaisesClickOnPostback()
         Dim html As String = _site.Get("MsgBox.aspx")
         Assert.Contains("function messageBox(clientId, width, height, centered, theme)", html)

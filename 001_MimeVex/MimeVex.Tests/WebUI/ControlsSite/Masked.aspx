@@ -1,5 +1,5 @@
 <%@ Page Inherits="MimeVex.Tests.MaskedPage" %>
 <html><body><form id="form1" runat="server">
-<mv:MaskedTextBox id="Phone" runat="server" Mask="(999) 999-9999" AutoFillMask="true" IsRequired="true" ValidationExpression="^\(\d{3}\) \d{3}-\d{4}$" />
+<mv:MaskedTextBox id="Phone" runat="server" onfocus="this.select();" Mask="(999) 999-9999" AutoFillMask="true" IsRequired="true" ValidationExpression="^\(\d{3}\) \d{3}-\d{4}$" />
 <asp:Label id="Log" runat="server" EnableViewState="false" />
 </form></body></html>

@@ -194,7 +194,9 @@ Namespace Web.UI
       ''' </summary>
       ''' <param name="e">An <see cref="EventArgs" /> containing data relating to the event.</param>
       Protected Overrides Sub OnPreRender(ByVal e As System.EventArgs)
-         Dim o As System.Web.UI.AttributeCollection = Nothing
+         ' The author's attributes when they set an onfocus handler, which the mask's handler is
+         ' then appended to. Otherwise an onfocus left from an earlier request is replaced.
+         Dim o As System.Web.UI.AttributeCollection = If(Attributes("onfocus") Is Nothing, Nothing, Attributes)
 
          'obtain the style info stored in the Attributes object
          'assign the style info to the container and clear the attributes
