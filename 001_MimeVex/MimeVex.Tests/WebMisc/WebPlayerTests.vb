@@ -39,6 +39,11 @@ Namespace WebMisc
             Assert.Contains("clsid:CFCDAA03-8BE4-11cf-B84B-0020AFBBCCFA", Player("type=Real_Player_G2_or_Newer&url=song.rm", IE6))
         End Sub
 
+        <Fact> Public Sub FlashObjectCarriesOneCodebaseAttribute()
+            Dim flash As String = Player("type=Flash_Player_6_mx&url=movie.swf", IE6)
+            Assert.Contains(" VIEWASTEXT codebase = 'http://download.macromedia.com/pub/shockwave/cabs/flash/swflash.cab#version=6,0,0,0'>", flash)
+        End Sub
+
         <Fact> Public Sub MediaUrlJoinsThePageFolderAlone()
             ' A quote and a slash in the page's own query stay out of the player's file URL.
             Dim wmp As String = Player("type=Windows_Media_Player_6&url=clip.wmv&from=a'b/c", IE6)

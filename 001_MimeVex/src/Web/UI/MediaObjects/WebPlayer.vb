@@ -472,9 +472,9 @@ Namespace Web.UI.MediaObjects
             .Append(nameSettings)
             .Append(positionSettings)
             .Append("classid = clsid:D27CDB6E-AE6D-11cf-96B8-444553540000")
-            .Append(" VIEWASTEXT codebase='")
+            .Append(" VIEWASTEXT ")
             .Append(codebaseLine)
-            .Append("'>")
+            .Append(">")
         End With
 
         Return resultString.ToString
