@@ -44,6 +44,11 @@ Namespace WebMisc
             Assert.Contains(" VIEWASTEXT codebase = 'http://download.macromedia.com/pub/shockwave/cabs/flash/swflash.cab#version=6,0,0,0'>", flash)
         End Sub
 
+        <Fact> Public Sub FlashStretchesToFitOnlyWhenAsked()
+            Assert.Contains("SCALE='showall'", Player("type=Flash_Player_6_mx&url=movie.swf", WebHost.Chrome))
+            Assert.Contains("SCALE='exactfit'", Player("type=Flash_Player_6_mx&url=movie.swf&stretch=1", WebHost.Chrome))
+        End Sub
+
         <Fact> Public Sub MediaUrlJoinsThePageFolderAlone()
             ' A quote and a slash in the page's own query stay out of the player's file URL.
             Dim wmp As String = Player("type=Windows_Media_Player_6&url=clip.wmv&from=a'b/c", IE6)
@@ -169,7 +174,7 @@ End Namespace
 
 Namespace WebMisc
 
-    ''' <summary>Sets the player from the query: type, version, url, text.</summary>
+    ''' <summary>Sets the player from the query: type, version, url, text, stretch.</summary>
     Public Class PlayerPage
         Inherits System.Web.UI.Page
 
@@ -182,6 +187,7 @@ Namespace WebMisc
                 p.PlayerVersion = CType([Enum].Parse(GetType(Web.UI.MediaObjects.WebPlayer.VersionOfAutoPlayer), Request.QueryString("version")), Web.UI.MediaObjects.WebPlayer.VersionOfAutoPlayer)
             End If
             If Request.QueryString("text") IsNot Nothing Then p.DisplayText = Request.QueryString("text")
+            If Request.QueryString("stretch") IsNot Nothing Then p.StretchToFit = True
         End Sub
     End Class
 

@@ -257,7 +257,7 @@ Namespace Web.UI.MediaObjects
         End Set
     End Property
 
-    <Description("Applies to WMP and RealPlayer. Specifies whether the video will resize itself to fit in the player’s window."), _
+    <Description("Applies to WMP, RealPlayer and Flash. Specifies whether the video will resize itself to fit in the player’s window."), _
     Category("_MimeVex.Web.UI( Appearance )"), _
     DefaultValue(False)> Public Property StretchToFit As Boolean
         Get
@@ -456,8 +456,8 @@ Namespace Web.UI.MediaObjects
         Return demoText
     End Function
     Private Function GetFlashScaleSetting() As String
-        If StretchToFit Then Return "showall"
-        Return "exact fit"
+        If StretchToFit Then Return "exactfit"
+        Return "showall"
     End Function
 
     Private Function GetFlashText_Ie_Part1() As String
