@@ -49,6 +49,15 @@ Namespace RapidSpell
         End Sub
 
         <Fact>
+        Public Sub PrecedingInADottedNameStopsAtTheWordOrTheAddressStart()
+            Dim it As New FrameWorkSpecific.CustomWordIterator(New FrameWorkSpecific.SimpleTextBoundary(), True)
+            it.SetText("www.example.com is down")
+            Assert.Equal(4, it.Preceding(6))
+            it.SetText("john.smith@example.com")
+            Assert.Equal(0, it.Preceding(6))
+        End Sub
+
+        <Fact>
         Public Sub CaseHandling()
             Dim c As RapidSpellChecker = NewChecker()
             Assert.Empty(BadWords(c, "World, WORLD, world McDonald Paris"))

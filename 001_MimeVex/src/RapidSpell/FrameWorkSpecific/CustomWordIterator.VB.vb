@@ -104,10 +104,12 @@ Namespace RapidSpell.FrameWorkSpecific
             End While
             If isAnEmailAddress Then
                 Return offset
-            ElseIf isADomain Then
-                ' When only a domain was seen, the backward scan starts again from the forward end
-                ' of the run.
-                Return precedingEmailSpaceBreak(followingEmailSpaceBreak(offset))
+            ElseIf isADomain AndAlso followingEmailSpaceBreak(offset) > i Then
+                ' When only a domain was seen, the '@' may lie ahead of i. A forward scan from the
+                ' start of the run that ends past i found the address, which starts where this
+                ' scan stopped. Without an address it stops at the first ordinary break, which is
+                ' not past i, and the ordinary break below is taken instead.
+                Return offset
             End If
             Return iterator.Preceding(i)
         End Function
