@@ -125,6 +125,18 @@ Public Class SLResizerTests
     End Sub
 
     <Fact>
+    Public Sub FontPropertyItemWithOnlyAMinimumScalesFreelyAbove()
+        Box.Font = New Font("DejaVu Sans", 10.0F)
+        Attach()
+        Resizer.GetResizer(Box).ResizeFont = False
+        Dim item As New SLPropertyItem(ScaleType.FontScale, "Font", PropertyType.Font)
+        item.FontSize = New SLFontSize(8, 0)
+        Resizer.GetResizer(Box).Properties.Add(item)
+        ResizeTo(800, 450)
+        Assert.Equal(15.0F, Box.Font.Size)
+    End Sub
+
+    <Fact>
     Public Sub PropertyItemsScaleTheValueTheirPathNames()
         Dim list As New ListView()
         list.SetBounds(0, 0, 200, 100)

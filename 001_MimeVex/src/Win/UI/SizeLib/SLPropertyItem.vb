@@ -513,10 +513,10 @@ Namespace Win.UI.SizeLib
 								' FontScale 1.25 gives 10, or 9 when the Maximum is 9.
 								Dim NewSize As Double = FontScale * CSng(MyFirstValue)
 								' Limits are considered only when at least one of them is
-								' positive.
+								' positive, and a limit of 0 is not applied.
 								If PFontSize.Maximum > 0 OrElse PFontSize.Minimum > 0 Then
 									If NewSize > PFontSize.Maximum OrElse NewSize < PFontSize.Minimum Then
-										If NewSize > PFontSize.Maximum Then
+										If PFontSize.Maximum > 0 AndAlso NewSize > PFontSize.Maximum Then
 											MyProperty.SetValue(MyPropertyOwner, New Font(tmpFont.FontFamily, CSng(PFontSize.Maximum), tmpFont.Style))
 											Exit Sub
 										ElseIf NewSize < PFontSize.Minimum Then
@@ -530,7 +530,7 @@ Namespace Win.UI.SizeLib
 								Dim MyProp As PropertyDescriptor = System.ComponentModel.TypeDescriptor.GetProperties(tmpValue)("SizeInPoints")
 								Dim NewSize As Double = FontScale * CSng(MyFirstValue)
 								If PFontSize.Maximum > 0 OrElse PFontSize.Minimum > 0 Then
-									If NewSize > PFontSize.Maximum Then
+									If PFontSize.Maximum > 0 AndAlso NewSize > PFontSize.Maximum Then
 										MyProp.SetValue(tmpValue, PFontSize.Maximum)
 									ElseIf NewSize < PFontSize.Minimum Then
 										MyProp.SetValue(tmpValue, PFontSize.Minimum)
