@@ -128,6 +128,17 @@ Public Class UIFactoryTests
     End Sub
 
     <Fact>
+    Public Sub AMaskedTextBoxIsReadOnceUnderItsOwnId()
+        Dim masked As New MimeVex.Web.UI.MaskedTextBox() With {.ID = "mtxbDyPhone", .Text = "555"}
+        Dim page As Control = Form(masked)
+        ' A page builds the box's children (and renames the box) at Init; reading ClientID does the same here.
+        Assert.Equal("mtxbDyPhone", masked.ClientID)
+        Dim got As Hashtable = UIFactory.UIFactory_Get(page)
+        Assert.True(CBool(got("UIStatic")), CStr(got("errMsg")))
+        Assert.Equal("555", got("Phone"))
+    End Sub
+
+    <Fact>
     Public Sub UIStaticReportsFailuresAndEmptyTablesChangeNothing()
         Dim page As Control = Form(Box("txtaDyName"), Box("txtbDyName"))
         Dim got As Hashtable = UIFactory.UIFactory_Get(page)

@@ -318,11 +318,11 @@ Namespace Common
                         End If
                     End If
                     If controlType = UIFactory.ControlType.MaskedTextBox.ToString Then
-                        ' This branch reads ClientID instead of ID, so index 4 and the suffix from
-                        ' index 6 are taken from the rendered ID. That ID includes any
-                        ' naming-container prefix, so the column name can differ from what the
-                        ' same ID gives for other control types.
-                        If CType(newHashtable(key), MimeVex.Web.UI.MaskedTextBox).ClientID.Length > 6 AndAlso CType(newHashtable(key), MimeVex.Web.UI.MaskedTextBox).ClientID.Substring(4, 1).ToUpper = "D" Then
+                        ' Once the box has built its children it is keyed by its ID plus
+                        ' "_Control", and its inner text box, which keeps the page author's ID, is
+                        ' collected and read by the TextBox branch. So this branch reads the box
+                        ' only while its key is still the author's ID, which ClientID gives then.
+                        If key.ToString = CType(newHashtable(key), MimeVex.Web.UI.MaskedTextBox).ClientID AndAlso CType(newHashtable(key), MimeVex.Web.UI.MaskedTextBox).ClientID.Length > 6 AndAlso CType(newHashtable(key), MimeVex.Web.UI.MaskedTextBox).ClientID.Substring(4, 1).ToUpper = "D" Then
                             columnName = CType(newHashtable(key), MimeVex.Web.UI.MaskedTextBox).ClientID.Substring(6)
                             value = CType(newHashtable(key), MimeVex.Web.UI.MaskedTextBox).Text
                             mainHashtable.Add(columnName, value)
