@@ -68,6 +68,13 @@ Namespace Upload
         End Sub
 
         <Fact>
+        Public Sub ButtonAfterTheTextBoxBlocksTypingAndOpensTheDialogOnClick()
+            _site.Cookie = Nothing
+            Dim page As String = _site.Request("Button.aspx", "AllowUpload=True").Text
+            Assert.Matches("<input [^>]*id=""Picked"" [^>]*onkeydown=""return false;"" onClick=""this.blur\(\);var host = window.open\(&#39;UploadDialog.aspx\?Id=Picked&#39;", page)
+        End Sub
+
+        <Fact>
         Public Sub WithoutSettingsTheSessionExpiredPageShowsAndIconsComeFromResources()
             _site.Cookie = Nothing
             Assert.Contains("You tried to request this page direct or your session has expired!", _site.Request("UploadDialog.aspx", "Id=Nobody").Text)

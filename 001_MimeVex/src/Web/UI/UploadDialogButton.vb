@@ -83,6 +83,19 @@ Namespace Web.UI
                     End If
                 End If
             End If
+
+            If String.Empty.Equals(Me._returnFunction) Then
+                ' The box's value is read when the user clicks, so the dialog opens on whatever
+                ' the box holds at that moment.
+                Me._onClick = "var host = window.open('UploadDialog.aspx?Id=" & Me._tb.ClientID & "' + ((document.getElementById('" & Me._tb.ClientID & "').value!='') ? '&selectedfile=' + document.getElementById('" & Me._tb.ClientID & "').value : ''), 'browse', 'width=760,height=400,status=yes,resizable=yes'); host.focus();"
+                ' When editing is not allowed, typing is blocked, and clicking the box blurs it
+                ' and opens the dialog. This is set here, before the box renders, which is
+                ' usually ahead of this button.
+                If Not Me._allowEditTextBox Then
+                    Me._tb.Attributes.Add("onkeydown", "return false;")
+                    Me._tb.Attributes.Add("onClick", "this.blur();" & Me._onClick)
+                End If
+            End If
         End Sub
 
         ''' <summary>
@@ -152,15 +165,6 @@ Namespace Web.UI
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
             If String.Empty.Equals(Me._returnFunction) Then
                 Me._link = "UploadDialog.aspx?Id=" & Me._tb.ClientID
-                ' The box's value is read when the user clicks, so the dialog opens on whatever
-                ' the box holds at that moment.
-                Me._onClick = "var host = window.open('UploadDialog.aspx?Id=" & Me._tb.ClientID & "' + ((document.getElementById('" & Me._tb.ClientID & "').value!='') ? '&selectedfile=' + document.getElementById('" & Me._tb.ClientID & "').value : ''), 'browse', 'width=760,height=400,status=yes,resizable=yes'); host.focus();"
-                ' When editing is not allowed, typing is blocked, and clicking the box blurs it
-                ' and opens the dialog.
-                If Not Me._allowEditTextBox Then
-                    Me._tb.Attributes.Add("onkeydown", "return false;")
-                    Me._tb.Attributes.Add("onClick", "this.blur();" & Me._onClick)
-                End If
             Else
                 Me._link = "UploadDialog.aspx?Id=" & Me._returnFunction
                 ' Here selectedfile is fixed at render time from PreselectedFile.
