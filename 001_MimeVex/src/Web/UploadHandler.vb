@@ -1768,19 +1768,18 @@ Public Class UploadHandler
             ElseIf (_context.Request.Form("scale") IsNot Nothing) Then
 
                 Dim null As IntPtr = CType(Nothing, IntPtr)
-                ' We have to load from an originial because do save an Image with GetFromFile primissions
-                ' 
-                Dim imgOrig As Image = Image.FromFile(FileName)
+                ' The image is read from a copy in memory, so the file is not held open and the result
+                ' can be saved over it (the temp file, after an earlier edit).
+                Dim imgOrig As Image = Image.FromStream(New MemoryStream(File.ReadAllBytes(FileName)))
 
                 Try
                     Dim imgWidthOut As Integer = Integer.Parse(_context.Request.Form("ImgWidth").ToString())
                     Dim imgHeightOut As Integer = Integer.Parse(_context.Request.Form("ImgHeight").ToString())
 
                     If (imgWidthOut > 0 AndAlso imgHeightOut > 0) Then
-                        Dim imgProcessed As Image = imgOrig.GetThumbnailImage(imgWidthOut, imgHeightOut, Nothing, null)
-                        imgProcessed.Save(FileName_Temp)
-
-                        imgProcessed.Dispose()
+                        Using imgProcessed As Image = imgOrig.GetThumbnailImage(imgWidthOut, imgHeightOut, Nothing, null)
+                            imgProcessed.Save(FileName_Temp)
+                        End Using
                         ip = Ip_temp
                     End If
 
@@ -1796,7 +1795,7 @@ Public Class UploadHandler
 
             ElseIf (_context.Request.Form("rotate") IsNot Nothing) Then
                 Try
-                    Dim imgOrig As Image = Image.FromFile(FileName)
+                    Dim imgOrig As Image = Image.FromStream(New MemoryStream(File.ReadAllBytes(FileName)))
 
                     Select Case _context.Request.Form("RotateDegrees").ToString()
                         Case "180"
