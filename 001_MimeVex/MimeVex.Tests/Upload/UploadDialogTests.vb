@@ -149,6 +149,20 @@ Namespace Upload
         End Sub
 
         <Fact>
+        Public Sub ARequestHandledWhileAnotherRunsLeavesThatPageWhole()
+            Open()
+            Put("a.png", 4, 4)
+            ' a named pipe holds the browse in the middle of its listing until the other request is done
+            Dim pipe As String = Path.Combine(_dir, "slow.png")
+            Process.Start("mkfifo", """" & pipe & """").WaitForExit()
+            Dim browse = Threading.Tasks.Task.Run(Function() Dialog("mode=browse&view=List&dir=" & Folder))
+            Threading.Thread.Sleep(500)
+            Dialog("mode=loading")
+            IO.File.WriteAllBytes(pipe, UploadSite.MakeImage(4, 4, Color.Blue))
+            Assert.Contains(">a.png</a>", browse.Result)
+        End Sub
+
+        <Fact>
         Public Sub BrowseStaysInsideTheUploadDirectory()
             Open()
             IO.File.WriteAllBytes(Path.Combine(_site.Root, "above.png"), UploadSite.MakeImage(4, 4, Color.Blue))

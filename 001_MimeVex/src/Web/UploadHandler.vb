@@ -330,7 +330,7 @@ Public Class UploadHandler
 
     Public ReadOnly Property IsReusable() As Boolean Implements IHttpHandler.IsReusable
         Get
-            Return True
+            Return False
         End Get
     End Property
 #End Region
