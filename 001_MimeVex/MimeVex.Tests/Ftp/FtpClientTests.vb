@@ -343,15 +343,16 @@ Namespace FtpTests
             Dim prefix As String = "ftp://" & Host & ":" & server.Port & "/"
             WebRequest.RegisterPrefix(prefix, New FtpWebRequestCreator())
 
-            Dim upload As WebRequest = WebRequest.Create(prefix & "web.dat")
+            ' The name has a space, which the server must get unescaped.
+            Dim upload As WebRequest = WebRequest.Create(prefix & "web space.dat")
             upload.Method = "STOR"
             upload.Credentials = New NetworkCredential(UserName, Password)
             Dim requestStream As IO.Stream = upload.GetRequestStream()
             requestStream.Write(binaryData, 0, binaryData.Length)
             upload.GetResponse().Close()
-            Assert.Equal(binaryData, IO.File.ReadAllBytes(server.RemotePath("web.dat")))
+            Assert.Equal(binaryData, IO.File.ReadAllBytes(server.RemotePath("web space.dat")))
 
-            Dim download As WebRequest = WebRequest.Create(prefix & "web.dat")
+            Dim download As WebRequest = WebRequest.Create(prefix & "web space.dat")
             download.Credentials = New NetworkCredential(UserName, Password)
             Dim data As New IO.MemoryStream()
             download.GetRequestStream().CopyTo(data)
@@ -367,26 +368,6 @@ Namespace FtpTests
             unique.GetRequestStream().Write(uniqueData, 0, uniqueData.Length)
             unique.GetResponse().Close()
             Assert.Contains(IO.Directory.GetFiles(server.Root), Function(f) IO.File.ReadAllText(f) = "unique-web")
-        End Sub
-
-        <Fact>
-        Public Sub WebRequestSendsANameWithASpaceUnescaped()
-            Dim prefix As String = "ftp://" & Host & ":" & server.Port & "/"
-            WebRequest.RegisterPrefix(prefix, New FtpWebRequestCreator())
-
-            Dim upload As WebRequest = WebRequest.Create(prefix & "web space.dat")
-            upload.Method = "STOR"
-            upload.Credentials = New NetworkCredential(UserName, Password)
-            upload.GetRequestStream().Write(binaryData, 0, binaryData.Length)
-            upload.GetResponse().Close()
-            Assert.Equal(binaryData, IO.File.ReadAllBytes(server.RemotePath("web space.dat")))
-
-            Dim download As WebRequest = WebRequest.Create(prefix & "web space.dat")
-            download.Credentials = New NetworkCredential(UserName, Password)
-            Dim data As New IO.MemoryStream()
-            download.GetRequestStream().CopyTo(data)
-            download.GetResponse().Close()
-            Assert.Equal(binaryData, data.ToArray())
         End Sub
 
         <Fact>
