@@ -92,4 +92,23 @@ Friend Module Peers
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Serves one connection on a loopback port with answer, while body runs as its client.
+    ''' </summary>
+    Public Sub ServeOnce(port As Integer, answer As Action(Of NetworkStream), body As Action)
+        Dim server As New TcpListener(IPAddress.Loopback, port)
+        server.Start()
+        Dim t As New Thread(Sub()
+                                Using conn As TcpClient = server.AcceptTcpClient()
+                                    answer(conn.GetStream())
+                                End Using
+                            End Sub)
+        t.Start()
+        Try
+            body()
+        Finally
+            t.Join(5000)
+            server.Stop()
+        End Try
+    End Sub
 End Module

@@ -161,60 +161,44 @@ Public Class ImapTests
     <Fact>
     Public Sub PassesAlertTextOnBeforeTheRefusal()
         ' A server that answers the login with an ALERT response code.
-        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 10144)
-        server.Start()
-        Dim t As New Threading.Thread(Sub()
-                                          Using conn As Net.Sockets.TcpClient = server.AcceptTcpClient()
-                                              Dim st As Net.Sockets.NetworkStream = conn.GetStream()
-                                              Dim w As New StreamWriter(st) With {.NewLine = vbCrLf, .AutoFlush = True}
-                                              w.WriteLine("* OK ready")
-                                              Dim tag As String = New StreamReader(st).ReadLine().Split(" "c)(0)
-                                              w.WriteLine(tag & " NO [ALERT] Mailbox is over quota")
-                                          End Using
-                                      End Sub)
-        t.Start()
-        Try
-            Dim c As New IMAP
-            Dim alerts As New List(Of Object)
-            AddHandler c.ServerMessage, Sub(type, n, data, data2)
-                                            If type = EventType.Alert Then alerts.Add(data)
-                                        End Sub
-            c.Connect("localhost", 10144)
-            Dim e As Exception = Assert.Throws(Of IMAP4NoException)(Sub() c.Login("carol", "secret"))
-            Assert.Contains("over quota", e.Message)
-            Assert.Equal(New Object() {"Mailbox is over quota"}, alerts.ToArray())
-        Finally
-            t.Join(5000)
-            server.Stop()
-        End Try
+        ServeOnce(10144,
+                  Sub(st)
+                      Dim w As New StreamWriter(st) With {.NewLine = vbCrLf, .AutoFlush = True}
+                      w.WriteLine("* OK ready")
+                      Dim tag As String = New StreamReader(st).ReadLine().Split(" "c)(0)
+                      w.WriteLine(tag & " NO [ALERT] Mailbox is over quota")
+                  End Sub,
+                  Sub()
+                      Dim c As New IMAP
+                      Dim alerts As New List(Of Object)
+                      AddHandler c.ServerMessage, Sub(type, n, data, data2)
+                                                      If type = EventType.Alert Then alerts.Add(data)
+                                                  End Sub
+                      c.Connect("localhost", 10144)
+                      Dim e As Exception = Assert.Throws(Of IMAP4NoException)(Sub() c.Login("carol", "secret"))
+                      Assert.Contains("over quota", e.Message)
+                      Assert.Equal(New Object() {"Mailbox is over quota"}, alerts.ToArray())
+                  End Sub)
     End Sub
 
     <Fact>
     Public Sub StopsWhenTheConnectionClosesInsideALiteral()
         ' A server that announces a 100-character message, sends 5 characters and hangs up.
         Dim port As Integer = Peers.FreePort()
-        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
-        server.Start()
-        Dim t As New Threading.Thread(Sub()
-                                          Using conn As Net.Sockets.TcpClient = server.AcceptTcpClient()
-                                              Dim st As Net.Sockets.NetworkStream = conn.GetStream()
-                                              Dim w As New StreamWriter(st) With {.NewLine = vbCrLf, .AutoFlush = True}
-                                              w.WriteLine("* OK ready")
-                                              Dim command As String = New StreamReader(st).ReadLine()
-                                              w.Write("* 1 FETCH (RFC822 {100}" & vbCrLf & "Subje")
-                                          End Using
-                                      End Sub)
-        t.Start()
-        Try
-            Dim c As New IMAP
-            c.Connect("localhost", port)
-            Dim fetch As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() c.DownloadMessage("1", MessageID.OrdinalPosition, New MemoryStream()))
-            ' Wait throws the download's error; a download that never ends throws nothing.
-            Dim e As AggregateException = Assert.Throws(Of AggregateException)(Sub() fetch.Wait(10000))
-            Assert.IsType(Of IMAP4ConnectionException)(e.InnerException)
-        Finally
-            t.Join(5000)
-            server.Stop()
-        End Try
+        ServeOnce(port,
+                  Sub(st)
+                      Dim w As New StreamWriter(st) With {.NewLine = vbCrLf, .AutoFlush = True}
+                      w.WriteLine("* OK ready")
+                      Dim command As String = New StreamReader(st).ReadLine()
+                      w.Write("* 1 FETCH (RFC822 {100}" & vbCrLf & "Subje")
+                  End Sub,
+                  Sub()
+                      Dim c As New IMAP
+                      c.Connect("localhost", port)
+                      Dim fetch As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() c.DownloadMessage("1", MessageID.OrdinalPosition, New MemoryStream()))
+                      ' Wait throws the download's error; a download that never ends throws nothing.
+                      Dim e As AggregateException = Assert.Throws(Of AggregateException)(Sub() fetch.Wait(10000))
+                      Assert.IsType(Of IMAP4ConnectionException)(e.InnerException)
+                  End Sub)
     End Sub
 End Class

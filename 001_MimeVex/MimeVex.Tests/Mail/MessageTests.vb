@@ -227,29 +227,21 @@ Public Class ImportFromUriTests
     <Fact>
     Public Sub ImportedPageIsReadInTheCharsetTheServerNames()
         Dim port As Integer = FreePort()
-        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
-        server.Start()
-        Dim t As New Threading.Thread(Sub()
-                                          Using conn As Net.Sockets.TcpClient = server.AcceptTcpClient()
-                                              Dim st As Net.Sockets.NetworkStream = conn.GetStream()
-                                              Dim r As New StreamReader(st)
-                                              Do While r.ReadLine() <> ""
-                                              Loop
-                                              Dim page As Byte() = Encoding.GetEncoding("ISO-8859-1").GetBytes("<p>Grüße a+b</p>")
-                                              Dim head As Byte() = Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & "Content-Type: text/html; charset=ISO-8859-1" & vbCrLf & "Content-Length: " & page.Length & vbCrLf & vbCrLf)
-                                              st.Write(head, 0, head.Length)
-                                              st.Write(page, 0, page.Length)
-                                          End Using
-                                      End Sub)
-        t.Start()
-        Try
-            Dim part As New Build.BodyPart
-            part.ImportFromURI("http://127.0.0.1:" & port & "/page.html", "http://127.0.0.1/")
-            Assert.Equal("<p>Grüße a+b</p>", part.Body)
-        Finally
-            t.Join(5000)
-            server.Stop()
-        End Try
+        ServeOnce(port,
+                  Sub(st)
+                      Dim r As New StreamReader(st)
+                      Do While r.ReadLine() <> ""
+                      Loop
+                      Dim page As Byte() = Encoding.GetEncoding("ISO-8859-1").GetBytes("<p>Grüße a+b</p>")
+                      Dim head As Byte() = Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & "Content-Type: text/html; charset=ISO-8859-1" & vbCrLf & "Content-Length: " & page.Length & vbCrLf & vbCrLf)
+                      st.Write(head, 0, head.Length)
+                      st.Write(page, 0, page.Length)
+                  End Sub,
+                  Sub()
+                      Dim part As New Build.BodyPart
+                      part.ImportFromURI("http://127.0.0.1:" & port & "/page.html", "http://127.0.0.1/")
+                      Assert.Equal("<p>Grüße a+b</p>", part.Body)
+                  End Sub)
     End Sub
 
     <Fact>
