@@ -28,8 +28,13 @@ Public Class EzCryptoTests
         Directory.CreateDirectory(folder)
         Try
             File.WriteAllBytes(Path.Combine(folder, "plain"), plain)
-            Assert.True(crypto.Encrypt(Path.Combine(folder, "plain"), Path.Combine(folder, "cipher"), "file key", True))
-            Assert.True(crypto.Decrypt(Path.Combine(folder, "cipher"), Path.Combine(folder, "back"), "file key", True))
+            ' Another reader holds each source open, so it can only be opened for reading.
+            Using New FileStream(Path.Combine(folder, "plain"), FileMode.Open, FileAccess.Read, FileShare.Read)
+                Assert.True(crypto.Encrypt(Path.Combine(folder, "plain"), Path.Combine(folder, "cipher"), "file key", True))
+            End Using
+            Using New FileStream(Path.Combine(folder, "cipher"), FileMode.Open, FileAccess.Read, FileShare.Read)
+                Assert.True(crypto.Decrypt(Path.Combine(folder, "cipher"), Path.Combine(folder, "back"), "file key", True))
+            End Using
             Assert.Equal(plain, File.ReadAllBytes(Path.Combine(folder, "back")))
         Finally
             Directory.Delete(folder, True)

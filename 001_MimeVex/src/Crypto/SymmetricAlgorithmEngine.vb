@@ -533,7 +533,7 @@ Namespace Crypto
                 End If
 
                 'Setup a stream to hold the decrypted data
-                sourceFileStreamObject = New FileStream(sourceFile, FileMode.Open)
+                sourceFileStreamObject = New FileStream(sourceFile, FileMode.Open, FileAccess.Read)
                 destinationFileStreamObject = New FileStream(destinationFile, FileMode.Create)
 
                 'Set key and iv so algorithm knows how to decode our message
@@ -1079,12 +1079,12 @@ Namespace Crypto
                 End If
                 'Implement Password Check
                 If EncryptWithPasswordCheck Then
-                    Dim fs As New IO.FileStream(sourceFile, IO.FileMode.Open)
+                    Dim fs As New IO.FileStream(sourceFile, IO.FileMode.Open, IO.FileAccess.Read)
                     validationCRC = CRC.CalculateCrc32(fs, 0, fs.Length)
                     fs.Close()
                 End If
                 'Setup the source and destination file streams
-                sourceFileStreamObject = New FileStream(sourceFile, FileMode.Open)
+                sourceFileStreamObject = New FileStream(sourceFile, FileMode.Open, FileAccess.Read)
                 destinationFileStreamObject = New FileStream(destinationFile, FileMode.Create)
 
                 'Set key and iv so algorithm knows how to encode our message
