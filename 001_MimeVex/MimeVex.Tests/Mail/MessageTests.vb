@@ -161,6 +161,9 @@ Public Class MessageTests
             ""})
         Dim p As Parse.EmailMessage = Reparse(raw)
         Assert.Equal("café au lait and more", p.Subject)
+        ' An incomplete encoded-word marker stays as it stands.
+        Assert.Equal("1+1=?", Reparse("Subject: 1+1=?" & vbCrLf & vbCrLf & "x").Subject)
+        Assert.Equal("a=?b", Reparse("Subject: a=?b" & vbCrLf & vbCrLf & "x").Subject)
         Assert.Equal("Doe, John", p.From(0).Name)
         Assert.Equal(3, p.To.Count)
         Assert.Equal("Jürgen", p.To(0).Name)

@@ -531,7 +531,7 @@ Namespace Mail.Imap
                 src = src.Substring(start + 2)
                 ' An encoded word needs charset?encoding?text?=, so two more '?' marks and a
                 ' closing "?=" are searched for after "=?".
-                Dim bar As Integer = src.IndexOf("?", 1)
+                Dim bar As Integer = If(src.Length > 0, src.IndexOf("?", 1), -1)
                 If bar <> -1 Then
                     bar = src.IndexOf("?", bar + 1)
                     If bar <> -1 Then
@@ -547,16 +547,20 @@ Namespace Mail.Imap
                             start = src.IndexOf("=?")
                             Continue Do
                         Else
-                            ' If the markers are incomplete, the search moves on to a later "=?".
-                            ' Whatever remains at the end is appended as it stands.
+                            ' If the markers are incomplete, "=?" is put back as plain text and
+                            ' the search moves on to a later "=?". Whatever remains at the end is
+                            ' appended as it stands.
+                            src = "=?" & src
                             start = src.IndexOf("=?", 2)
                             Continue Do
                         End If
                     Else
+                        src = "=?" & src
                         start = src.IndexOf("=?", 2)
                         Continue Do
                     End If
                 Else
+                    src = "=?" & src
                     start = src.IndexOf("=?", 2)
                     Continue Do
                 End If
