@@ -68,6 +68,13 @@ Namespace Upload
         End Sub
 
         <Fact>
+        Public Sub AnUnknownLanguageCookieFallsBackToTheDefaultCulture()
+            Open()
+            _site.Cookie &= "; language=zz-ZZ"
+            Assert.Contains("opener.document.getElementById('Picked').value=", Dialog(""))
+        End Sub
+
+        <Fact>
         Public Sub ButtonAfterTheTextBoxBlocksTypingAndOpensTheDialogOnClick()
             _site.Cookie = Nothing
             Dim page As String = _site.Request("Button.aspx", "AllowUpload=True").Text
@@ -259,6 +266,30 @@ Namespace Upload
             Using bmp As New Bitmap(file)
                 Assert.Equal(Color.FromArgb(200, 40, 20).ToArgb(), bmp.GetPixel(1, 1).ToArgb())
             End Using
+        End Sub
+
+        <Fact>
+        Public Sub EditorBlurAndSharpenWorkFromTheUnchangedImage()
+            Open("AllowEdit=True")
+            ' grey 100 with a column of grey 140 at x = 6
+            Using bmp As New Bitmap(12, 12)
+                For y As Integer = 0 To 11
+                    For x As Integer = 0 To 11
+                        bmp.SetPixel(x, y, If(x = 6, Color.FromArgb(140, 140, 140), Color.FromArgb(100, 100, 100)))
+                    Next
+                Next
+                bmp.Save(Path.Combine(_dir, "s.png"), Imaging.ImageFormat.Png)
+            End Using
+            For Each effect As String() In New String()() {New String() {"blur", "108", "124"}, New String() {"sharpen", "60", "220"}}
+                Edit("s.png", effect(0), effect(0))
+                Using bmp As New Bitmap(Path.Combine(_dir, "s.png.tmp"))
+                    For y As Integer = 3 To 8
+                        Assert.Equal(CInt(effect(1)), CInt(bmp.GetPixel(5, y).R))
+                        Assert.Equal(CInt(effect(2)), CInt(bmp.GetPixel(6, y).R))
+                    Next
+                End Using
+                Edit("s.png", "Cancle", "Cancel")
+            Next
         End Sub
     End Class
 End Namespace

@@ -95,15 +95,14 @@ Public Class UploadHandler
 
         If (_currentCulture Is Nothing OrElse Thread.CurrentThread.CurrentCulture.Name <> _currentCulture.Name) Then
             '' The tread is either being run the first time or the language sweched during runtime
-            _currentCulture = CultureInfo.CreateSpecificCulture(If(_currentCultureKey, _defaultCultureKey))
-
             '' Test the culture
             Try
+                _currentCulture = CultureInfo.CreateSpecificCulture(If(_currentCultureKey, _defaultCultureKey))
                 _translator.GetString("Blur", _currentCulture)
                 ' no exception thrown -> set the thread
                 Thread.CurrentThread.CurrentCulture = _currentCulture
                 Thread.CurrentThread.CurrentUICulture = _currentCulture
-            Catch e As MissingManifestResourceException
+            Catch e As Exception When TypeOf e Is MissingManifestResourceException OrElse TypeOf e Is CultureNotFoundException
                 Trace.Write(_currentCultureKey + ": " + e.ToString())
                 ' exception thrown -> set default culture
                 _currentCulture = CultureInfo.CreateSpecificCulture(_defaultCultureKey)
@@ -414,6 +413,7 @@ Public Class UploadHandler
             ' We read from Web.Config only when not in Datasource mode
             FillWithStringFromConfig(_uploadDirectory, "UploadDirectory")
             FillWithStringFromConfig(_fileTypes, "UploadFileTypes")
+            _fileTypesArray = _fileTypes.Split(","c)
             FillWithStringFromConfig(_controlToFill, "UploadControlToFill")
             FillWithStringFromConfig(_returnFunction, "UploadReturnFunction")
         End If
@@ -1943,6 +1943,8 @@ Public Class UploadHandler
                 Dim img As Image = Image.FromFile(FileName)
                 Dim imgOrig As New Bitmap(img, New Size(img.Width, img.Height))
                 img.Dispose()
+                ' The kernel reads the unchanged image and writes into a copy.
+                Dim imgOut As New Bitmap(imgOrig)
 
                 For y As Integer = 3 To imgOrig.Height - 4
                     For x As Integer = 3 To imgOrig.Width - 4
@@ -1966,12 +1968,13 @@ Public Class UploadHandler
                         B += imgOrig.GetPixel(x - 1, y).B
                         B \= 5
 
-                        imgOrig.SetPixel(x, y, Color.[FromArgb](R, G, B))
+                        imgOut.SetPixel(x, y, Color.[FromArgb](R, G, B))
                         
                     Next
                 Next
 
-                imgOrig.Save(FileName_Temp)
+                imgOut.Save(FileName_Temp)
+                imgOut.Dispose()
                 imgOrig.Dispose()
 
                 _context.Response.Redirect(_context.Request.RawUrl.Replace("?", "?e=true&"))
@@ -1980,6 +1983,8 @@ Public Class UploadHandler
                 Dim img As Image = Image.FromFile(FileName)
                 Dim imgOrig As New Bitmap(img, New Size(img.Width, img.Height))
                 img.Dispose()
+                ' The kernel reads the unchanged image and writes into a copy.
+                Dim imgOut As New Bitmap(imgOrig)
 
                 Dim R As Integer = 0
                 Dim G As Integer = 0
@@ -2050,14 +2055,15 @@ Public Class UploadHandler
                             B = 0
                         End If
 
-                        imgOrig.SetPixel(x, y, Color.[FromArgb](R, G, B))
+                        imgOut.SetPixel(x, y, Color.[FromArgb](R, G, B))
                         R = 0
                         G = 0
                         B = 0
                     Next
                 Next
 
-                imgOrig.Save(FileName_Temp)
+                imgOut.Save(FileName_Temp)
+                imgOut.Dispose()
                 imgOrig.Dispose()
 
                 _context.Response.Redirect(_context.Request.RawUrl.Replace("?", "?e=true&"))
